@@ -1,0 +1,19 @@
+Namespace Cylaza.Mediware.CAS.Domain
+
+    Public Class NurseStationBLL
+
+        Private ReadOnly _db As New ClassDbFunctions()
+
+        ''' <summary>
+        ''' Nursing stations of the outlet whose name holds sWord; with rtCode, only those having a room of that type.
+        ''' </summary>
+        Public Function GetNurseStations(ByVal ou_code As String, ByVal sWord As String, ByVal rtCode As String) As DataTable
+            Return _db.GetDataTable("SELECT N.NS_CODE, N.NSC_DESC FROM NURSESTATION N " &
+                "WHERE N.OU_CODE = @oucode AND N.NSC_DESC ILIKE '%' || @word || '%' " &
+                "AND (@rtcode = '' OR EXISTS (SELECT 1 FROM ROOM R WHERE R.NS_CODE = N.NS_CODE AND R.RT_CODE = @rtcode)) ORDER BY N.NSC_DESC",
+                "oucode", ou_code, "word", sWord, "rtcode", rtCode)
+        End Function
+
+    End Class
+
+End Namespace

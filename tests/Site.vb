@@ -1,0 +1,30 @@
+Imports System.Net
+Imports System.Net.Http
+Imports Npgsql
+
+''' <summary>
+''' Reaches the running site (stubs/WebHost on 127.0.0.1:8080) and its database (127.0.0.1:5433).
+''' </summary>
+Public Module Site
+
+    Private ReadOnly Client As New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer()}) With {.BaseAddress = New Uri("http://127.0.0.1:8080/")}
+
+    ''' <summary>Signs in through the stand-in once, then GETs AjaxRequest.aspx?Method=query.</summary>
+    Public Function Job(ByVal query As String) As String
+        Static signedIn As Boolean
+        If Not signedIn Then
+            Client.GetStringAsync("SignIn.axd?HoCode=H1&UserCode=U1&UserName=nurse&DoCode=D1").Wait()
+            signedIn = True
+        End If
+        Return Client.GetStringAsync("AjaxRequest.aspx?Method=" & query).Result
+    End Function
+
+    ''' <summary>Runs SQL on the test database: seeds rows, or reads them back.</summary>
+    Public Function Sql(ByVal text As String) As Object
+        Using con As New NpgsqlConnection("Host=127.0.0.1;Port=5433;Database=cas;Username=postgres")
+            con.Open()
+            Return New NpgsqlCommand(text, con).ExecuteScalar()
+        End Using
+    End Function
+
+End Module
