@@ -3,13 +3,66 @@
 CREATE TABLE DEPARTMENT (
     DP_CODE   varchar(20) PRIMARY KEY,
     DPC_DESC  varchar(200) NOT NULL,
-    DP_TYPE   varchar(1)                -- P: physiotherapy
+    DPC_DPTYPE varchar(10)              -- P: physiotherapy
 );
 
 CREATE TABLE DOCTOR (
     DO_CODE   varchar(20) PRIMARY KEY,
     DOC_NAME  varchar(200) NOT NULL,
-    DP_CODE   varchar(20) REFERENCES DEPARTMENT
+    DP_CODE   varchar(20) REFERENCES DEPARTMENT,
+    MH_CODE   varchar(20),              -- hospital
+    DOC_NONCON varchar(50)              -- non-consulting weekdays, e.g. 'SAT,SUN'
+);
+
+CREATE VIEW VW_DOCTOR AS SELECT DO_CODE, DOC_NAME, DP_CODE, MH_CODE, DOC_NONCON FROM DOCTOR;
+
+CREATE TABLE DOCLEAVE (
+    DO_CODE   varchar(20) NOT NULL,
+    DO_DATE   date NOT NULL,
+    PRIMARY KEY (DO_CODE, DO_DATE)
+);
+
+CREATE TABLE REFDOCTOR (                -- external (referring) doctors
+    RD_CODE   varchar(20) PRIMARY KEY,
+    RDC_NAME  varchar(200) NOT NULL
+);
+
+CREATE TABLE DOCTORCALLSTATUS (
+    DCS_CODE   varchar(20) PRIMARY KEY,
+    CALLSTATUS varchar(100) NOT NULL
+);
+
+CREATE TABLE HOSPITAL (
+    MH_CODE   varchar(20) PRIMARY KEY,
+    MHC_DESC  varchar(200) NOT NULL
+);
+
+-- Patients and admissions
+CREATE TABLE SALUTATION (
+    SA_CODE   varchar(20) PRIMARY KEY,
+    SAC_ALIAS varchar(20)
+);
+
+CREATE TABLE PATIENT (
+    PT_NO      varchar(20) PRIMARY KEY,
+    SA_CODE    varchar(20),
+    PTC_PTNAME varchar(200) NOT NULL,
+    PTC_SEX    varchar(1),              -- M or F
+    PTD_DOB    timestamp
+);
+
+CREATE TABLE INPATIENT (
+    IP_NO     varchar(20) PRIMARY KEY,
+    PT_NO     varchar(20) NOT NULL,
+    IPD_DATE  timestamp NOT NULL,       -- admitted on
+    MH_CODE   varchar(20)
+);
+
+CREATE TABLE IPCONSULT (                -- doctor visits of an admission
+    OPN_KEY   integer PRIMARY KEY,
+    IP_NO     varchar(20) NOT NULL,
+    DO_CODE   varchar(20),
+    VSD_DATE  timestamp
 );
 
 -- Diet
@@ -61,7 +114,27 @@ CREATE TABLE PHYSIOTHERAPY (
     PT_NO         varchar(20) NOT NULL,
     OPIP          varchar(1) NOT NULL,
     PHY_STARTDATE timestamp NOT NULL,
-    PHY_ENDDATE   timestamp NOT NULL
+    PHY_ENDDATE   timestamp NOT NULL,
+    DO_CODE       varchar(20),          -- requested by
+    VSC_SLNO      varchar(20),          -- visit or IP number
+    TREATMENT     varchar(4000)
+);
+
+CREATE TABLE DIAGNOSIS (
+    DIAG_CODE varchar(20) PRIMARY KEY,
+    DIAG_DESC varchar(500)
+);
+
+CREATE TABLE PHYSIODIAGNOSIS (
+    PHY_CODE    varchar(20) NOT NULL,
+    DIAG_CODE   varchar(20) NOT NULL,
+    PDC_REMARKS varchar(500),
+    PRIMARY KEY (PHY_CODE, DIAG_CODE)
+);
+
+CREATE TABLE PHYSIOSESSION (
+    PSN_SLNO  integer PRIMARY KEY,
+    PSC_DESC  varchar(200) NOT NULL
 );
 
 CREATE TABLE PHYSIOPROCEDURE (
@@ -91,4 +164,42 @@ CREATE TABLE DELIVERYTYPE (
 CREATE TABLE UNITS (
     UT_CODE   varchar(20) PRIMARY KEY,
     UTC_DESC  varchar(200) NOT NULL
+);
+
+-- Immunization, medication and blood bank
+CREATE TABLE IMMNREMARKS (
+    IMM_SLNO    varchar(20) NOT NULL,
+    IMM_REMARKS varchar(500) NOT NULL
+);
+
+CREATE TABLE ITEMMASTER (
+    IT_CODE   varchar(20) PRIMARY KEY,
+    ITC_DESC  varchar(200) NOT NULL
+);
+
+CREATE TABLE PATIENTMEDICATION (
+    PT_NO     varchar(20) NOT NULL,
+    IT_CODE   varchar(20) NOT NULL,
+    PMD_DATE  timestamp
+);
+
+CREATE TABLE BLOODCOMPONENT (
+    BC_CODE           varchar(20) PRIMARY KEY,
+    BCC_COMPONENTNAME varchar(200) NOT NULL
+);
+
+CREATE TABLE BCSTOCKHEADER (            -- a processed blood collection
+    BCSH_SLNO        integer PRIMARY KEY,
+    BC_CODE          varchar(20),
+    BCSH_PROCESSDATE timestamp,
+    BCSH_EXPIRYDATE  timestamp,
+    BLDGRP           varchar(10),
+    MH_CODE          varchar(20)
+);
+
+CREATE TABLE BCSTOCKDETAIL (            -- its bags, and the patient a bag was issued to
+    BCSH_SLNO       integer NOT NULL,
+    BCSD_FINALBAGNO varchar(30) NOT NULL,
+    BCSD_ISSUEPTNO  varchar(20),
+    PRIMARY KEY (BCSH_SLNO, BCSD_FINALBAGNO)
 );

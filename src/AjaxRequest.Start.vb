@@ -24,6 +24,34 @@ Partial Public Class AjaxRequest
                 NS_GetUnits()
             Case "PhysioTherapyEquipments"
                 PhysioTherapyEquipments()
+            Case "EMR_DeptWiseDoctorList"
+                EMR_DeptWiseDoctorList(Request("sWord"))
+            Case "EMR_DeptWiseDoctorListRefReq"
+                EMR_DeptWiseDoctorListRefReq(Request("sWord"), Request("MhCode"), RequestValue("ReqType", ""))
+            Case "EMR_ExternalDoctorList"
+                EMR_ExternalDoctorList(Request("sWord"))
+            Case "EMR_Physession"
+                EMR_Physession(Request("sWord"))
+            Case "NS_GetCallStatus"
+                NS_GetCallStatus(Request("sWord"))
+            Case "EMR_GetDoctorAndDepartmentList"
+                EMR_GetDoctorAndDepartmentList(Request("sWord"))
+            Case "EMR_PhysioTherapyDet"
+                EMR_PhysioTherapyDet()
+            Case "EMR_IPAdmissionList"
+                EMR_IPAdmissionList(Request("IP_NO"))
+            Case "EMR_GetImmnRemarks"
+                EMR_GetImmnRemarks(Request("ImmnSlno"), Request("sWord"), Request("sControlId"), Request("CurPos"))
+            Case "LoadPhysioresultofPatient"
+                LoadPhysioresultofPatient()
+            Case "LoadMedication"
+                LoadMedication(Request("ptno"), Request("sWord"))
+            Case "NS_LoadBloodComponents"
+                NS_LoadBloodComponents(Request("sFilter"))
+            Case "NS_LoadBagDetails"
+                NS_LoadBagDetails(Request("sFilter"), Request("Pt_No"), Request("IpNo"))
+            Case "NS_LoadBagNo"
+                NS_LoadBagNo(Request("sFilter"), Request("Pt_No"), Request("IpNo"))
         End Select
     End Sub
 

@@ -5,7 +5,8 @@ Namespace Cylaza.Mediware.CAS.Domain
 
     ''' <summary>
     ''' Data access shared by the BLL classes: parameterised SQL on the CAS connection string.
-    ''' The arguments after the SQL text are parameter name and value pairs.
+    ''' The arguments after the SQL text are parameter name and value pairs; a value of Nothing
+    ''' (a request value that was not sent) goes to the query as an empty string.
     ''' </summary>
     Public Class ClassDbFunctions
 
@@ -13,7 +14,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             Dim con As New NpgsqlConnection(ConfigurationManager.ConnectionStrings("CAS").ConnectionString)
             Dim cmd As New NpgsqlCommand(sql, con)
             For i As Integer = 0 To args.Length - 2 Step 2
-                cmd.Parameters.AddWithValue(CStr(args(i)), If(args(i + 1), DBNull.Value))
+                cmd.Parameters.AddWithValue(CStr(args(i)), If(args(i + 1), ""))
             Next
             con.Open()
             Return cmd

@@ -1,0 +1,45 @@
+Namespace Cylaza.Mediware.CAS.Domain
+
+    ''' <summary>
+    ''' Doctor look-ups. The conditions the pages pass start with AND and name the tables DOCTOR
+    ''' and department, so the queries keep those names.
+    ''' </summary>
+    Public Class DoctorBLL
+
+        Private ReadOnly _db As New ClassDbFunctions()
+
+        Private Const DoctorColumns As String = "SELECT DOCTOR.DO_CODE AS DoCode, DOCTOR.DOC_NAME AS DocName, department.DP_CODE AS DepartmentCode, department.DPC_DESC AS DepartmentName"
+        Private Const DoctorTables As String = " FROM DOCTOR LEFT JOIN DEPARTMENT department ON department.DP_CODE = DOCTOR.DP_CODE WHERE 1 = 1 "
+
+        Public Function GetDeptWiseAvailDoctors(ByVal sCondition As String) As DataTable
+            Return _db.GetDataTable(DoctorColumns & DoctorTables & sCondition & " ORDER BY DOCTOR.DOC_NAME")
+        End Function
+
+        ''' <summary>
+        ''' As GetDeptWiseAvailDoctors, with LeaveDay and NonConsultDay (Y or N) telling whether the
+        ''' doctor is on leave on ReqDate, or does not consult on its weekday in hospital MhCode.
+        ''' </summary>
+        Public Function GetDeptWiseAvailDoctorsRefReq(ByVal sCondition As String, ByVal MhCode As String, ByVal ReqDate As Date) As DataTable
+            Return _db.GetDataTable(DoctorColumns &
+                ", CASE WHEN EXISTS (SELECT 1 FROM DOCLEAVE L WHERE L.DO_CODE = DOCTOR.DO_CODE AND L.DO_DATE = CAST(@reqdate AS date)) THEN 'Y' ELSE 'N' END AS LeaveDay" &
+                ", CASE WHEN EXISTS (SELECT 1 FROM VW_DOCTOR V WHERE V.DO_CODE = DOCTOR.DO_CODE AND V.MH_CODE = @mhcode " &
+                "AND UPPER(V.DOC_NONCON) LIKE '%' || to_char(CAST(@reqdate AS date), 'DY') || '%') THEN 'Y' ELSE 'N' END AS NonConsultDay" &
+                DoctorTables & sCondition & " ORDER BY DOCTOR.DOC_NAME",
+                "reqdate", ReqDate, "mhcode", MhCode)
+        End Function
+
+        ''' <summary>
+        ''' Doctors matching sCondition (a condition without a leading AND, or empty) and the codes
+        ''' given; an empty code leaves out its condition.
+        ''' </summary>
+        Public Function GetDatatable(ByVal sCondition As String, ByVal DoCode As String, ByVal DpCode As String, ByVal MhCode As String) As DataTable
+            Return _db.GetDataTable("SELECT D.DO_CODE AS DoCode, D.DOC_NAME AS DocName, D.DP_CODE AS DepartmentCode, P.DPC_DESC " &
+                "FROM DOCTOR D LEFT JOIN DEPARTMENT P ON P.DP_CODE = D.DP_CODE " &
+                "WHERE (@docode = '' OR D.DO_CODE = @docode) AND (@dpcode = '' OR D.DP_CODE = @dpcode) AND (@mhcode = '' OR D.MH_CODE = @mhcode)" &
+                If(sCondition = "", "", " AND (" & sCondition & ")") & " ORDER BY D.DOC_NAME",
+                "docode", DoCode, "dpcode", DpCode, "mhcode", MhCode)
+        End Function
+
+    End Class
+
+End Namespace
