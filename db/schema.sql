@@ -48,7 +48,69 @@ CREATE TABLE PATIENT (
     SA_CODE    varchar(20),
     PTC_PTNAME varchar(200) NOT NULL,
     PTC_SEX    varchar(1),              -- M or F
-    PTD_DOB    timestamp
+    PTD_DOB    timestamp,
+    PTC_PHOTO  varchar(200),            -- file under the web image path
+    NT_CODE    varchar(20)
+);
+
+CREATE TABLE NATIONALITY (
+    NT_CODE   varchar(20) PRIMARY KEY,
+    NTC_DESC  varchar(100) NOT NULL
+);
+
+CREATE TABLE INFDISEASE (
+    DS_CODE   varchar(20) PRIMARY KEY,
+    DSC_DESC  varchar(200) NOT NULL,
+    DSC_TYPE  varchar(2) NOT NULL       -- CN contagious, VL vulnerable
+);
+
+CREATE TABLE PATINFDISEASE (
+    PT_NO           varchar(20) NOT NULL,
+    DS_CODE         varchar(20) NOT NULL,
+    PTD_STARTDATE   timestamp NOT NULL,
+    PTD_RELEASEDATE timestamp,
+    PTC_REMARKS     varchar(500)
+);
+
+CREATE TABLE EXTADMISSION (             -- admissions of empanelled (external) doctors' patients
+    EAC_SLNO      varchar(20) PRIMARY KEY,
+    PT_NO         varchar(20) NOT NULL,
+    VSC_SLNO      varchar(20),
+    DO_CODE       varchar(20),          -- admitting doctor
+    EAC_REFDOCODE varchar(20),          -- external doctor
+    EAC_BED       varchar(20),
+    EAC_STATUS    varchar(2),
+    EAD_ENTDATE   timestamp NOT NULL,
+    EAD_ADMDATE   timestamp,
+    EAD_DISC      timestamp             -- discharged on
+);
+
+CREATE TABLE USERS (
+    US_CODE   varchar(20) PRIMARY KEY,
+    USC_NAME  varchar(100) NOT NULL
+);
+
+CREATE TABLE APPBOOKING (
+    APBK_SLNO            integer PRIMARY KEY,
+    APBK_PTNO            varchar(20),
+    APBK_PTNAME          varchar(200),
+    APBK_APPDATE         timestamp,
+    APBK_NOTES           varchar(2000),
+    APBK_APPCANCEL       varchar(1) NOT NULL DEFAULT 'N',
+    APBK_CREATEDBY       varchar(20),
+    APBK_APPCREATEDON    timestamp,
+    APBK_EDITEDBY        varchar(20),
+    APBK_CANCELLEDBY     varchar(20),
+    APBK_CANCELLEDDATE   timestamp,
+    APBK_APPCANCELREMARK varchar(500)
+);
+
+CREATE TABLE OPREFERENCE (              -- a visit referred by another doctor
+    PT_NO     varchar(20) NOT NULL,
+    VSC_SLNO  varchar(20) NOT NULL,
+    DO_CODE   varchar(20) NOT NULL,     -- referring doctor
+    MH_CODE   varchar(20),
+    RFD_DATE  timestamp NOT NULL
 );
 
 CREATE TABLE INPATIENT (
@@ -99,7 +161,9 @@ CREATE TABLE PROCEDUREMASTER (
     PD_TYPE     varchar(20),
     PD_OPIP     varchar(1) NOT NULL DEFAULT 'B',   -- O, I or B(oth)
     PD_INACTIVE varchar(1) NOT NULL DEFAULT 'N',
-    DP_CODE     varchar(20)
+    DP_CODE     varchar(20),
+    PDC_NURSEPROC varchar(1) NOT NULL DEFAULT 'N',
+    PDC_ALIASNAME varchar(60)
 );
 
 CREATE TABLE PROCFAVOURITE (
@@ -202,4 +266,81 @@ CREATE TABLE BCSTOCKDETAIL (            -- its bags, and the patient a bag was i
     BCSD_FINALBAGNO varchar(30) NOT NULL,
     BCSD_ISSUEPTNO  varchar(20),
     PRIMARY KEY (BCSH_SLNO, BCSD_FINALBAGNO)
+);
+
+-- Settings
+CREATE TABLE HOSPITALSETTINGS (
+    HSC_WEBIMAGEPATH varchar(200)
+);
+
+CREATE TABLE DOCTORSETTINGS (
+    DO_CODE                 varchar(20) PRIMARY KEY,
+    DSC_ENABLETEXTSELECTION varchar(1) NOT NULL DEFAULT 'N'
+);
+
+-- Investigations: a bill of procedures and their test results
+CREATE TABLE BILLMAST (
+    BMC_SLNO   varchar(20) PRIMARY KEY,
+    PT_NO      varchar(20) NOT NULL,
+    DO_CODE    varchar(20),
+    VSC_SLNO   varchar(20),
+    IP_NO      varchar(20),
+    NS_CODE    varchar(20),
+    BMC_OPIP   varchar(1) NOT NULL,      -- O or I
+    BMC_STATUS varchar(20) NOT NULL DEFAULT 'Billed',
+    PRD_DATE   timestamp,                -- prescribed on
+    BMD_DATE   timestamp NOT NULL,       -- billed on
+    BMD_COLL   timestamp                 -- sample collected on
+);
+
+CREATE TABLE TESTRESULT (
+    BMC_SLNO      varchar(20) NOT NULL,
+    PD_CODE       varchar(20) NOT NULL,  -- the procedure billed
+    TSC_PDCODESUB varchar(20),           -- its test, for a group
+    TSC_RESULT    varchar(500),
+    TSC_FLAG      varchar(1) NOT NULL DEFAULT 'N',   -- N normal, A abnormal, P panic
+    TSD_CHECKDATE timestamp,             -- completed on
+    TSC_DOCVIEWED varchar(1) NOT NULL DEFAULT 'N'
+);
+
+-- EMR look-ups
+CREATE TABLE IMPLANT (
+    IMPLANT_CODE varchar(20) PRIMARY KEY,
+    IMPLANT_DESC varchar(200) NOT NULL
+);
+
+CREATE TABLE OTNOTES (
+    OTNOTE_CODE varchar(20) PRIMARY KEY,
+    PT_NO       varchar(20) NOT NULL,
+    DO_CODE     varchar(20),
+    OPIP        varchar(1),
+    OTD_DATE    timestamp NOT NULL
+);
+
+CREATE TABLE MEDCATEGORY (
+    MEDCATCODE varchar(20) PRIMARY KEY,
+    MEDCATDESC varchar(200) NOT NULL
+);
+
+CREATE TABLE DOSAGESCHEDULE (
+    FS_CODE   varchar(20) PRIMARY KEY,
+    FM_CODE   varchar(20) NOT NULL,     -- dosage form
+    FSC_DESC  varchar(200) NOT NULL
+);
+
+CREATE TABLE ICDFAVOURITE (
+    DO_CODE     varchar(20) NOT NULL,
+    ICD_CODE    varchar(20) NOT NULL,
+    ICD_VERSION varchar(10) NOT NULL,
+    PRIMARY KEY (DO_CODE, ICD_CODE, ICD_VERSION)
+);
+
+CREATE TABLE MEDDICTIONARY (
+    MDC_WORD  varchar(100) PRIMARY KEY
+);
+
+CREATE TABLE EMRTEMPLATE (
+    TMC_TYPE    varchar(20) NOT NULL,
+    TMC_KEYWORD varchar(50) NOT NULL,
+    TMC_DESC    varchar(4000)
 );

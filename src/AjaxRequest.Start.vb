@@ -52,6 +52,38 @@ Partial Public Class AjaxRequest
                 NS_LoadBagDetails(Request("sFilter"), Request("Pt_No"), Request("IpNo"))
             Case "NS_LoadBagNo"
                 NS_LoadBagNo(Request("sFilter"), Request("Pt_No"), Request("IpNo"))
+            Case "EMR_GetImplants"
+                EMR_GetImplants(Request("sWord"))
+            Case "EMR_GetPreviousOpNotes"
+                EMR_GetPreviousOpNotes(Request("Pt_no"), Request("DoCode"), Request("opip"))
+            Case "EMR_GetPendingInvestigation"
+                EMR_GetPendingInvestigation(Request("Pt_no"), Request("DoCode"), Request("opip"), Request("status"))
+            Case "EMR_MedCategoryList"
+                EMR_MedCategoryList(Request("sWord"))
+            Case "EMR_GetFavouriteProcResult"
+                EMR_GetFavouriteProcResult(Request("Pt_no"), Request("DoCode"))
+            Case "GetNurseProcedureList"
+                GetNurseProcedureList(Request("sWord"), RequestValue("Type", ""))
+            Case "LoadDosageDesc"
+                LoadDosageDesc(Request("FMCode"), Request("Filter"))
+            Case "CheckPatientForInfectiousDisease"
+                Response.Write(CheckPatientForInfectiousDisease(Request("PtNo")))
+            Case "GetPatientInfecDesceaseList"
+                GetPatientInfecDesceaseList(Request("ptno"), RequestValue("sAlert", ""))
+            Case "GetReferenceDetails"
+                GetReferenceDetails(Request("ptno"), Request("VisitNo"))
+            Case "GetPatientCancelledAppointment"
+                GetPatientCancelledAppointment(Request("ApBkSlNo"))
+            Case "GetPatientAppointNotes"
+                GetPatientAppointNotes(Request("ptno"), Request("bkslno"))
+            Case "EMR_DiagFav"
+                EMR_DiagFav(Request("ICD_CODE"), Request("DoCode"), Request("Version"), Request("Mode"))
+            Case "EMR_GetEmpanelledAdmitList"
+                EMR_GetEmpanelledAdmitList(Request("DoCode"), Request("Screen"), Request("FromDate"), RequestValue("ToDate", ""))
+            Case "EMR_Dictionary"
+                EMR_Dictionary(Request("sWord"), Request("sControlId"), Request("CurPos"))
+            Case "EMR_Templates"
+                EMR_Templates(Request("TemplateType"), Request("sWord"), Request("sControlId"), Request("CurPos"))
         End Select
     End Sub
 

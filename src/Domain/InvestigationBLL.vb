@@ -17,6 +17,34 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "docode", DoCode, "pdtype", PdType, "word", sWord, "all", bAllProcedures, "opip", OPIP, "inactive", Inactive, "dpcode", DpCode)
         End Function
 
+        ''' <summary>
+        ''' Billed procedures with their tests (a group gives a row per test), billed from FromDate
+        ''' to ToDate (an unset date leaves that end open). ResultStatus 1 gives those without
+        ''' result, 5 the abnormal and 6 the panic results, others the results the doctor has not
+        ''' viewed. CallFrom NS gives in-patient bills only. An empty value, and ALL for PdType,
+        ''' leaves out its condition.
+        ''' </summary>
+        Public Function GetResults(ByVal DoCode As String, ByVal PtNo As String, ByVal VisitNo As String, ByVal BillStatus As String, ByVal FromDate As Date, ByVal ToDate As Date,
+                                   ByVal ResultStatus As Integer, ByVal NSCode As String, ByVal CallFrom As String, ByVal IpNo As String, ByVal PdCode As String,
+                                   ByVal BmcSlno As String, ByVal PdType As String, ByVal OPIP As String) As DataTable
+            Return _db.GetDataTable("SELECT B.BMC_SLNO, B.PT_NO, R.PD_CODE, M.PDC_DESC, COALESCE(R.TSC_PDCODESUB, R.PD_CODE) AS TSC_PDCODESUB, " &
+                "COALESCE(S.PDC_DESC, M.PDC_DESC) AS SUBPDC_DESC, B.PRD_DATE, B.BMD_DATE, R.TSD_CHECKDATE, " &
+                "CASE WHEN R.TSD_CHECKDATE IS NOT NULL THEN R.TSC_RESULT WHEN B.BMD_COLL IS NULL THEN 'Sample Pending' ELSE 'Sample Collected' END AS RESULT " &
+                "FROM BILLMAST B JOIN TESTRESULT R ON R.BMC_SLNO = B.BMC_SLNO JOIN PROCEDUREMASTER M ON M.PD_CODE = R.PD_CODE " &
+                "LEFT JOIN PROCEDUREMASTER S ON S.PD_CODE = R.TSC_PDCODESUB " &
+                "WHERE (@docode = '' OR B.DO_CODE = @docode) AND (@ptno = '' OR B.PT_NO = @ptno) AND (@visitno = '' OR B.VSC_SLNO = @visitno) " &
+                "AND (@billstatus = '' OR B.BMC_STATUS = @billstatus) " &
+                "AND (CAST(@fromdate AS date) = DATE '0001-01-01' OR CAST(B.BMD_DATE AS date) >= CAST(@fromdate AS date)) " &
+                "AND (CAST(@todate AS date) = DATE '0001-01-01' OR CAST(B.BMD_DATE AS date) <= CAST(@todate AS date)) " &
+                "AND CASE @status WHEN 1 THEN R.TSD_CHECKDATE IS NULL WHEN 5 THEN R.TSC_FLAG = 'A' WHEN 6 THEN R.TSC_FLAG = 'P' " &
+                "ELSE R.TSD_CHECKDATE IS NOT NULL AND R.TSC_DOCVIEWED = 'N' END " &
+                "AND (@nscode = '' OR B.NS_CODE = @nscode) AND (@callfrom <> 'NS' OR B.BMC_OPIP = 'I') AND (@ipno = '' OR B.IP_NO = @ipno) " &
+                "AND (@pdcode = '' OR R.PD_CODE = @pdcode) AND (@bmcslno = '' OR B.BMC_SLNO = @bmcslno) AND (@pdtype = 'ALL' OR M.PD_TYPE = @pdtype) " &
+                "AND (@opip = '' OR B.BMC_OPIP = @opip) ORDER BY B.BMC_SLNO, R.PD_CODE, 5",
+                "docode", DoCode, "ptno", PtNo, "visitno", VisitNo, "billstatus", BillStatus, "fromdate", FromDate, "todate", ToDate, "status", ResultStatus,
+                "nscode", NSCode, "callfrom", CallFrom, "ipno", IpNo, "pdcode", PdCode, "bmcslno", BmcSlno, "pdtype", PdType, "opip", OPIP)
+        End Function
+
     End Class
 
 End Namespace

@@ -1,0 +1,27 @@
+Namespace Cylaza.Mediware.CAS.Domain
+
+    Public Class OutPatientBLL
+
+        Private ReadOnly _db As New ClassDbFunctions()
+
+        ''' <summary>
+        ''' External admissions of the doctor (empty: any) entered from FromDate to ToDate, for the
+        ''' patient PtNo and status EacStatus (empty: any), with the patient's details.
+        ''' </summary>
+        Public Function GetEmpanelledAdmitList(ByVal DoCode As String, ByVal FromDate As Date, ByVal ToDate As Date, ByVal PtNo As String, ByVal EacStatus As String) As DataTable
+            Return _db.GetDataTable("SELECT E.EAC_SLNO, E.VSC_SLNO, E.PT_NO, E.DO_CODE, E.EAC_REFDOCODE, E.EAC_BED, E.EAC_STATUS, " &
+                "date_trunc('day', E.EAD_ENTDATE) AS EAD_ENTDATE, E.EAD_ADMDATE, E.EAD_DISC, P.PTC_PTNAME AS PATIENTNAME, P.PTC_PHOTO AS PATIENTPHOTO, " &
+                "COALESCE(P.PTC_SEX, '') AS PTC_SEX, date_part('year', age(P.PTD_DOB)) AS PTN_YEARAGE, date_part('month', age(P.PTD_DOB)) AS MONTHAGE, " &
+                "date_part('day', age(P.PTD_DOB)) AS DAYAGE, S.SAC_ALIAS, N.NTC_DESC AS NATIONALITY, X.DOC_NAME, " &
+                "(SELECT MIN(I.DSC_TYPE) FROM PATINFDISEASE F JOIN INFDISEASE I ON I.DS_CODE = F.DS_CODE " &
+                "WHERE F.PT_NO = E.PT_NO AND (F.PTD_RELEASEDATE IS NULL OR F.PTD_RELEASEDATE > now())) AS INFECTSTATUS " &
+                "FROM EXTADMISSION E JOIN PATIENT P ON P.PT_NO = E.PT_NO LEFT JOIN SALUTATION S ON S.SA_CODE = P.SA_CODE " &
+                "LEFT JOIN NATIONALITY N ON N.NT_CODE = P.NT_CODE LEFT JOIN DOCTOR X ON X.DO_CODE = E.EAC_REFDOCODE " &
+                "WHERE (@docode = '' OR E.DO_CODE = @docode) AND CAST(E.EAD_ENTDATE AS date) BETWEEN CAST(@fromdate AS date) AND CAST(@todate AS date) " &
+                "AND (@ptno = '' OR E.PT_NO = @ptno) AND (@status = '' OR E.EAC_STATUS = @status) ORDER BY E.EAD_ADMDATE",
+                "docode", DoCode, "fromdate", FromDate, "todate", ToDate, "ptno", PtNo, "status", EacStatus)
+        End Function
+
+    End Class
+
+End Namespace

@@ -1,0 +1,28 @@
+Imports Cylaza.Mediware.CAS.Core
+
+Namespace Cylaza.Mediware.CAS.Domain
+
+    Public Class SettingsBLL
+
+        Private ReadOnly _db As New ClassDbFunctions()
+
+        ''' <summary>
+        ''' The doctor's settings; a doctor without a row gets the defaults.
+        ''' </summary>
+        Public Function GetDoctorSettings(ByVal DoCode As String) As DoctorSettingsDto
+            Dim dto As New DoctorSettingsDto()
+            Dim dt As DataTable = _db.GetDataTable("SELECT DSC_ENABLETEXTSELECTION FROM DOCTORSETTINGS WHERE DO_CODE = @docode", "docode", DoCode)
+            If dt.Rows.Count > 0 Then dto.EnableTextSelection = (dt.Rows(0)("DSC_ENABLETEXTSELECTION") = "Y")
+            Return dto
+        End Function
+
+        Public Function GetHospitalSettings() As HospitalSettingsDto
+            Dim dto As New HospitalSettingsDto()
+            Dim dt As DataTable = _db.GetDataTable("SELECT HSC_WEBIMAGEPATH FROM HOSPITALSETTINGS")
+            If dt.Rows.Count > 0 Then dto.WebImagePath = Convert.ToString(dt.Rows(0)("HSC_WEBIMAGEPATH"))
+            Return dto
+        End Function
+
+    End Class
+
+End Namespace
