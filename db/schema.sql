@@ -11,7 +11,12 @@ CREATE TABLE DOCTOR (
     DOC_NAME  varchar(200) NOT NULL,
     DP_CODE   varchar(20) REFERENCES DEPARTMENT,
     MH_CODE   varchar(20),              -- hospital
-    DOC_NONCON varchar(50)              -- non-consulting weekdays, e.g. 'SAT,SUN'
+    DOC_NONCON varchar(50),             -- non-consulting weekdays, e.g. 'SAT,SUN'
+    DOC_MOBILE varchar(20),
+    DOC_EMAIL  varchar(100),
+    DOC_QUAL   varchar(100),
+    DOC_REGNO  varchar(50),
+    DOC_HOD    varchar(1) NOT NULL DEFAULT 'N'   -- head of the department
 );
 
 CREATE VIEW VW_DOCTOR AS SELECT DO_CODE, DOC_NAME, DP_CODE, MH_CODE, DOC_NONCON FROM DOCTOR;
@@ -117,7 +122,8 @@ CREATE TABLE INPATIENT (
     IP_NO     varchar(20) PRIMARY KEY,
     PT_NO     varchar(20) NOT NULL,
     IPD_DATE  timestamp NOT NULL,       -- admitted on
-    MH_CODE   varchar(20)
+    MH_CODE   varchar(20),
+    NS_CODE   varchar(20)
 );
 
 CREATE TABLE IPCONSULT (                -- doctor visits of an admission
@@ -132,6 +138,53 @@ CREATE TABLE DIETTYPE (
     DT_CODE   varchar(20) PRIMARY KEY,
     DTC_DESC  varchar(200) NOT NULL,
     DTC_ALIAS varchar(100)
+);
+
+CREATE TABLE DIETGROUP (
+    DG_CODE   varchar(20) PRIMARY KEY,
+    DGC_DESC  varchar(200) NOT NULL
+);
+
+CREATE TABLE DIETSUPPLYTIME (
+    CS_CODE   varchar(20) PRIMARY KEY,
+    CSC_DESC  varchar(200) NOT NULL,
+    CSN_ORDER integer NOT NULL DEFAULT 0
+);
+
+CREATE TABLE FOODITEM (                 -- extra food
+    FI_CODE   varchar(20) PRIMARY KEY,
+    FIC_DESC  varchar(200) NOT NULL
+);
+
+CREATE TABLE DIETBOOKING (
+    DBN_SLNO     integer PRIMARY KEY,
+    PT_NO        varchar(20) NOT NULL,
+    IP_NO        varchar(20) NOT NULL,  -- IP number, or visit number for OP
+    DBC_OPIP     varchar(1) NOT NULL DEFAULT 'I',
+    DBD_FROMDATE timestamp NOT NULL,
+    DBC_TYPE     varchar(20),
+    DBC_CANCEL   varchar(1) NOT NULL DEFAULT 'N'   -- N or C(ancelled)
+);
+
+CREATE TABLE DIETBOOKINGDTL (           -- a day's diet of a booking, by group and supply time
+    DBN_SLNO     integer NOT NULL,
+    DBD_DATE     timestamp NOT NULL,
+    DG_CODE      varchar(20),
+    CS_CODE      varchar(20),
+    DT_CODE      varchar(20),
+    FI_CODE      varchar(20),
+    DBC_STOP     varchar(1) NOT NULL DEFAULT 'N',
+    DBC_CANCEL   varchar(1) NOT NULL DEFAULT 'N',
+    DBC_APPROVED varchar(1) NOT NULL DEFAULT 'N'
+);
+
+CREATE TABLE STOPDIET (                 -- NPO (Y), no food (F) and restart events
+    PT_NO       varchar(20) NOT NULL,
+    IP_NO       varchar(20) NOT NULL,
+    SDC_OPIP    varchar(1) NOT NULL DEFAULT 'I',
+    SDD_DATE    timestamp NOT NULL,
+    SDC_NPO     varchar(1) NOT NULL DEFAULT 'N',
+    SDC_RESTART varchar(1) NOT NULL DEFAULT 'N'
 );
 
 CREATE TABLE DIETGROUPCOMB (
@@ -238,7 +291,8 @@ CREATE TABLE IMMNREMARKS (
 
 CREATE TABLE ITEMMASTER (
     IT_CODE   varchar(20) PRIMARY KEY,
-    ITC_DESC  varchar(200) NOT NULL
+    ITC_DESC  varchar(200) NOT NULL,
+    ITC_GENERICNAME varchar(200)
 );
 
 CREATE TABLE PATIENTMEDICATION (
@@ -343,4 +397,72 @@ CREATE TABLE EMRTEMPLATE (
     TMC_TYPE    varchar(20) NOT NULL,
     TMC_KEYWORD varchar(50) NOT NULL,
     TMC_DESC    varchar(4000)
+);
+
+-- Outlets, bill counters and nursing parameters
+CREATE TABLE OUTLET (
+    OU_CODE   varchar(20) PRIMARY KEY,
+    OUC_DESC  varchar(100) NOT NULL,
+    OUC_TYPE  varchar(5) NOT NULL,      -- U: laundry
+    MH_CODE   varchar(20)
+);
+
+CREATE TABLE BILLCOUNTER (
+    BC_CODE   varchar(20) PRIMARY KEY,
+    BCC_DESC  varchar(100) NOT NULL,
+    OU_CODE   varchar(20) NOT NULL
+);
+
+CREATE TABLE NURSEPARAM (
+    OU_CODE                   varchar(20) PRIMARY KEY,
+    NPC_VERBALORDEREYEWITNESS varchar(1) NOT NULL DEFAULT 'N'
+);
+
+CREATE TABLE CSSDREMARKS (
+    CR_CODE   varchar(20) PRIMARY KEY,
+    CRC_DESC  varchar(200) NOT NULL
+);
+
+CREATE TABLE DISCARDREASON (            -- blood bag discard
+    RS_CODE   varchar(20) PRIMARY KEY,
+    RSC_DESC  varchar(200) NOT NULL
+);
+
+-- Verbal orders of in-patients, with their medicines and investigations
+CREATE TABLE VERBALORDER (
+    VON_SLNO         integer PRIMARY KEY,
+    IP_NO            varchar(20) NOT NULL,
+    DO_CODE          varchar(20),       -- doctor informed
+    VOC_NURSE        varchar(20),       -- user
+    VOD_CALLDATE     timestamp NOT NULL,
+    VOC_CALLTYPE     varchar(10),
+    VOC_INSTRCTIONS  varchar(4000),
+    VOC_DBLVERIFIED  varchar(1) NOT NULL DEFAULT 'N',
+    VOC_DBLVERIFUSER varchar(20),
+    VOC_APPROVED     varchar(1) NOT NULL DEFAULT 'N',
+    VOC_APPRDOCODE   varchar(20),
+    VOC_APPRREMARKS  varchar(4000)
+);
+
+CREATE TABLE IPPRESCRIPTION (
+    IPP_SLNO       integer PRIMARY KEY,
+    IP_NO          varchar(20) NOT NULL,
+    VON_SLNO       integer,
+    IT_CODE        varchar(20) NOT NULL,
+    IPPC_DOSAGE    varchar(20),
+    IPPC_FREQUENCY varchar(50),
+    IPPC_ROUTE     varchar(50),
+    IPPN_PERIOD    integer,
+    IPPC_REMARKS   varchar(500),
+    IPPN_STATUS    integer NOT NULL DEFAULT 2,   -- 1 stop, 2 continue, 3 stop after course
+    IPPD_DATE      timestamp NOT NULL,
+    IPPC_DISCHARGE varchar(1) NOT NULL DEFAULT 'N'
+);
+
+CREATE TABLE IPINVESTIGATION (
+    IP_NO       varchar(20) NOT NULL,
+    VON_SLNO    integer,
+    PD_CODE     varchar(20) NOT NULL,
+    IID_REQDATE timestamp NOT NULL,
+    IIC_REMARKS varchar(500)
 );

@@ -14,8 +14,8 @@ Imports System.Text
 Imports System.Net.Security
 Imports System.Security.Cryptography.X509Certificates
 Imports System.Web.HttpServerUtility
-Imports Cylaza.Sysatro.CAS.Core
-Imports Cylaza.Sysatro.CAS.Domain
+Imports Cylaza.Mediware.CAS.Core
+Imports Cylaza.Mediware.CAS.Domain
 
 Imports ClsProcesSurgery
 
@@ -95,7 +95,7 @@ Partial Class AjaxRequest
                 builder.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dt.Rows
-                builder.AppendLine("<li><a href=""javascript:InsertDiscardReason('" & dr("RSC_DESC") & "','" & dr("RS_CODE") & "');"">" & GenFunction.HighlightWord(dr("RSC_DESC").ToString(), dr("RSC_DESC"), "") & "</a></li>")
+                builder.AppendLine("<li><a href=""javascript:InsertDiscardReason('" & dr("RSC_DESC") & "','" & dr("RS_CODE") & "');"">" & GenFunction.HighlightWord(dr("RSC_DESC").ToString(), sWord, "") & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 builder.AppendLine("</Ul>")

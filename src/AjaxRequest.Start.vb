@@ -84,6 +84,24 @@ Partial Public Class AjaxRequest
                 EMR_Dictionary(Request("sWord"), Request("sControlId"), Request("CurPos"))
             Case "EMR_Templates"
                 EMR_Templates(Request("TemplateType"), Request("sWord"), Request("sControlId"), Request("CurPos"))
+            Case "NS_GetDoctorListVerbal"
+                NS_GetDoctorListVerbal(Request("DoCode"), RequestValue("sWord", ""))
+            Case "RAD_SetBillCounterAndOutLet"
+                RAD_SetBillCounterAndOutLet(Request("BillCounter"))
+            Case "LoadVerbalOrder"
+                Response.Write(LoadVerbalOrder(Request("ptno"), Request("IP_No"), Request("docode"), Request("IPdDate"), RequestValue("CallType", ""), RequestValue("AutoDrugSChedule", "N")))
+            Case "RAD_GetRemarks"
+                RAD_GetRemarks(Request("sWord"))
+            Case "EMR_GetHeadofDepartment"
+                EMR_GetHeadofDepartment(Request("Spcode"), Request("sFilter"))
+            Case "GetDiscardReason"
+                GetDiscardReason(Request("sWord"))
+            Case "SetLaundryOutlets"
+                SetLaundryOutlets(Request("mhcode"))
+            Case "LD_SetMHCode"
+                Response.Write(LD_SetMHCode(Request("MHCode"), Request("CNRCode"), Request("countername")))
+            Case "DT_LoadDietSummary"
+                DT_LoadDietSummary(Request("sPatientNo"), Request("VisitIpNo"), Request("OPIP"))
         End Select
     End Sub
 

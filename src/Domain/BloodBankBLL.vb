@@ -23,6 +23,10 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "filter", sFilter, "ptno", PtNo, "mhcode", MhCode)
         End Function
 
+        Public Function GetDiscardReason(ByVal sWord As String) As DataTable
+            Return _db.GetDataTable("SELECT RS_CODE, RSC_DESC FROM DISCARDREASON WHERE RSC_DESC ILIKE '%' || @word || '%' ORDER BY RSC_DESC", "word", sWord)
+        End Function
+
     End Class
 
 End Namespace

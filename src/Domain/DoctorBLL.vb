@@ -40,6 +40,16 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "docode", DoCode, "dpcode", DpCode, "mhcode", MhCode)
         End Function
 
+        ''' <summary>
+        ''' Heads of the department SpCode (empty: any) whose name holds each word of sFilter.
+        ''' </summary>
+        Public Function EMR_GetDepartmentHead(ByVal SpCode As String, ByVal sFilter As String) As DataTable
+            Return _db.GetDataTable("SELECT D.DO_CODE, D.DOC_NAME, D.DOC_MOBILE, D.DOC_EMAIL, D.DOC_QUAL, D.DOC_REGNO FROM DOCTOR D " &
+                "WHERE D.DOC_HOD = 'Y' AND (@spcode = '' OR D.DP_CODE = @spcode) " &
+                "AND NOT EXISTS (SELECT 1 FROM unnest(string_to_array(@filter, ' ')) W(w) WHERE W.w <> '' AND D.DOC_NAME NOT ILIKE '%' || W.w || '%') ORDER BY D.DOC_NAME",
+                "spcode", SpCode, "filter", sFilter)
+        End Function
+
     End Class
 
 End Namespace

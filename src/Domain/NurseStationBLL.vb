@@ -1,3 +1,5 @@
+Imports Cylaza.Mediware.CAS.Core
+
 Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class NurseStationBLL
@@ -12,6 +14,16 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "WHERE N.OU_CODE = @oucode AND N.NSC_DESC ILIKE '%' || @word || '%' " &
                 "AND (@rtcode = '' OR EXISTS (SELECT 1 FROM ROOM R WHERE R.NS_CODE = N.NS_CODE AND R.RT_CODE = @rtcode)) ORDER BY N.NSC_DESC",
                 "oucode", ou_code, "word", sWord, "rtcode", rtCode)
+        End Function
+
+        ''' <summary>
+        ''' The nursing parameters of the outlet; an outlet without a row gets the defaults.
+        ''' </summary>
+        Public Function GetNurseParam(ByVal OuCode As String) As NurseStationDto
+            Dim dto As New NurseStationDto()
+            Dim dt As DataTable = _db.GetDataTable("SELECT NPC_VERBALORDEREYEWITNESS FROM NURSEPARAM WHERE OU_CODE = @oucode", "oucode", OuCode)
+            If dt.Rows.Count > 0 Then dto.VERBALORDEREYEWITNESS = (dt.Rows(0)("NPC_VERBALORDEREYEWITNESS") = "Y")
+            Return dto
         End Function
 
     End Class

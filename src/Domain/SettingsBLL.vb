@@ -23,6 +23,10 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return dto
         End Function
 
+        Public Function GetBillCounter() As DataTable
+            Return _db.GetDataTable("SELECT BC_CODE, BCC_DESC, OU_CODE FROM BILLCOUNTER ORDER BY BCC_DESC")
+        End Function
+
     End Class
 
 End Namespace

@@ -1,0 +1,7 @@
+Namespace Cylaza.Mediware.CAS.Domain
+
+    Public Class DynBLL
+
+    End Class
+
+End Namespace
