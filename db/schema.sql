@@ -319,6 +319,7 @@ CREATE TABLE BCSTOCKDETAIL (            -- its bags, and the patient a bag was i
     BCSH_SLNO       integer NOT NULL,
     BCSD_FINALBAGNO varchar(30) NOT NULL,
     BCSD_ISSUEPTNO  varchar(20),
+    BCSD_ISSUEIPNO  varchar(20),         -- and the admission
     PRIMARY KEY (BCSH_SLNO, BCSD_FINALBAGNO)
 );
 

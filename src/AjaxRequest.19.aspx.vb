@@ -187,6 +187,7 @@ Partial Public Class AjaxRequest
         Dim objblood As New BloodBankBLL()
         objnsblood = New NSBloodTransfusionMonitoringBLL()
         Try
+            dt = objnsblood.GetBagDetails(sFilter, Pt_No.Trim(), IpNo.Trim(), Trim(CStr(Session("HoCode"))))
             If Not IsNothing(Request("ctrlId")) Then
                 targetid = Uri.EscapeDataString(HttpUtility.JavaScriptStringEncode(Request("ctrlId")))
             End If

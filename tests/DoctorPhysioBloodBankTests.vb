@@ -29,7 +29,7 @@ Public Class DoctorPhysioBloodBankTests
             "INSERT INTO PATIENTMEDICATION VALUES ('PT1','IT1',now()),('PT1','IT2',now());" &
             "INSERT INTO BLOODCOMPONENT VALUES ('B1','Packed Red Cells'),('B2','Fresh Frozen Plasma'),('B3','Platelet Rich Plasma');" &
             "INSERT INTO BCSTOCKHEADER VALUES (1,'B1','2026-12-01','2027-01-10','O+','H1'),(2,'B2','2026-12-02','2027-01-11','A+','H2');" &
-            "INSERT INTO BCSTOCKDETAIL VALUES (1,'BAG-1001','PT1'),(1,'BAG-1002',NULL),(2,'BAG-2001','PT1');")
+            "INSERT INTO BCSTOCKDETAIL VALUES (1,'BAG-1001','PT1','IP1'),(1,'BAG-1002',NULL,NULL),(2,'BAG-2001','PT1','IP1'),(1,'BAG-1003','PT1','IP9'),(1,'BAG-1004','PT1','IP1');")
     End Sub
 
     <Test>
@@ -133,8 +133,13 @@ Public Class DoctorPhysioBloodBankTests
     End Sub
 
     <Test>
-    Public Sub BagDetails_AreNotLoaded()
-        Assert.AreEqual("", Job("NS_LoadBagDetails&sFilter=BAG&Pt_No=PT1&IpNo=IP1"))
+    Public Sub BagDetails_OfTheAdmission_InTheSignedInHospital_HoldingEveryWord()
+        Dim html As String = Job("NS_LoadBagDetails&sFilter=bag%2010&Pt_No=PT1&IpNo=IP1&ctrlId=z")
+        StringAssert.Contains("<li><a href=""javascript:InsertBagDetails('BAG-1001','01/12/2026','10/01/2027','O+','z');""><span style='color:red'>BAG</span>-<span style='color:red'>10</span>01</a></li>", html)
+        StringAssert.Contains("InsertBagDetails('BAG-1004',", html)
+        StringAssert.DoesNotContain("BAG-1003", html)
+        StringAssert.DoesNotContain("BAG-2001", html)
+        Assert.AreEqual("", Job("NS_LoadBagDetails&sFilter=bag%20zz&Pt_No=PT1&IpNo=IP1"))
     End Sub
 
     <Test>
