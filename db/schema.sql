@@ -55,7 +55,9 @@ CREATE TABLE PATIENT (
     PTC_SEX    varchar(1),              -- M or F
     PTD_DOB    timestamp,
     PTC_PHOTO  varchar(200),            -- file under the web image path
-    NT_CODE    varchar(20)
+    NT_CODE    varchar(20),
+    PTC_PTTYPE varchar(2),              -- VI VIP, VV VVIP
+    PTC_SCANNED varchar(1) NOT NULL DEFAULT 'N'   -- has scanned files
 );
 
 CREATE TABLE NATIONALITY (
@@ -87,7 +89,8 @@ CREATE TABLE EXTADMISSION (             -- admissions of empanelled (external) d
     EAC_STATUS    varchar(2),
     EAD_ENTDATE   timestamp NOT NULL,
     EAD_ADMDATE   timestamp,
-    EAD_DISC      timestamp             -- discharged on
+    EAD_DISC      timestamp,            -- discharged on
+    ED_SLNO       integer NOT NULL DEFAULT 0    -- entry made on the admission (0: none yet)
 );
 
 CREATE TABLE USERS (
@@ -123,7 +126,18 @@ CREATE TABLE INPATIENT (
     PT_NO     varchar(20) NOT NULL,
     IPD_DATE  timestamp NOT NULL,       -- admitted on
     MH_CODE   varchar(20),
-    NS_CODE   varchar(20)
+    NS_CODE   varchar(20),
+    DO_CODE   varchar(20),              -- admitting (current) doctor
+    BDC_NO    varchar(20),              -- bed
+    IPC_STATUS  varchar(1),             -- set once discharged
+    IPD_DISDATE timestamp,              -- discharged on
+    IPC_DICREQSTATUS varchar(1) NOT NULL DEFAULT 'N',   -- discharge requested
+    IPC_DISSUMSTATUS varchar(1) NOT NULL DEFAULT 'N',   -- discharge summary P(repared), A(pproved)
+    IPC_OPRSTATUS    varchar(10),       -- PREOP, POSTOP
+    IPC_DIAGNOSIS    varchar(500),
+    IPC_OTHDIAGNOSIS varchar(500),
+    INS_SLNO  varchar(20),              -- insurance
+    SC_CODE   varchar(20)               -- scheme
 );
 
 CREATE TABLE IPCONSULT (                -- doctor visits of an admission
@@ -324,7 +338,11 @@ CREATE TABLE BCSTOCKDETAIL (            -- its bags, and the patient a bag was i
 
 -- Settings
 CREATE TABLE HOSPITALSETTINGS (
-    HSC_WEBIMAGEPATH varchar(200)
+    HSC_WEBIMAGEPATH varchar(200),
+    HSN_DISCHARGEHOURS      integer NOT NULL DEFAULT 0,        -- hours a discharged in-patient stays listed
+    HSC_HIDEDRHOMEPAGEDATA  varchar(1) NOT NULL DEFAULT 'N',
+    HSC_SHOWADMITDATEINLIST varchar(1) NOT NULL DEFAULT 'N',
+    HSC_SHOWNSIPLIST        varchar(1) NOT NULL DEFAULT 'N'
 );
 
 CREATE TABLE DOCTORSETTINGS (
@@ -466,3 +484,50 @@ CREATE TABLE IPINVESTIGATION (
     IID_REQDATE timestamp NOT NULL,
     IIC_REMARKS varchar(500)
 );
+
+-- ajaxrequest.11, Ajaxrequest.21, ajaxrequest.6: in-patient lists, empanelled admission requests
+CREATE TABLE SCHEME (
+    SC_CODE   varchar(20) PRIMARY KEY,
+    SCC_DESC  varchar(200) NOT NULL
+);
+
+CREATE TABLE IPTRANSFER (               -- an admission handed on by doctor DO_CODE
+    TR_SLNO   varchar(20) PRIMARY KEY,
+    IP_NO     varchar(20) NOT NULL,
+    DO_CODE   varchar(20) NOT NULL,
+    TRD_DATE  timestamp NOT NULL
+);
+
+CREATE TABLE CROSSCONSULT (             -- an admission referred to doctor DO_CODE
+    CV_SLNO   varchar(20) PRIMARY KEY,
+    IP_NO     varchar(20) NOT NULL,
+    DO_CODE   varchar(20) NOT NULL,
+    CVC_CLOSE varchar(1) NOT NULL DEFAULT 'N'
+);
+
+CREATE TABLE EXTADMREQUEST (            -- an external (empanelled) doctor's request to admit a patient
+    VSC_SLNO          varchar(20) PRIMARY KEY,
+    PT_NO             varchar(20) NOT NULL,
+    DO_CODE           varchar(20),      -- doctor asked to admit
+    VSC_EXTREFDOCODE  varchar(20),      -- external doctor
+    VSD_DATE          timestamp NOT NULL,
+    VSD_EXTADMREQDATE timestamp,        -- admission asked for
+    VSC_STATUS        varchar(2),
+    VSC_FIRST         varchar(10) NOT NULL DEFAULT 'F',   -- R[IP]: revisit of an in-patient
+    INS_SLNO          varchar(20),
+    SC_CODE           varchar(20),
+    EMERGENCY         varchar(1) NOT NULL DEFAULT 'N'
+);
+
+CREATE VIEW VW_EMRINPATIENT AS      -- an admission with its patient, as the in-patient lists show it
+SELECT I.IP_NO, I.PT_NO, I.DO_CODE AS DOCODE, D.DOC_NAME, I.NS_CODE, COALESCE(N.NSC_DESC, '') AS NURSTATION, I.BDC_NO,
+    I.IPD_DATE, I.IPC_STATUS, I.IPD_DISDATE, I.IPC_DICREQSTATUS, I.IPC_DISSUMSTATUS AS DISSUMSTATUS, I.IPC_OPRSTATUS AS OPRSTATUS,
+    I.IPC_DIAGNOSIS AS DIAGNOSIS, I.IPC_OTHDIAGNOSIS AS OTHDIAGNOSIS, I.INS_SLNO, I.SC_CODE, C.SCC_DESC AS SCHEMENAME,
+    P.PTC_PTNAME AS PTNAME, P.PTC_PHOTO AS PATIENTPHOTO, S.SAC_ALIAS, P.PTC_PTTYPE AS PTTYPE, P.PTC_SCANNED, COALESCE(P.PTC_SEX, '') AS PTC_SEX,
+    date_part('year', age(P.PTD_DOB)) AS PTN_YEARAGE, date_part('month', age(P.PTD_DOB)) AS PTN_MONTHAGE, date_part('day', age(P.PTD_DOB)) AS PTN_DAYAGE,
+    T.NTC_DESC AS PTC_NATIONALITY,
+    (SELECT MIN(F.DSC_TYPE) FROM PATINFDISEASE X JOIN INFDISEASE F ON F.DS_CODE = X.DS_CODE
+     WHERE X.PT_NO = I.PT_NO AND (X.PTD_RELEASEDATE IS NULL OR X.PTD_RELEASEDATE > now())) AS INFECTSTATUS
+FROM INPATIENT I JOIN PATIENT P ON P.PT_NO = I.PT_NO LEFT JOIN SALUTATION S ON S.SA_CODE = P.SA_CODE
+    LEFT JOIN NATIONALITY T ON T.NT_CODE = P.NT_CODE LEFT JOIN DOCTOR D ON D.DO_CODE = I.DO_CODE
+    LEFT JOIN NURSESTATION N ON N.NS_CODE = I.NS_CODE LEFT JOIN SCHEME C ON C.SC_CODE = I.SC_CODE;

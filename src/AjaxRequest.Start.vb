@@ -102,6 +102,12 @@ Partial Public Class AjaxRequest
                 Response.Write(LD_SetMHCode(Request("MHCode"), Request("CNRCode"), Request("countername")))
             Case "DT_LoadDietSummary"
                 DT_LoadDietSummary(Request("sPatientNo"), Request("VisitIpNo"), Request("OPIP"))
+            Case "EMR_GetIp_List"
+                EMR_GetIp_List(Request("DoCode"), RequestValue("SFilter", ""))
+            Case "MRD_GetIp_List"
+                MRD_GetIp_List(Request("DoCode"), RequestValue("SFilter", ""))
+            Case "EMR_GetEmpanelledRequestList"
+                EMR_GetEmpanelledRequestList(Request("DoCode"), Request("Screen"), Request("FromDate"), RequestValue("ToDate", ""))
         End Select
     End Sub
 

@@ -291,12 +291,5 @@ Partial Class AjaxRequest
         End Try
     End Sub
 
-    ''' <summary>
-    ''' Any value, including DBNull, is converted to text and HTML-encoded; DBNull becomes an empty
-    ''' string.
-    ''' </summary>
-    Private Function HtmlText(ByVal value As Object) As String
-        Return System.Web.HttpUtility.HtmlEncode(Convert.ToString(value))
-    End Function
 #End Region
 End Class

@@ -419,13 +419,6 @@ Partial Class AjaxRequest
         End Try
     End Sub
 
-    ''' <summary>
-    ''' Convert.ToString maps Nothing and DBNull to empty text before encoding. On .NET 4.0,
-    ''' HtmlEncode also encodes the single quote, which these attributes use as their delimiter.
-    ''' </summary>
-    Private Shared Function HtmlText(ByVal value As Object) As String
-        Return HttpUtility.HtmlEncode(Convert.ToString(value))
-    End Function
 #End Region
 
 End Class

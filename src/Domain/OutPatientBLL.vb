@@ -6,20 +6,41 @@ Namespace Cylaza.Mediware.CAS.Domain
 
         ''' <summary>
         ''' External admissions of the doctor (empty: any) entered from FromDate to ToDate, for the
-        ''' patient PtNo and status EacStatus (empty: any), with the patient's details.
+        ''' patient PtNo and status EacStatus (empty: any), with the patient's details and the external
+        ''' doctor's department and hospital.
         ''' </summary>
         Public Function GetEmpanelledAdmitList(ByVal DoCode As String, ByVal FromDate As Date, ByVal ToDate As Date, ByVal PtNo As String, ByVal EacStatus As String) As DataTable
             Return _db.GetDataTable("SELECT E.EAC_SLNO, E.VSC_SLNO, E.PT_NO, E.DO_CODE, E.EAC_REFDOCODE, E.EAC_BED, E.EAC_STATUS, " &
-                "date_trunc('day', E.EAD_ENTDATE) AS EAD_ENTDATE, E.EAD_ADMDATE, E.EAD_DISC, P.PTC_PTNAME AS PATIENTNAME, P.PTC_PHOTO AS PATIENTPHOTO, " &
+                "date_trunc('day', E.EAD_ENTDATE) AS EAD_ENTDATE, E.EAD_ADMDATE, E.EAD_DISC, E.ED_SLNO, P.PTC_PTNAME AS PATIENTNAME, P.PTC_PHOTO AS PATIENTPHOTO, " &
                 "COALESCE(P.PTC_SEX, '') AS PTC_SEX, date_part('year', age(P.PTD_DOB)) AS PTN_YEARAGE, date_part('month', age(P.PTD_DOB)) AS MONTHAGE, " &
-                "date_part('day', age(P.PTD_DOB)) AS DAYAGE, S.SAC_ALIAS, N.NTC_DESC AS NATIONALITY, X.DOC_NAME, " &
+                "date_part('day', age(P.PTD_DOB)) AS DAYAGE, S.SAC_ALIAS, N.NTC_DESC AS NATIONALITY, X.DOC_NAME, DP.DPC_DESC, H.MHC_DESC AS RHC_DESC, " &
                 "(SELECT MIN(I.DSC_TYPE) FROM PATINFDISEASE F JOIN INFDISEASE I ON I.DS_CODE = F.DS_CODE " &
                 "WHERE F.PT_NO = E.PT_NO AND (F.PTD_RELEASEDATE IS NULL OR F.PTD_RELEASEDATE > now())) AS INFECTSTATUS " &
                 "FROM EXTADMISSION E JOIN PATIENT P ON P.PT_NO = E.PT_NO LEFT JOIN SALUTATION S ON S.SA_CODE = P.SA_CODE " &
                 "LEFT JOIN NATIONALITY N ON N.NT_CODE = P.NT_CODE LEFT JOIN DOCTOR X ON X.DO_CODE = E.EAC_REFDOCODE " &
+                "LEFT JOIN DEPARTMENT DP ON DP.DP_CODE = X.DP_CODE LEFT JOIN HOSPITAL H ON H.MH_CODE = X.MH_CODE " &
                 "WHERE (@docode = '' OR E.DO_CODE = @docode) AND CAST(E.EAD_ENTDATE AS date) BETWEEN CAST(@fromdate AS date) AND CAST(@todate AS date) " &
                 "AND (@ptno = '' OR E.PT_NO = @ptno) AND (@status = '' OR E.EAC_STATUS = @status) ORDER BY E.EAD_ADMDATE",
                 "docode", DoCode, "fromdate", FromDate, "todate", ToDate, "ptno", PtNo, "status", EacStatus)
+        End Function
+
+        ''' <summary>
+        ''' External doctors' admission requests to the doctor (empty: any) made from FromDate to ToDate,
+        ''' for the patient PtNo and status VscStatus (empty: any), with the patient's details, the
+        ''' doctor's department and the external doctor's hospital.
+        ''' </summary>
+        Public Function GetEmpanelledRequestList(ByVal DoCode As String, ByVal FromDate As Date, ByVal ToDate As Date, ByVal PtNo As String, ByVal VscStatus As String) As DataTable
+            Return _db.GetDataTable("SELECT R.VSC_SLNO, R.PT_NO, R.DO_CODE, R.VSC_EXTREFDOCODE, R.VSD_DATE, R.VSD_EXTADMREQDATE, R.VSC_STATUS, R.VSC_FIRST, " &
+                "R.INS_SLNO, R.SC_CODE AS SCHEMECODE, R.EMERGENCY, P.PTC_PTNAME AS PATIENTNAME, P.PTC_PHOTO AS PATIENTPHOTO, COALESCE(P.PTC_SEX, '') AS PTC_SEX, " &
+                "date_part('year', age(P.PTD_DOB)) AS PTN_YEARAGE, date_part('month', age(P.PTD_DOB)) AS MONTHAGE, date_part('day', age(P.PTD_DOB)) AS DAYAGE, " &
+                "S.SAC_ALIAS, D.DOC_NAME, DP.DPC_DESC, H.MHC_DESC AS RHC_DESC, (SELECT MIN(I.DSC_TYPE) FROM PATINFDISEASE F JOIN INFDISEASE I ON I.DS_CODE = F.DS_CODE " &
+                "WHERE F.PT_NO = R.PT_NO AND (F.PTD_RELEASEDATE IS NULL OR F.PTD_RELEASEDATE > now())) AS INFECTSTATUS " &
+                "FROM EXTADMREQUEST R JOIN PATIENT P ON P.PT_NO = R.PT_NO LEFT JOIN SALUTATION S ON S.SA_CODE = P.SA_CODE " &
+                "LEFT JOIN DOCTOR D ON D.DO_CODE = R.DO_CODE LEFT JOIN DEPARTMENT DP ON DP.DP_CODE = D.DP_CODE " &
+                "LEFT JOIN DOCTOR X ON X.DO_CODE = R.VSC_EXTREFDOCODE LEFT JOIN HOSPITAL H ON H.MH_CODE = X.MH_CODE " &
+                "WHERE (@docode = '' OR R.DO_CODE = @docode) AND CAST(R.VSD_DATE AS date) BETWEEN CAST(@fromdate AS date) AND CAST(@todate AS date) " &
+                "AND (@ptno = '' OR R.PT_NO = @ptno) AND (@status = '' OR R.VSC_STATUS = @status) ORDER BY R.VSD_DATE",
+                "docode", DoCode, "fromdate", FromDate, "todate", ToDate, "ptno", PtNo, "status", VscStatus)
         End Function
 
     End Class

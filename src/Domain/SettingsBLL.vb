@@ -18,8 +18,14 @@ Namespace Cylaza.Mediware.CAS.Domain
 
         Public Function GetHospitalSettings() As HospitalSettingsDto
             Dim dto As New HospitalSettingsDto()
-            Dim dt As DataTable = _db.GetDataTable("SELECT HSC_WEBIMAGEPATH FROM HOSPITALSETTINGS")
-            If dt.Rows.Count > 0 Then dto.WebImagePath = Convert.ToString(dt.Rows(0)("HSC_WEBIMAGEPATH"))
+            Dim dt As DataTable = _db.GetDataTable("SELECT * FROM HOSPITALSETTINGS")
+            If dt.Rows.Count = 0 Then Return dto
+            Dim row As DataRow = dt.Rows(0)
+            dto.WebImagePath = Convert.ToString(row("HSC_WEBIMAGEPATH"))
+            dto.DichargeHours = row("HSN_DISCHARGEHOURS")
+            dto.HideDrHomePageData = row("HSC_HIDEDRHOMEPAGEDATA")
+            dto.ShowAdmitDateInList = row("HSC_SHOWADMITDATEINLIST")
+            dto.ShowNSIplist = row("HSC_SHOWNSIPLIST")
             Return dto
         End Function
 
