@@ -466,3 +466,75 @@ CREATE TABLE IPINVESTIGATION (
     IID_REQDATE timestamp NOT NULL,
     IIC_REMARKS varchar(500)
 );
+
+-- Antenatal summary (ajaxrequest.22): previous pregnancies, antenatal course and notes of a consultation
+CREATE TABLE ANTPREVPREGNANCY (
+    PT_NO          varchar(20) NOT NULL,
+    OPN_KEY        integer NOT NULL,      -- consultation it was entered in
+    PPD_ENTDATE    timestamp NOT NULL,
+    PP_YEAR        integer,
+    PP_GENDER      varchar(1),            -- M or F
+    PP_GESTAGE     integer,
+    PP_BIRTHWT     numeric,
+    DT_CODE        varchar(20),           -- delivery type
+    PP_BIRTHPLACE  varchar(200),
+    PP_DURATION    varchar(50),
+    PPC_CURRSTATUS varchar(200),
+    PP_COMMENTS    varchar(2000)
+);
+
+CREATE TABLE ANTENATALCOURSE (
+    PT_NO           varchar(20) NOT NULL,
+    OPN_KEY         integer NOT NULL,
+    AC_SLNO         integer NOT NULL,
+    AC_DATE         date,
+    AC_GESTAGEU     varchar(20),          -- by ultrasound
+    AC_GESTAGE      varchar(20),          -- by dates
+    AC_FUNDALHT     numeric,
+    AC_BP           varchar(20),
+    AC_URINESUG     varchar(50),
+    AC_HB           numeric,
+    AC_PRESENTN     varchar(50),
+    AC_FH           varchar(50),
+    ACC_LIQUORSTATE varchar(50),
+    AC_ODEMAFT      varchar(50),
+    AND_RETVISIT    date,
+    AC_SIGN         varchar(100),
+    AC_HRISK        varchar(50),
+    AC_WEIGHT       numeric,
+    AC_COMM         varchar(2000),
+    ACC_CANCEL      varchar(1) NOT NULL DEFAULT 'N'
+);
+
+CREATE TABLE ANTENATALNOTES (           -- flags are Y or N; each xx_REM / xxREM is the flag's remark
+    PT_NO        varchar(20) NOT NULL,
+    OPN_KEY      integer NOT NULL,
+    AND_DATE     timestamp NOT NULL,
+    LMP date, EDD date, US date, EDD_REVISED date,
+    ANN_MENARCH integer, ANN_MARITAL integer, LMP_CYCLE varchar(200),
+    GRAVIDA integer, PARA integer, TOT_LIVE_BIRTH integer, TOT_ABORTION integer, TOT_ECTOPIC integer, TOT_STILLBIRTH integer,
+    TOT_NEONATAL_DEATH integer, HEAVY_BIRTH_WEIGHT numeric, TOT_PREGNANCY integer, LOW_BIRTH_WEIGHT numeric,
+    ANC_MEDICALHIST varchar(2000), ANC_AANEMIA varchar(500), ANC_UTI varchar(500), ANC_TORCHINFEC varchar(500), ANC_OTHERS varchar(2000),
+    MICTURITION varchar(200), BOWELS varchar(200), FLOW varchar(200), DYMENO varchar(200), IMB varchar(1), PCB varchar(1), PMB varchar(1),
+    AND_PHYEXAMDATE date,
+    PE_HEAD varchar(1), PE_HEAD_REM varchar(500), PE_ENT varchar(1), PE_ENT_REM varchar(500), PE_TEETH varchar(1), PE_TEETH_REM varchar(500),
+    PE_BREAST varchar(1), PE_BREAST_REM varchar(500), PE_RESP varchar(1), PE_RESP_REM varchar(500), PE_ABDOMEN varchar(1), PE_ABDOMEN_REM varchar(500),
+    PE_CYTOLOGY varchar(1), PE_CYTOLOGY_REM varchar(500), PE_NEURO varchar(1), PE_NEURO_REM varchar(500), PE_HEART varchar(1), PE_HEART_REM varchar(500),
+    PE_PELVIS varchar(1), PE_PELVIS_REM varchar(500), PE_VAGINA varchar(1), PE_VAGINA_REM varchar(500), PE_FORNICES varchar(1), PE_FORNICES_REM varchar(500),
+    PE_UTERUS varchar(1), PE_UTERUS_REM varchar(500), PE_CERVIX varchar(1), PE_CERVIX_REM varchar(500), PE_ADNEXA varchar(1), PE_ADNEXA_REM varchar(500),
+    US_DATE date, US_GESTAGE integer, US_AGEDURATION varchar(20), US_GESTAGEDAYS integer, US_AMNOFLUID varchar(100), US_PRESENTATION varchar(100),
+    ANC_MATURITY varchar(100), US_PLASANTA varchar(100), US_BPD varchar(50), US_FL varchar(50), US_AC varchar(50), US_EFW varchar(50), US_CRL varchar(50),
+    US_PL varchar(50), US_GS varchar(50), US_YS varchar(50), US_NT varchar(50), US_HC varchar(50), US_AFI varchar(50), US_FH varchar(50),
+    ANC_DOPPLER varchar(200), ANC_RATIO varchar(200), ANC_ECTOPIC varchar(200), US_COMMENTS varchar(2000), US_GENDER varchar(200),
+    DA_ASSESS varchar(1),                 -- S expect SVD, T trial of labour, E elective CS, else repeat CS
+    AND_PELVICASESDATE date, DA_ANTENOTES varchar(2000), DA_GENETIC varchar(2000),
+    DT_SMOKE varchar(1), DT_SMOKEREM varchar(500), DT_ALCOHOL varchar(1), DT_ALCOHOLREM varchar(500), DT_DRUG varchar(1), DT_DRUGREM varchar(500),
+    DT_WORKPLAN varchar(1), DT_WORKPLANREM varchar(500), DT_EXERCISE varchar(1), DT_EXERCISEREM varchar(500), DT_COITUS varchar(1), DT_COITUSREM varchar(500),
+    DT_REST varchar(1), DT_RESTREM varchar(500), DT_TRAVEL varchar(1), DT_TRAVELREM varchar(500), DT_PREMATURE varchar(1), DT_PREMATUREREM varchar(500),
+    DT_PREGNANCY varchar(1), DT_PREGNANCYREM varchar(500), DT_PRENATAL varchar(1), DT_PRENATALREM varchar(500), DT_DENTAL varchar(1), DT_DENTALREM varchar(500),
+    ANC_RSKJVD varchar(1), ANC_RSKJVDREM varchar(500), DT_BREASTFEED varchar(1), DT_BREASTFEEDREM varchar(500), DT_NUTRITION varchar(1), DT_NUTRITIONREM varchar(500),
+    DT_DIET varchar(1), DT_DIETREM varchar(500), DT_BREASTCARE varchar(1), DT_BREASTCAREREM varchar(500), DT_FMCOUNTS varchar(1), DT_FMCOUNTSREM varchar(500),
+    DT_PAINRELIEF varchar(1), DT_PAINRELIEFREM varchar(500), DT_DELIVERYTYPE varchar(1), DT_DELIVERYTYPEREM varchar(500), DT_LABOURSUPP varchar(1), DT_LABOURSUPPREM varchar(500),
+    DT_EARLYDISCHARGE varchar(1), DT_EARLYDISCHARGEREM varchar(500), DT_CIRCUMREM varchar(500), DT_ROOM varchar(1), DT_ROOMREM varchar(500),
+    ANC_DTOTHER varchar(1), ANC_DTOTHERSREM varchar(500)
+);

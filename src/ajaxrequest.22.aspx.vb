@@ -3,7 +3,7 @@ Imports System.Web.Script.Services
 Imports System.Web
 Imports System.Web.UI
 Imports System.Web.SessionState
-Imports Cylaza.Sysatro.CAS.Domain
+Imports Cylaza.Mediware.CAS.Domain
 Imports System.Text
 
 Partial Public Class AjaxRequest
