@@ -538,3 +538,67 @@ CREATE TABLE ANTENATALNOTES (           -- flags are Y or N; each xx_REM / xxREM
     DT_EARLYDISCHARGE varchar(1), DT_EARLYDISCHARGEREM varchar(500), DT_CIRCUMREM varchar(500), DT_ROOM varchar(1), DT_ROOMREM varchar(500),
     ANC_DTOTHER varchar(1), ANC_DTOTHERSREM varchar(500)
 );
+
+-- Infertility and gynaecology summaries (ajaxrequest.16, Ajaxrequest.17): one row a visit of a doctor
+CREATE TABLE INFERTILITY (              -- flags are Y or N; each xxDATA column is its detail text
+    PT_NO     varchar(20) NOT NULL,
+    VSC_SLNO  varchar(20) NOT NULL,     -- visit
+    OPN_KEY   integer NOT NULL,         -- consultation
+    DO_CODE   varchar(20) NOT NULL,
+    VSD_DATE  timestamp NOT NULL,
+    IN_PAIN varchar(1),                 -- L, N, H, S(pasmodic), C(ongestive)
+    IN_CLOT varchar(1),                 -- L, N, H, S
+    INFERTILITY varchar(1),             -- P primary, else secondary
+    IN_MYEAR integer, IN_MMONTH integer, IN_TYEAR integer, IN_TMONTH integer, IN_LMPDATE date,
+    IN_PRESS varchar(1), IN_PRESSDATA varchar(500), IN_DM varchar(1), IN_DMDATA varchar(500), IN_DB varchar(1), IN_DBDATA varchar(500),
+    IN_THYROID varchar(1), IN_THYROIDDATA varchar(500), IN_ILLNESS varchar(1), IN_ILLNESSDATA varchar(500),
+    IN_LAP_DATE date, IN_LAP_UTRUS varchar(100), IN_LAP_UTRUSDATA varchar(500), IN_LAP_ROVARY varchar(100), IN_LAP_ROVARYDATA varchar(500),
+    IN_LAP_LOVARY varchar(100), IN_LAP_LOVARYDATA varchar(500), IN_LAP_CYSTECTOMY varchar(200), IN_LAP_LOD varchar(1), IN_LAP_RTUBE varchar(200),
+    IN_LAP_LTUBE varchar(200), IN_LAP_ADHESION varchar(200), IN_LAP_ENDOMETRIOSIS varchar(200), IFC_SURLSOTHER varchar(2000),
+    IN_HYS_CAVITY varchar(100), IN_HYS_CAVITYDATA varchar(500), IN_GALACTORHEA varchar(200), IN_HIRSUITISM varchar(200),
+    IN_BAS_SCAN varchar(100), IN_BAS_UTRUS varchar(100), IN_BAS_UTRYSDATA varchar(500), IN_BAS_ROVARY varchar(100), IN_BAS_ROVARYDATA varchar(500),
+    IN_BAS_LOVARY varchar(100), IN_BAS_LOVARYDATA varchar(500), IFC_SURBSOTHER varchar(2000),
+    IN_SEMREMARKS varchar(2000), IN_MORPHOLOGY varchar(100), IN_MORPHOLOGYDATA varchar(500),
+    IFD_FSDATE date, IFN_FSDAY integer, IFN_FSENDOM numeric, IFC_FSUNIT varchar(20), IFC_FSROV varchar(500), IFC_FSLOV varchar(500),
+    IFC_FSPOM varchar(2000), IFC_FSREMARKS varchar(2000)
+);
+
+CREATE TABLE INFOBSTETRIC (             -- obstetric history entered at an infertility visit
+    PT_NO     varchar(20) NOT NULL,
+    VSC_SLNO  varchar(20) NOT NULL,
+    OPN_KEY   integer NOT NULL,
+    DO_CODE   varchar(20) NOT NULL,
+    OBST_SLNO integer NOT NULL,
+    OBST_SPONTANIOUS varchar(50), OBST_TREATED varchar(50), OBST_UPT varchar(50), OBST_SCAN varchar(50), OBST_DC varchar(50),
+    OBST_LBIRTH varchar(50), OBST_SEX varchar(10), OBST_AGE varchar(20)
+);
+
+CREATE TABLE INFSEMEN (                 -- semen analyses entered at an infertility visit
+    PT_NO     varchar(20) NOT NULL,
+    VSC_SLNO  varchar(20) NOT NULL,
+    OPN_KEY   integer NOT NULL,
+    DO_CODE   varchar(20) NOT NULL,
+    ISN_SLNO  integer NOT NULL,
+    ISD_DATE  date,
+    ISC_VOLUME varchar(20), ISC_VISCOSITY varchar(50), ISC_TOTSPERMCNT varchar(50), ISN_ACTIVEMOT integer, ISN_SLUGGMOT integer, ISN_DEAD integer,
+    ISC_PUS varchar(50), ISC_RBC varchar(50), ISN_NORMAL varchar(20), ISN_ABNORMAL varchar(20)
+);
+
+CREATE TABLE MARITALSTATUS (
+    MS_CODE   varchar(20) PRIMARY KEY,
+    MSC_DESC  varchar(100)
+);
+
+CREATE TABLE GYNECOLOGY (
+    PT_NO     varchar(20) NOT NULL,
+    VSC_SLNO  varchar(20) NOT NULL,
+    OPN_KEY   integer NOT NULL,
+    DO_CODE   varchar(20) NOT NULL,
+    VSD_DATE  timestamp NOT NULL,
+    OPC_COMPLAINT varchar(2000), OPC_OUTSIDEINV varchar(2000), CURRMEDI varchar(2000), GYC_FINDINGS varchar(2000), GYC_MEDICINES varchar(2000),
+    G_VALUE varchar(10), A_VALUE varchar(10), P_VALUE varchar(10), ALIVE varchar(10), OBST_OTHERS varchar(2000),
+    MS_CODE varchar(20), MENSUS varchar(500), LMP date, CONTACEPTION varchar(500), PGH_OTHERS varchar(2000), SPECIAL_COMMENTS varchar(2000),
+    LOCALEXAM varchar(2000), PLAN_TREATMENT varchar(2000), OTHER_REPORTS varchar(2000), US_FINDINGS varchar(2000),
+    DM varchar(200), HT varchar(200), MALIGNANCY varchar(200), FH_OTHERS varchar(2000),
+    BLOOD_DISORDER varchar(200), BLOOD_GROUP varchar(10), RH varchar(10), SMOKING varchar(200), SH_OTHERS varchar(2000)
+);

@@ -104,6 +104,10 @@ Partial Public Class AjaxRequest
                 DT_LoadDietSummary(Request("sPatientNo"), Request("VisitIpNo"), Request("OPIP"))
             Case "LoadAntenatalSummary"
                 LoadAntenatalSummary(Request("PatientNo"), Request("OPNKey"), RequestValue("DoCode", ""))
+            Case "EMR_InfertilitySummary"
+                EMR_InfertilitySummary(Request("ptno"), Request("VisitNo"), Request("opnkey"), Request("docode"))
+            Case "EMR_GynecSummary"
+                EMR_GynecSummary(Request("ptno"), Request("VisitNo"), Request("opnkey"), Request("docode"))
         End Select
     End Sub
 

@@ -1,8 +1,8 @@
 Imports System.Web
 Imports System.Text
 Imports System.Globalization
-Imports Cylaza.Sysatro.CAS.Core
-Imports Cylaza.Sysatro.CAS.Domain
+Imports Cylaza.Mediware.CAS.Core
+Imports Cylaza.Mediware.CAS.Domain
 
 Partial Public Class AjaxRequest
     Inherits System.Web.UI.Page
@@ -223,7 +223,7 @@ Partial Public Class AjaxRequest
                             ' The Medical History heading appears when any of the five flags is
                             ' "Y", and each row below tests its own flag. ToString on a DBNull
                             ' flag gives "", so a null flag counts as not "Y".
-                            If maindata.Rows(j).Item("IN_PRESS").ToString = "Y" Or maindata.Rows(j).Item("IN_DM").ToString = "Y" Or maindata.Rows(j).Item("IN_DB").ToString = "Y" Or maindata.Rows(j).Item("IN_THYROID").ToString = "Y" Or maindata.Rows(j).Item("IN_ILLNESS") = "Y" Then
+                            If maindata.Rows(j).Item("IN_PRESS").ToString = "Y" Or maindata.Rows(j).Item("IN_DM").ToString = "Y" Or maindata.Rows(j).Item("IN_DB").ToString = "Y" Or maindata.Rows(j).Item("IN_THYROID").ToString = "Y" Or maindata.Rows(j).Item("IN_ILLNESS").ToString = "Y" Then
                                 strClinical.AppendLine("<tr><td colspan='3'><div class='PrintSubTitle'>Medical History</div></td></tr>")
 
                             End If

@@ -1,3 +1,5 @@
+Imports Cylaza.Mediware.CAS.Core
+
 Namespace Cylaza.Mediware.CAS.Domain
 
     ''' <summary>
@@ -48,6 +50,20 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "WHERE D.DOC_HOD = 'Y' AND (@spcode = '' OR D.DP_CODE = @spcode) " &
                 "AND NOT EXISTS (SELECT 1 FROM unnest(string_to_array(@filter, ' ')) W(w) WHERE W.w <> '' AND D.DOC_NAME NOT ILIKE '%' || W.w || '%') ORDER BY D.DOC_NAME",
                 "spcode", SpCode, "filter", sFilter)
+        End Function
+
+        ''' <summary>
+        ''' The doctors meeting the criteria (on DoCode, DocName, Speciality), by name; the
+        ''' speciality is the doctor's department.
+        ''' </summary>
+        Public Function Retrieve(ByVal objCriteria As Criteria) As List(Of DoctorDto)
+            Dim sCondition As String = objCriteria.ToSql(New Dictionary(Of String, String) From {{"DoCode", "D.DO_CODE"}, {"DocName", "D.DOC_NAME"}, {"Speciality", "P.DPC_DESC"}})
+            Dim lst As New List(Of DoctorDto)
+            For Each dr As DataRow In _db.GetDataTable("SELECT D.DO_CODE, D.DOC_NAME, COALESCE(P.DPC_DESC, '') AS DPC_DESC FROM DOCTOR D LEFT JOIN DEPARTMENT P ON P.DP_CODE = D.DP_CODE" &
+                    If(sCondition = "", "", " WHERE " & sCondition) & " ORDER BY D.DOC_NAME").Rows
+                lst.Add(New DoctorDto With {.DoCode = dr("DO_CODE"), .DocName = dr("DOC_NAME"), .Speciality = dr("DPC_DESC")})
+            Next
+            Return lst
         End Function
 
     End Class
