@@ -108,6 +108,12 @@ Partial Public Class AjaxRequest
                 MRD_GetIp_List(Request("DoCode"), RequestValue("SFilter", ""))
             Case "EMR_GetEmpanelledRequestList"
                 EMR_GetEmpanelledRequestList(Request("DoCode"), Request("Screen"), Request("FromDate"), RequestValue("ToDate", ""))
+            Case "LoadAntenatalSummary"
+                LoadAntenatalSummary(Request("PatientNo"), Request("OPNKey"), RequestValue("DoCode", ""))
+            Case "EMR_InfertilitySummary"
+                EMR_InfertilitySummary(Request("ptno"), Request("VisitNo"), Request("opnkey"), Request("docode"))
+            Case "EMR_GynecSummary"
+                EMR_GynecSummary(Request("ptno"), Request("VisitNo"), Request("opnkey"), Request("docode"))
         End Select
     End Sub
 
