@@ -16,7 +16,8 @@ CREATE TABLE DOCTOR (
     DOC_EMAIL  varchar(100),
     DOC_QUAL   varchar(100),
     DOC_REGNO  varchar(50),
-    DOC_HOD    varchar(1) NOT NULL DEFAULT 'N'   -- head of the department
+    DOC_HOD    varchar(1) NOT NULL DEFAULT 'N',  -- head of the department
+    DOC_SHOWSTANDBYAPP varchar(1)         -- Y: the scheduler shows standby appointments
 );
 
 CREATE VIEW VW_DOCTOR AS SELECT DO_CODE, DOC_NAME, DP_CODE, MH_CODE, DOC_NONCON FROM DOCTOR;
@@ -24,6 +25,8 @@ CREATE VIEW VW_DOCTOR AS SELECT DO_CODE, DOC_NAME, DP_CODE, MH_CODE, DOC_NONCON 
 CREATE TABLE DOCLEAVE (
     DO_CODE   varchar(20) NOT NULL,
     DO_DATE   date NOT NULL,
+    CS_CODE   varchar(20),              -- session on leave; none: every session
+    DOC_REMARKS varchar(500),
     PRIMARY KEY (DO_CODE, DO_DATE)
 );
 
@@ -55,7 +58,8 @@ CREATE TABLE PATIENT (
     PTC_SEX    varchar(1),              -- M or F
     PTD_DOB    timestamp,
     PTC_PHOTO  varchar(200),            -- file under the web image path
-    NT_CODE    varchar(20)
+    NT_CODE    varchar(20),
+    PTC_PTTYPE varchar(2)               -- VI, VV
 );
 
 CREATE TABLE NATIONALITY (
@@ -107,7 +111,26 @@ CREATE TABLE APPBOOKING (
     APBK_EDITEDBY        varchar(20),
     APBK_CANCELLEDBY     varchar(20),
     APBK_CANCELLEDDATE   timestamp,
-    APBK_APPCANCELREMARK varchar(500)
+    APBK_APPCANCELREMARK varchar(500),
+    APBK_DOCTORCODE      varchar(20),
+    MH_CODE              varchar(20),
+    APBK_APPFROM         timestamp,
+    APBK_APPTO           timestamp,
+    APBK_APPSTANDBY      varchar(1) NOT NULL DEFAULT 'N',
+    APBK_APPARRIVALMARK  varchar(1) NOT NULL DEFAULT 'N',
+    APBK_APPCONFIRM      varchar(1) NOT NULL DEFAULT 'N',
+    APBK_APPREMARKS      varchar(500),
+    APBK_PTADDRESS       varchar(500),
+    APBK_LOCALHOSPITALCODE varchar(20),
+    APBK_APPFROMMODULE   varchar(2),        -- WP, PP (patient portal), MM
+    APBK_APPTOKEN        integer,
+    APBK_SESSIONCODE     varchar(20),
+    APPTYPE              varchar(1) NOT NULL DEFAULT 'A',
+    ADC_TELECONSULT      varchar(1) NOT NULL DEFAULT 'N',
+    ADC_CONSULTFEE       varchar(1) NOT NULL DEFAULT 'N',
+    VSC_FOLLOWUP         varchar(1) NOT NULL DEFAULT 'N',
+    OPDC_CODE            varchar(20),
+    NS_CODE              varchar(20)
 );
 
 CREATE TABLE OPREFERENCE (              -- a visit referred by another doctor
@@ -198,7 +221,8 @@ CREATE TABLE DIETGROUPCOMB (
 CREATE TABLE NURSESTATION (
     NS_CODE   varchar(20) PRIMARY KEY,
     NSC_DESC  varchar(200) NOT NULL,
-    OU_CODE   varchar(20) NOT NULL      -- outlet
+    OU_CODE   varchar(20) NOT NULL,     -- outlet
+    NSC_ALIAS varchar(20)
 );
 
 CREATE TABLE ROOM (
@@ -324,7 +348,10 @@ CREATE TABLE BCSTOCKDETAIL (            -- its bags, and the patient a bag was i
 
 -- Settings
 CREATE TABLE HOSPITALSETTINGS (
-    HSC_WEBIMAGEPATH varchar(200)
+    HSC_WEBIMAGEPATH varchar(200),
+    HSC_TIMEFORMAT     varchar(10),
+    HSC_TIMEFORMATTYPE varchar(10),
+    HSC_STANDBYCAS     varchar(1)         -- Y: standby appointments show in the scheduler
 );
 
 CREATE TABLE DOCTORSETTINGS (
@@ -465,4 +492,68 @@ CREATE TABLE IPINVESTIGATION (
     PD_CODE     varchar(20) NOT NULL,
     IID_REQDATE timestamp NOT NULL,
     IIC_REMARKS varchar(500)
+);
+
+-- Appointment scheduler: ajaxrequest.aspx.vb (AppDayView), AjaxRequest.2.aspx.vb (AppWeekView)
+CREATE TABLE CONSULTSESSION (           -- consulting sessions; only the time of day counts
+    CS_CODE   varchar(20) PRIMARY KEY,
+    CSC_DESC  varchar(100) NOT NULL,
+    CSN_STIME timestamp NOT NULL,
+    CSN_ETIME timestamp NOT NULL
+);
+
+CREATE TABLE OPDCONSULTTYPE (
+    OPDC_CODE  varchar(20) PRIMARY KEY,
+    OPDC_SHORT varchar(10),
+    OPDC_DESC  varchar(100)
+);
+
+CREATE TABLE DOCSCHEDULE (              -- a doctor's session on the days from and to
+    SCH_CODE         varchar(20) PRIMARY KEY,
+    DO_CODE          varchar(20) NOT NULL,
+    MH_CODE          varchar(20) NOT NULL,
+    CS_CODE          varchar(20) NOT NULL,
+    SCD_FROMDATE     date NOT NULL,
+    SCD_TODATE       date NOT NULL,
+    SCN_SLOTDURATION integer NOT NULL,  -- minutes
+    SCC_TITLE        varchar(100),
+    SCT_BREAKSTART   time,
+    SCT_BREAKEND     time,
+    OPDC_CODE        varchar(20)
+);
+
+CREATE TABLE APPBLOCK (                 -- blocked appointment slots, by time or by token
+    APBLK_NO        integer PRIMARY KEY,
+    MH_CODE         varchar(20) NOT NULL,
+    AB_DOCTORCODE   varchar(20) NOT NULL,
+    AB_SESSIONCODE  varchar(20),
+    AB_APPFROM      timestamp NOT NULL,
+    AB_APPTO        timestamp NOT NULL,
+    APN_FROMTOKEN   integer,
+    APN_TOTOKEN     integer,
+    AB_BLOCKREMARKS varchar(500)
+);
+
+CREATE TABLE HOSPHOLIDAY (
+    MH_CODE   varchar(20) NOT NULL,
+    HOD_DATE  timestamp NOT NULL,
+    HOC_DESC  varchar(200)
+);
+
+CREATE TABLE USERRIGHTS (               -- a user's rights (Y or N) on a screen of an application
+    US_CODE     varchar(20) NOT NULL,
+    URC_APPCODE varchar(10) NOT NULL,
+    URC_MENU    varchar(100) NOT NULL,
+    MH_CODE     varchar(20) NOT NULL,
+    URC_ADD     varchar(1) NOT NULL DEFAULT 'N',
+    URC_EDIT    varchar(1) NOT NULL DEFAULT 'N',
+    URC_DELETE  varchar(1) NOT NULL DEFAULT 'N'
+);
+
+CREATE TABLE USERSPECIALRIGHTS (        -- special rights, granted to a user code or a user name
+    MH_CODE    varchar(20) NOT NULL,
+    USR_USER   varchar(100) NOT NULL,
+    USR_MODULE varchar(10) NOT NULL,
+    USR_TYPE   varchar(10) NOT NULL,
+    USR_RIGHT  varchar(50) NOT NULL
 );

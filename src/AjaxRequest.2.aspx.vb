@@ -6,8 +6,8 @@ Imports System.Configuration
 Imports System.Globalization
 Imports System.Web
 
-Imports Cylaza.Sysatro.CAS.Core
-Imports Cylaza.Sysatro.CAS.Domain
+Imports Cylaza.Mediware.CAS.Core
+Imports Cylaza.Mediware.CAS.Domain
 #End Region
 
 #End Region
@@ -207,7 +207,7 @@ Partial Public Class AjaxRequest
 
                                         Dim dt_acntCancel_GraPer As Date
                                         If uractSlot.Delete = True Then
-                                            If Date.TryParseExact(DateTime_Start.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & " " & CDate(rowBlock(0)("AB_AppTo")).ToString("HH:mm:ss", CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", Globalization.CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, dt_acntCancel_GraPer) Then
+                                            If Date.TryParseExact(DateTime_Start.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & " " & CDate(rowBlock(0)("AB_AppTo")).ToString("HH:mm:ss", CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, dt_acntCancel_GraPer) Then
                                                 dt_acntCancel_GraPer = dt_acntCancel_GraPer.AddMinutes(row("SlotDuation"))
                                                 Dim date_addIteration As DateTime = dt_acntCancel_GraPer.AddDays(vn_days)
                                                 If Date.Compare(date_addIteration, Date.Now.AddDays(nGracePeriod)) > 0 Then
@@ -270,7 +270,7 @@ Partial Public Class AjaxRequest
                                                             sapp_title = "AppNewSlot gray WCPer Right50"
                                                             If urAppEntry.Add Then
                                                                 Dim dt As Date
-                                                                If Date.TryParseExact((DateTime_Start.AddDays(vn_days).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & " " & sDtfrom.ToString("HH:mm:ss", CultureInfo.InvariantCulture)), "dd/MM/yyyy HH:mm:ss", Globalization.CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, dt) Then
+                                                                If Date.TryParseExact((DateTime_Start.AddDays(vn_days).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & " " & sDtfrom.ToString("HH:mm:ss", CultureInfo.InvariantCulture)), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, dt) Then
                                                                     If Date.Compare(dt, Date.Now.AddDays(nGracePeriod)) >= 0 Then
                                                                         sapp_title = sapp_title & " NewEvent"
                                                                         If uractapp.Add Then
@@ -422,7 +422,7 @@ Partial Public Class AjaxRequest
                                                         If rowApp("ApBk_AppArrivalMark") = "N" Then
                                                             If urAppEntry.Edit Then
                                                                 Dim dt As Date
-                                                                If Date.TryParseExact((DateTime_Start.AddDays(vn_days).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & " " & sDtfrom.ToString("HH:mm:ss", CultureInfo.InvariantCulture)), "dd/MM/yyyy HH:mm:ss", Globalization.CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, dt) Then
+                                                                If Date.TryParseExact((DateTime_Start.AddDays(vn_days).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & " " & sDtfrom.ToString("HH:mm:ss", CultureInfo.InvariantCulture)), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, dt) Then
                                                                     If Date.Compare(dt, Date.Now.AddDays(nGracePeriod)) >= 0 Then
                                                                         sapp_title = sapp_title & " EditEvent"
                                                                     End If
@@ -474,7 +474,7 @@ Partial Public Class AjaxRequest
 
                                                             If urAppEntry.Add Then
                                                                 Dim dt As Date
-                                                                If Date.TryParseExact((DateTime_Start.AddDays(vn_days).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & " " & sDtfrom.ToString("HH:mm:ss", CultureInfo.InvariantCulture)), "dd/MM/yyyy HH:mm:ss", Globalization.CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, dt) Then
+                                                                If Date.TryParseExact((DateTime_Start.AddDays(vn_days).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & " " & sDtfrom.ToString("HH:mm:ss", CultureInfo.InvariantCulture)), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, dt) Then
                                                                     If Date.Compare(dt, Date.Now.AddDays(nGracePeriod)) >= 0 Then
                                                                         sapp_title = sapp_title & " NewEvent"
                                                                         If uractapp.Add Then
@@ -609,7 +609,7 @@ Partial Public Class AjaxRequest
                                                             If rowApp("ApBk_AppArrivalMark") = "N" Then
                                                                 If urAppEntry.Edit Then
                                                                     Dim dt As Date
-                                                                    If Date.TryParseExact((DateTime_Start.AddDays(vn_days).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & " " & sDtfrom.ToString("HH:mm:ss", CultureInfo.InvariantCulture)), "dd/MM/yyyy HH:mm:ss", Globalization.CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, dt) Then
+                                                                    If Date.TryParseExact((DateTime_Start.AddDays(vn_days).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & " " & sDtfrom.ToString("HH:mm:ss", CultureInfo.InvariantCulture)), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, dt) Then
                                                                         If Date.Compare(dt, Date.Now.AddDays(nGracePeriod)) >= 0 Then
                                                                             sapp_title = sapp_title & " EditEvent"
                                                                         End If
@@ -652,7 +652,7 @@ Partial Public Class AjaxRequest
                                             sapp_title = "AppNewSlot gray WCPer"
                                             If urAppEntry.Add Then
                                                 Dim dt As Date
-                                                If Date.TryParseExact((DateTime_Start.AddDays(vn_days).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & " " & sDtfrom.ToString("HH:mm:ss", CultureInfo.InvariantCulture)), "dd/MM/yyyy HH:mm:ss", Globalization.CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, dt) Then
+                                                If Date.TryParseExact((DateTime_Start.AddDays(vn_days).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & " " & sDtfrom.ToString("HH:mm:ss", CultureInfo.InvariantCulture)), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, dt) Then
                                                     If Date.Compare(dt, Date.Now.AddDays(nGracePeriod)) >= 0 Then
                                                         sapp_title = sapp_title & " NewEvent"
                                                         If uractapp.Add Then

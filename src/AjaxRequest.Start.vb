@@ -102,6 +102,10 @@ Partial Public Class AjaxRequest
                 Response.Write(LD_SetMHCode(Request("MHCode"), Request("CNRCode"), Request("countername")))
             Case "DT_LoadDietSummary"
                 DT_LoadDietSummary(Request("sPatientNo"), Request("VisitIpNo"), Request("OPIP"))
+            Case "AppDayView"
+                AppDayView(Request("Hospital"), Request("sDate"), Request("sDoctors"), RequestValue("nCurrentPage", "0"), RequestValue("nDisplayCount", "7"), RequestValue("bShowScheduledDoctors", "True"), RequestValue("TimeFormatCAS", ""))
+            Case "AppWeekView"
+                AppWeekView(Request("Hospital"), Request("sDate"), Request("sDoctors"), RequestValue("nCurrentPage", "0"), RequestValue("TimeFormatCAS", ""))
         End Select
     End Sub
 

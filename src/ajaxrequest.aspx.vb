@@ -201,7 +201,7 @@ Partial Public Class AjaxRequest
                             End If
 
                             While dtHoli <= drSch("ToTime")
-                                Dim nTime As Double = Val(dtHoli.ToString("HHmm", Globalization.CultureInfo.InvariantCulture))
+                                Dim nTime As Double = Val(dtHoli.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture))
                                 Dim sLeaveFilter As String = "[DO_CODE]='" & objDoc.DoCode & "' AND " & nTime & " >= [ST_TIME] AND " & nTime & "<=[EN_TIME] "
                                 '-- CHECK DOC ON LEAVE
                                 If dtDoctorLeave.Rows.Count > 0 Then
@@ -227,8 +227,8 @@ Partial Public Class AjaxRequest
                                     '-- CHECK APPOINTMENT BLOCKED
 
                                     sFilter = "[AB_DoctorCode]='" & objDoc.DoCode & "' and "
-                                    sFilter = sFilter & Val(dtHoli.ToString("HHmm", Globalization.CultureInfo.InvariantCulture)) & " >= [AB_AppNFrom] and "
-                                    sFilter = sFilter & Val(dtHoli.ToString("HHmm", Globalization.CultureInfo.InvariantCulture)) & " <= [AB_AppNTo] "
+                                    sFilter = sFilter & Val(dtHoli.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture)) & " >= [AB_AppNFrom] and "
+                                    sFilter = sFilter & Val(dtHoli.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture)) & " <= [AB_AppNTo] "
                                     Dim drnotes() As DataRow = dtSlotBlockings.Select(sFilter)
 
                                     If drnotes.Count > 0 Then
@@ -238,11 +238,11 @@ Partial Public Class AjaxRequest
                                         nAppCount = (nDimins / drSch("SlotDuation")) + 1
                                         sAppTitle = " data-date='" & drSch("datestring") & "'"
                                         sAppTitle = sAppTitle & " data-doc='" & drSch("DocCode") & "'"
-                                        sAppTitle = sAppTitle & " data-slot='" & dtHoli.ToString("HH:mm", Globalization.CultureInfo.InvariantCulture) & "'"
+                                        sAppTitle = sAppTitle & " data-slot='" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "'"
                                         sAppTitle = sAppTitle & " data-Sch='" & drSch("ScheduleCode") & "'"
                                         sAppTitle = sAppTitle & " data-mode='B'"
                                         sAppTitle = sAppTitle & " data-app='" & drnotes(0)("APBLK_NO") & "'"
-                                        sAppTitle = sAppTitle & " id='divSlot" & SelectedDate.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & dtHoli.ToString("HHmm", Globalization.CultureInfo.InvariantCulture) & nPosition & "" & nSlotshead & "'"
+                                        sAppTitle = sAppTitle & " id='divSlot" & SelectedDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & dtHoli.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture) & nPosition & "" & nSlotshead & "'"
                                         sAppTitle = sAppTitle & " data-token='" & nPosition & "'"
                                         If nAppCount > 1 Then
                                             sAppTitle = sAppTitle & " style='height:" & CStr(nSlotHeight * nAppCount - 2) & "px;'"
@@ -253,7 +253,7 @@ Partial Public Class AjaxRequest
                                         If objBlockrights.Delete = True Then
                                             Dim dDtmArrival1 As Date
 
-                                            If Date.TryParseExact(SelectedDate.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture) & " " & CDate(drnotes(0)("AB_AppTo")).ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.AdjustToUniversal, dDtmArrival1) Then
+                                            If Date.TryParseExact(SelectedDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & " " & CDate(drnotes(0)("AB_AppTo")).ToString("HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.AdjustToUniversal, dDtmArrival1) Then
                                                 dDtmArrival1 = dDtmArrival1.AddMinutes(drSch("SlotDuation"))
 
                                                 If dDtmArrival1 >= Date.Now.AddDays(nGraceTimeDt1) Then
@@ -265,10 +265,10 @@ Partial Public Class AjaxRequest
 
                                         If TimeFormatCAS.Equals("24") Then
                                             sbHTML.AppendLine("<div " & sAppTitle & " class='" & sSlotClass & "'>" &
-                                                              "<span class='AppTime'>" & dtHoli.ToString("HH:mm", Globalization.CultureInfo.InvariantCulture) & "</span> - " & drnotes(0)("AB_BlockRemarks"))
+                                                              "<span class='AppTime'>" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "</span> - " & drnotes(0)("AB_BlockRemarks"))
                                         Else
                                             sbHTML.AppendLine("<div " & sAppTitle & " class='" & sSlotClass & "'>" &
-                                                              "<span class='AppTime'>" & dtHoli.ToString("hh:mm tt", Globalization.CultureInfo.InvariantCulture) & "</span> - " & drnotes(0)("AB_BlockRemarks"))
+                                                              "<span class='AppTime'>" & dtHoli.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & "</span> - " & drnotes(0)("AB_BlockRemarks"))
                                         End If
 
                                         sbHTML.AppendLine("</div>")
@@ -285,15 +285,15 @@ Partial Public Class AjaxRequest
                                         End If
                                         sAppTitle = ""
                                         If TimeFormatCAS.Equals("24") Then
-                                            sbHTML.AppendLine("<div class='blue WCPer' " & sAppTitle & ">" & dtHoli.ToString("HH:mm", Globalization.CultureInfo.InvariantCulture) & " - Break</div>")
+                                            sbHTML.AppendLine("<div class='blue WCPer' " & sAppTitle & ">" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & " - Break</div>")
                                         Else
-                                            sbHTML.AppendLine("<div class='blue WCPer' " & sAppTitle & ">" & dtHoli.ToString("hh:mm tt", Globalization.CultureInfo.InvariantCulture) & " - Break</div>")
+                                            sbHTML.AppendLine("<div class='blue WCPer' " & sAppTitle & ">" & dtHoli.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & " - Break</div>")
                                         End If
                                     Else
                                         '-- CHECK APPOINTMENT AVAILABLE DURING THIS TIME
                                         sFilter = "[ApBk_DoctorCode]='" & objDoc.DoCode & "' and  [ApBk_AppCancel]='N' and "
-                                        sFilter = sFilter & Val(dtHoli.ToString("HHmm", Globalization.CultureInfo.InvariantCulture)) & " >= [ApBk_AppNFrom] and "
-                                        sFilter = sFilter & Val(dtHoli.ToString("HHmm", Globalization.CultureInfo.InvariantCulture)) & " <= [ApBk_AppNTo] "
+                                        sFilter = sFilter & Val(dtHoli.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture)) & " >= [ApBk_AppNFrom] and "
+                                        sFilter = sFilter & Val(dtHoli.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture)) & " <= [ApBk_AppNTo] "
                                         Dim drnote() As DataRow = dtAppoinmentDetails.Select(sFilter)
 
 
@@ -308,10 +308,10 @@ Partial Public Class AjaxRequest
                                                     If drnote.Count = 1 Then
                                                         sAppTitle = "data-date='" & drSch("datestring") & "'"
                                                         sAppTitle = sAppTitle & " data-doc='" & drSch("DocCode") & "'"
-                                                        sAppTitle = sAppTitle & " data-slot='" & dtHoli.ToString("HH:mm", Globalization.CultureInfo.InvariantCulture) & "'"
+                                                        sAppTitle = sAppTitle & " data-slot='" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "'"
                                                         sAppTitle = sAppTitle & " data-Sch='" & drSch("ScheduleCode") & "'"
                                                         sAppTitle = sAppTitle & " data-mode='AF'"
-                                                        sAppTitle = sAppTitle & " id='divSlot" & SelectedDate.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & dtHoli.ToString("HHmm", Globalization.CultureInfo.InvariantCulture) & (nPosition + 749) & "" & nSlotshead & "'"
+                                                        sAppTitle = sAppTitle & " id='divSlot" & SelectedDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & dtHoli.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture) & (nPosition + 749) & "" & nSlotshead & "'"
                                                         sAppTitle = sAppTitle & " data-token='" & nPosition + 749 & "'"
                                                         sAppTitle = sAppTitle & " data-serialno='" & nPositionCount & "'"
                                                         If IsDBNull(drSch("OPDC_CODE")) = False Then
@@ -325,7 +325,7 @@ Partial Public Class AjaxRequest
                                                             End If
 
                                                             Dim dDtmArrival As Date
-                                                            If objuserrights.Add AndAlso Date.TryParseExact(SelectedDate.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture) & " " & dtHoli.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.AdjustToUniversal, dDtmArrival) Then
+                                                            If objuserrights.Add AndAlso Date.TryParseExact(SelectedDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & " " & dtHoli.ToString("HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.AdjustToUniversal, dDtmArrival) Then
                                                                 If dDtmArrival >= Date.Now.AddDays(nGraceTimeDt1) Then
                                                                     sSlotClass = sSlotClass & " NewEvent"
                                                                     If objNewregistrationrights.Add = True Then
@@ -340,9 +340,9 @@ Partial Public Class AjaxRequest
                                                             sbHTML.AppendLine("<span class='spnSerialno' style='color:#DCD2D2;'>" & nPositionCount & "/2</span>")
 
                                                             If TimeFormatCAS.Equals("24") Then
-                                                                sbHTML.AppendLine("<span>" & dtHoli.ToString("HH:mm", Globalization.CultureInfo.InvariantCulture) & "</span>")
+                                                                sbHTML.AppendLine("<span>" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "</span>")
                                                             Else
-                                                                sbHTML.AppendLine("<span>" & dtHoli.ToString("hh:mm tt", Globalization.CultureInfo.InvariantCulture) & "</span>")
+                                                                sbHTML.AppendLine("<span>" & dtHoli.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & "</span>")
                                                             End If
 
                                                             If IsDBNull(drSch("OPShort")) = False Then
@@ -368,7 +368,7 @@ Partial Public Class AjaxRequest
                                                         nAppCount = (nDimins / drSch("SlotDuation")) + 1
                                                         sAppTitle = "data-date='" & drSch("datestring") & "'"
                                                         sAppTitle = sAppTitle & " data-doc='" & drSch("DocCode") & "'"
-                                                        sAppTitle = sAppTitle & " data-slot='" & dtHoli.ToString("HH:mm", Globalization.CultureInfo.InvariantCulture) & "'"
+                                                        sAppTitle = sAppTitle & " data-slot='" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "'"
                                                         sAppTitle = sAppTitle & " data-Sch='" & drSch("ScheduleCode") & "'"
                                                         If drnote.Count > 1 Then
                                                             sAppTitle = sAppTitle & " data-mode='AS'"
@@ -379,7 +379,7 @@ Partial Public Class AjaxRequest
                                                         sAppTitle = sAppTitle & " data-app='" & drConAppoint("ApBk_SLNO") & "'"
                                                         sAppTitle = sAppTitle & " data-tooltip='" & drConAppoint("ApBk_SLNO") & "'"
                                                         sAppTitle = sAppTitle & " data-Lh='" & drConAppoint("ApBk_LocalHospitalCode") & "'"
-                                                        sAppTitle = sAppTitle & " id='divSlot" & SelectedDate.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & dtHoli.ToString("HHmm", Globalization.CultureInfo.InvariantCulture) & nPosition & "" & nSlotshead & "'"
+                                                        sAppTitle = sAppTitle & " id='divSlot" & SelectedDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & dtHoli.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture) & nPosition & "" & nSlotshead & "'"
                                                         sAppTitle = sAppTitle & " data-token='" & nPosition & "'"
                                                         sAppTitle = sAppTitle & " data-serialno='" & nPositionCount & "'"
                                                         If IsDBNull(drConAppoint("ApBk_AppRemarks")) = False Then
@@ -398,7 +398,7 @@ Partial Public Class AjaxRequest
                                                             End If
 
                                                         End If
-                                                        sAppTitle = sAppTitle & " title='" & dtHoli.ToString("HH:mm", Globalization.CultureInfo.InvariantCulture) & " - " & drConAppoint("ApBk_PtNo") & " - " & StrConv(drConAppoint("ApBk_PtName") & "", VbStrConv.ProperCase)
+                                                        sAppTitle = sAppTitle & " title='" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & " - " & drConAppoint("ApBk_PtNo") & " - " & StrConv(drConAppoint("ApBk_PtName") & "", VbStrConv.ProperCase)
                                                         sAppTitle = sAppTitle & " " & StrConv(drnote(0)("APBK_PTADDRESS").ToString(), VbStrConv.ProperCase) & ""
 
                                                         If IsDBNull(drConAppoint("NSC_Alias")) = False Then
@@ -472,9 +472,9 @@ Partial Public Class AjaxRequest
                                                         End If
 
                                                         If TimeFormatCAS.Equals("24") Then
-                                                            sStatusVis = sStatusVis & "<span class='AppTime'>" & dtHoli.ToString("HH:mm", Globalization.CultureInfo.InvariantCulture) & "</span> - "
+                                                            sStatusVis = sStatusVis & "<span class='AppTime'>" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "</span> - "
                                                         Else
-                                                            sStatusVis = sStatusVis & "<span class='AppTime'>" & dtHoli.ToString("hh:mm tt", Globalization.CultureInfo.InvariantCulture) & "</span> - "
+                                                            sStatusVis = sStatusVis & "<span class='AppTime'>" & dtHoli.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & "</span> - "
                                                         End If
 
                                                         If drConAppoint("ApBk_PtNo").ToString <> "" Then
@@ -507,7 +507,7 @@ Partial Public Class AjaxRequest
                                                         If drConAppoint("ApBk_AppArrivalMark") = "N" Then
                                                             Dim dDtmArrival1 As Date
 
-                                                            If objuserrights.Edit AndAlso Date.TryParseExact(SelectedDate.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture) & " " & dtHoli.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.AdjustToUniversal, dDtmArrival1) Then
+                                                            If objuserrights.Edit AndAlso Date.TryParseExact(SelectedDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & " " & dtHoli.ToString("HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.AdjustToUniversal, dDtmArrival1) Then
                                                                 If dDtmArrival1 >= Date.Now.AddDays(nGraceTimeDt1) Then
                                                                     sSlotClass = sSlotClass & " EditEvent"
                                                                 End If
@@ -537,10 +537,10 @@ Partial Public Class AjaxRequest
                                                     If drnote.Count = 1 Then
                                                         sAppTitle = "data-date='" & drSch("datestring") & "'"
                                                         sAppTitle = sAppTitle & " data-doc='" & drSch("DocCode") & "'"
-                                                        sAppTitle = sAppTitle & " data-slot='" & dtHoli.ToString("HH:mm", Globalization.CultureInfo.InvariantCulture) & "'"
+                                                        sAppTitle = sAppTitle & " data-slot='" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "'"
                                                         sAppTitle = sAppTitle & " data-Sch='" & drSch("ScheduleCode") & "'"
                                                         sAppTitle = sAppTitle & " data-mode='FS'"
-                                                        sAppTitle = sAppTitle & " id='divSlot" & SelectedDate.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & dtHoli.ToString("HHmm", Globalization.CultureInfo.InvariantCulture) & nPosition & "" & nSlotshead & "'"
+                                                        sAppTitle = sAppTitle & " id='divSlot" & SelectedDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & dtHoli.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture) & nPosition & "" & nSlotshead & "'"
                                                         sAppTitle = sAppTitle & " data-token='" & nPosition & "'"
                                                         sAppTitle = sAppTitle & " data-serialno='" & nPositionCount & "'"
                                                         If IsDBNull(drSch("OPDC_CODE")) = False Then
@@ -555,7 +555,7 @@ Partial Public Class AjaxRequest
                                                         End If
 
                                                         Dim dDtmArrival As Date
-                                                        If objuserrights.Add AndAlso Date.TryParseExact(SelectedDate.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture) & " " & dtHoli.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.AdjustToUniversal, dDtmArrival) Then
+                                                        If objuserrights.Add AndAlso Date.TryParseExact(SelectedDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & " " & dtHoli.ToString("HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.AdjustToUniversal, dDtmArrival) Then
                                                             If dDtmArrival >= Date.Now.AddDays(nGraceTimeDt1) Then
                                                                 sSlotClass = sSlotClass & " NewEvent"
                                                                 If objNewregistrationrights.Add = True Then
@@ -569,9 +569,9 @@ Partial Public Class AjaxRequest
                                                         sbHTML.AppendLine("<span class='spnSerialno' style='color:#DCD2D2;'>" & nPositionCount & "</span>")
 
                                                         If TimeFormatCAS.Equals("24") Then
-                                                            sbHTML.AppendLine("<span>" & dtHoli.ToString("HH:mm", Globalization.CultureInfo.InvariantCulture) & "</span>")
+                                                            sbHTML.AppendLine("<span>" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "</span>")
                                                         Else
-                                                            sbHTML.AppendLine("<span>" & dtHoli.ToString("hh:mm tt", Globalization.CultureInfo.InvariantCulture) & "</span>")
+                                                            sbHTML.AppendLine("<span>" & dtHoli.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & "</span>")
                                                         End If
 
                                                         If IsDBNull(drSch("OPShort")) = False Then
@@ -596,7 +596,7 @@ Partial Public Class AjaxRequest
                                                         nAppCount = (nDimins / drSch("SlotDuation")) + 1
                                                         sAppTitle = "data-date='" & drSch("datestring") & "'"
                                                         sAppTitle = sAppTitle & " data-doc='" & drSch("DocCode") & "'"
-                                                        sAppTitle = sAppTitle & " data-slot='" & dtHoli.ToString("HH:mm", Globalization.CultureInfo.InvariantCulture) & "'"
+                                                        sAppTitle = sAppTitle & " data-slot='" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "'"
                                                         sAppTitle = sAppTitle & " data-Sch='" & drSch("ScheduleCode") & "'"
                                                         If drnote.Count > 1 Then
                                                             sAppTitle = sAppTitle & " data-mode='AS'"
@@ -604,7 +604,7 @@ Partial Public Class AjaxRequest
                                                             sAppTitle = sAppTitle & " data-mode='S'"
                                                         End If
 
-                                                        sAppTitle = sAppTitle & " id='divSlot" & SelectedDate.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & dtHoli.ToString("HHmm", Globalization.CultureInfo.InvariantCulture) & (nPosition + 749) & "" & nSlotshead & "'"
+                                                        sAppTitle = sAppTitle & " id='divSlot" & SelectedDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & dtHoli.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture) & (nPosition + 749) & "" & nSlotshead & "'"
                                                         sAppTitle = sAppTitle & " data-app='" & drConAppoint("ApBk_SLNO") & "'"
                                                         sAppTitle = sAppTitle & " data-tooltip='" & drConAppoint("ApBk_SLNO") & "'"
                                                         sAppTitle = sAppTitle & " data-Lh='" & drConAppoint("ApBk_LocalHospitalCode") & "'"
@@ -625,7 +625,7 @@ Partial Public Class AjaxRequest
                                                             End If
 
                                                         End If
-                                                        sAppTitle = sAppTitle & " title='" & dtHoli.ToString("HH:mm", Globalization.CultureInfo.InvariantCulture) & " - " & StrConv(drConAppoint("ApBk_PtName") & "", VbStrConv.ProperCase)
+                                                        sAppTitle = sAppTitle & " title='" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & " - " & StrConv(drConAppoint("ApBk_PtName") & "", VbStrConv.ProperCase)
                                                         If IsDBNull(drConAppoint("NSC_Alias")) = False Then
                                                             sAppTitle = sAppTitle & " |[NS- " & drConAppoint("NSC_Alias") & "]"
                                                         End If
@@ -688,9 +688,9 @@ Partial Public Class AjaxRequest
                                                                 End If
                                                             End If
                                                             If TimeFormatCAS.Equals("24") Then
-                                                                sStatusVis = sStatusVis & "<span class='AppTime'>" & dtHoli.ToString("HH:mm", Globalization.CultureInfo.InvariantCulture) & "</span> - "
+                                                                sStatusVis = sStatusVis & "<span class='AppTime'>" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "</span> - "
                                                             Else
-                                                                sStatusVis = sStatusVis & "<span class='AppTime'>" & dtHoli.ToString("hh:mm tt", Globalization.CultureInfo.InvariantCulture) & "</span> - "
+                                                                sStatusVis = sStatusVis & "<span class='AppTime'>" & dtHoli.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & "</span> - "
                                                             End If
 
                                                             sStatusVis = sStatusVis & StrConv(drConAppoint("ApBk_PtName"), VbStrConv.ProperCase)
@@ -715,7 +715,7 @@ Partial Public Class AjaxRequest
                                                             If drConAppoint("ApBk_AppArrivalMark") = "N" Then
                                                                 Dim dDtmArrival As Date
 
-                                                                If objuserrights.Edit AndAlso Date.TryParseExact(SelectedDate.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture) & " " & dtHoli.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.AdjustToUniversal, dDtmArrival) Then
+                                                                If objuserrights.Edit AndAlso Date.TryParseExact(SelectedDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & " " & dtHoli.ToString("HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.AdjustToUniversal, dDtmArrival) Then
                                                                     If dDtmArrival >= Date.Now.AddDays(nGraceTimeDt1) Then
                                                                         sSlotClass = sSlotClass & " EditEvent"
                                                                     End If
@@ -746,10 +746,10 @@ Partial Public Class AjaxRequest
                                         Else
                                             sAppTitle = "data-date='" & drSch("datestring") & "'"
                                             sAppTitle = sAppTitle & " data-doc='" & drSch("DocCode") & "'"
-                                            sAppTitle = sAppTitle & " data-slot='" & dtHoli.ToString("HH:mm", Globalization.CultureInfo.InvariantCulture) & "'"
+                                            sAppTitle = sAppTitle & " data-slot='" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "'"
                                             sAppTitle = sAppTitle & " data-Sch='" & drSch("ScheduleCode") & "'"
                                             sAppTitle = sAppTitle & " data-mode='F'"
-                                            sAppTitle = sAppTitle & " id='divSlot" & SelectedDate.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & dtHoli.ToString("HHmm", Globalization.CultureInfo.InvariantCulture) & nPosition & "" & nSlotshead & "'"
+                                            sAppTitle = sAppTitle & " id='divSlot" & SelectedDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & dtHoli.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture) & nPosition & "" & nSlotshead & "'"
                                             sAppTitle = sAppTitle & " data-token='" & nPosition & "'"
                                             sAppTitle = sAppTitle & " data-serialno='" & nPositionCount & "'"
                                             If IsDBNull(drSch("OPDC_CODE")) = False Then
@@ -759,7 +759,7 @@ Partial Public Class AjaxRequest
                                             sSlotClass = "AppNewSlot gray WCPer "
 
                                             Dim dDtmArrival As Date
-                                            If objuserrights.Add AndAlso Date.TryParseExact(SelectedDate.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture) & " " & dtHoli.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.AdjustToUniversal, dDtmArrival) Then
+                                            If objuserrights.Add AndAlso Date.TryParseExact(SelectedDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & " " & dtHoli.ToString("HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.AdjustToUniversal, dDtmArrival) Then
                                                 If dDtmArrival >= Date.Now.AddDays(nGraceTimeDt1) Then
                                                     sSlotClass = sSlotClass & " NewEvent"
                                                     If objNewregistrationrights.Add = True Then
@@ -773,9 +773,9 @@ Partial Public Class AjaxRequest
                                             sbHTML.AppendLine("<div class='" & sSlotClass & "'  " & sAppTitle & ">")
                                             sbHTML.AppendLine("<span class='spnSerialno' style='color:#DCD2D2;'>" & nPositionCount & "</span>")
                                             If TimeFormatCAS.Equals("24") Then
-                                                sbHTML.AppendLine("<span>" & dtHoli.ToString("HH:mm", Globalization.CultureInfo.InvariantCulture) & "</span>")
+                                                sbHTML.AppendLine("<span>" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "</span>")
                                             Else
-                                                sbHTML.AppendLine("<span>" & dtHoli.ToString("hh:mm tt", Globalization.CultureInfo.InvariantCulture) & "</span>")
+                                                sbHTML.AppendLine("<span>" & dtHoli.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & "</span>")
                                             End If
 
                                             If IsDBNull(drSch("OPShort")) = False Then
@@ -822,7 +822,7 @@ Partial Public Class AjaxRequest
 
             sbHTML.AppendLine("<input type='hidden' id='txtCurPage' value='" & nCurrentPage & "'/>")
             sbHTML.AppendLine("<input type='hidden' id='txtPageCount' value='" & Math.Ceiling(nDoccnt / iAssignRoomCount) - 1 & "'/>")
-            sbHTML.AppendLine("<input type='hidden' id='txtCurDate' value='" & SelectedDate.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture) & "'/>")
+            sbHTML.AppendLine("<input type='hidden' id='txtCurDate' value='" & SelectedDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'/>")
 
             sbHTML.AppendLine("</div>")
 

@@ -15,6 +15,62 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "slno", ApBkSlNo)
         End Function
 
+        ''' <summary>
+        ''' The hospital's time format, its type and whether standby appointments show in the scheduler (Y or N).
+        ''' </summary>
+        Public Function getHospitalTimeFormatType() As String()
+            Dim dt As DataTable = _db.GetDataTable("SELECT HSC_TIMEFORMAT, HSC_TIMEFORMATTYPE, HSC_STANDBYCAS FROM HOSPITALSETTINGS")
+            If dt.Rows.Count = 0 Then Return New String() {"", "", ""}
+            Return New String() {dt.Rows(0)(0).ToString(), dt.Rows(0)(1).ToString(), dt.Rows(0)(2).ToString()}
+        End Function
+
+        ''' <summary>
+        ''' Appointments in hospital MhCode of the doctors sDoctors (codes separated by commas, -1 for all)
+        ''' from FromDate to ToDate, cancelled ones too, with their times as HHmm numbers and their date as dd/MM/yyyy.
+        ''' </summary>
+        Public Function GetAppointmentAsDt(ByVal sDoctors As String, ByVal FromDate As Date, ByVal ToDate As Date, ByVal MhCode As String) As DataTable
+            Return _db.GetDataTable("SELECT B.APBK_SLNO, B.APBK_DOCTORCODE, B.APBK_APPCANCEL, B.APBK_APPSTANDBY, B.APBK_APPFROM, B.APBK_APPTO, " &
+                "CAST(to_char(B.APBK_APPFROM, 'HH24MI') AS integer) AS APBK_APPNFROM, CAST(to_char(B.APBK_APPTO, 'HH24MI') AS integer) AS APBK_APPNTO, " &
+                "to_char(B.APBK_APPDATE, 'DD/MM/YYYY') AS APBK_CAPPDATE, B.APBK_LOCALHOSPITALCODE, B.APBK_APPREMARKS, B.APBK_PTNO, B.APBK_PTNAME, B.APBK_PTADDRESS, " &
+                "N.NSC_ALIAS, B.ADC_TELECONSULT, B.ADC_CONSULTFEE, B.APBK_APPARRIVALMARK, B.APBK_APPCONFIRM, B.APPTYPE, B.VSC_FOLLOWUP, P.PTC_PTTYPE AS PTTYPE, " &
+                "B.APBK_APPFROMMODULE, B.APBK_APPTOKEN, B.APBK_SESSIONCODE, B.OPDC_CODE FROM APPBOOKING B " &
+                "LEFT JOIN NURSESTATION N ON N.NS_CODE = B.NS_CODE LEFT JOIN PATIENT P ON P.PT_NO = B.APBK_PTNO " &
+                "WHERE B.MH_CODE = @mhcode AND (@doctors = '-1' OR B.APBK_DOCTORCODE = ANY(string_to_array(@doctors, ','))) " &
+                "AND CAST(B.APBK_APPDATE AS date) BETWEEN CAST(@fromdate AS date) AND CAST(@todate AS date) ORDER BY B.APBK_APPFROM, B.APBK_SLNO",
+                "mhcode", MhCode, "doctors", sDoctors, "fromdate", FromDate, "todate", ToDate)
+        End Function
+
+        ''' <summary>
+        ''' Leave on LeaveDate of the doctors sDoctors of hospital MhCode, one row a session on leave (every
+        ''' session for a leave without one), with the session times as HHmm numbers ST_TIME and EN_TIME.
+        ''' </summary>
+        Public Function GetDoctorsLeaveFortheDay(ByVal sDoctors As String, ByVal LeaveDate As Date, ByVal MhCode As String) As DataTable
+            Return _db.GetDataTable("SELECT L.DO_CODE, C.CS_CODE, L.DOC_REMARKS, C.CSN_STIME, C.CSN_ETIME, CAST(to_char(C.CSN_STIME, 'HH24MI') AS integer) AS ST_TIME, " &
+                "CAST(to_char(C.CSN_ETIME, 'HH24MI') AS integer) AS EN_TIME FROM DOCLEAVE L JOIN DOCTOR D ON D.DO_CODE = L.DO_CODE " &
+                "JOIN CONSULTSESSION C ON L.CS_CODE IS NULL OR C.CS_CODE = L.CS_CODE " &
+                "WHERE L.DO_DATE = CAST(@leavedate AS date) AND D.MH_CODE = @mhcode AND (@doctors = '-1' OR L.DO_CODE = ANY(string_to_array(@doctors, ',')))",
+                "leavedate", LeaveDate, "mhcode", MhCode, "doctors", sDoctors)
+        End Function
+
+        ''' <summary>
+        ''' Whether the doctor's scheduler shows standby appointments (DOC_SHOWSTANDBYAPP), for a doctor of hospital MhCode.
+        ''' </summary>
+        Public Function GetDrStandByappParam(ByVal DoCode As String, ByVal MhCode As String) As DataTable
+            Return _db.GetDataTable("SELECT DOC_SHOWSTANDBYAPP FROM DOCTOR WHERE DO_CODE = @docode AND MH_CODE = @mhcode", "docode", DoCode, "mhcode", MhCode)
+        End Function
+
+        Public Function GetHospitalHolidays(ByVal MhCode As String) As DataTable
+            Return _db.GetDataTable("SELECT HOD_DATE, HOC_DESC FROM HOSPHOLIDAY WHERE MH_CODE = @mhcode ORDER BY HOD_DATE", "mhcode", MhCode)
+        End Function
+
+        ''' <summary>
+        ''' The non-consulting weekdays (DOC_NONCON, e.g. SAT,SUN) of the doctors sDoctors of hospital MhCode.
+        ''' </summary>
+        Public Function GetNonConsultingDays(ByVal sDoctors As String, ByVal MhCode As String) As DataTable
+            Return _db.GetDataTable("SELECT DO_CODE, DOC_NONCON FROM VW_DOCTOR WHERE MH_CODE = @mhcode AND (@doctors = '-1' OR DO_CODE = ANY(string_to_array(@doctors, ',')))",
+                "mhcode", MhCode, "doctors", sDoctors)
+        End Function
+
     End Class
 
 End Namespace

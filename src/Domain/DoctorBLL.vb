@@ -1,3 +1,5 @@
+Imports Cylaza.Mediware.CAS.Core
+
 Namespace Cylaza.Mediware.CAS.Domain
 
     ''' <summary>
@@ -48,6 +50,18 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "WHERE D.DOC_HOD = 'Y' AND (@spcode = '' OR D.DP_CODE = @spcode) " &
                 "AND NOT EXISTS (SELECT 1 FROM unnest(string_to_array(@filter, ' ')) W(w) WHERE W.w <> '' AND D.DOC_NAME NOT ILIKE '%' || W.w || '%') ORDER BY D.DOC_NAME",
                 "spcode", SpCode, "filter", sFilter)
+        End Function
+
+        ''' <summary>
+        ''' The doctors meeting the criteria, on the fields DoCode, DocName and Speciality.
+        ''' </summary>
+        Public Function Retrieve(ByVal objCriteria As Criteria) As List(Of DoctorDto)
+            Dim lst As New List(Of DoctorDto)
+            For Each dr As DataRow In _db.GetDataTable("SELECT * FROM (SELECT D.DO_CODE AS DoCode, D.DOC_NAME AS DocName, COALESCE(P.DPC_DESC, '') AS Speciality " &
+                    "FROM DOCTOR D LEFT JOIN DEPARTMENT P ON P.DP_CODE = D.DP_CODE) X WHERE " & objCriteria.ToString() & " ORDER BY DocName").Rows
+                lst.Add(New DoctorDto With {.DoCode = dr("DoCode"), .DocName = dr("DocName"), .Speciality = dr("Speciality")})
+            Next
+            Return lst
         End Function
 
     End Class

@@ -15,6 +15,16 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "docode", DoCode, "ptno", PtNo)
         End Function
 
+        ''' <summary>
+        ''' How many special rights sRight of module sModule and type sType the user holds in hospital
+        ''' MhCode; a right is granted to a user code or to a user name.
+        ''' </summary>
+        Public Function GetUserRightsCount(ByVal MhCode As String, ByVal UserCode As String, ByVal UserName As String, ByVal sModule As String, ByVal sType As String, ByVal sRight As String) As Integer
+            Return _db.GetDataTable("SELECT COUNT(*) FROM USERSPECIALRIGHTS WHERE MH_CODE = @mhcode AND USR_USER IN (@uscode, @usname) " &
+                "AND USR_MODULE = @module AND USR_TYPE = @type AND USR_RIGHT = @right",
+                "mhcode", MhCode, "uscode", UserCode, "usname", UserName, "module", sModule, "type", sType, "right", sRight).Rows(0)(0)
+        End Function
+
     End Class
 
 End Namespace
