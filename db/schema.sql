@@ -557,3 +557,15 @@ CREATE TABLE USERSPECIALRIGHTS (        -- special rights, granted to a user cod
     USR_TYPE   varchar(10) NOT NULL,
     USR_RIGHT  varchar(50) NOT NULL
 );
+
+-- Token appointments: AjaxRequest.3.aspx.vb (AppToken_DayView), AjaxRequest.4.aspx.vb (AppToken_WeekView)
+CREATE TABLE DOCTOKENSETTINGS (         -- a doctor's token session
+    DO_CODE         varchar(20) NOT NULL,
+    MH_CODE         varchar(20) NOT NULL,
+    CS_CODE         varchar(20) NOT NULL,
+    SSN_ADVBOOK     integer NOT NULL,   -- tokens
+    SSN_ADVSTART    integer NOT NULL DEFAULT 1,   -- tokens below it are priority tokens
+    SSN_DURATION    integer,            -- minutes a token
+    DOD_CON_STARTDT timestamp,          -- consultation start, else the session's
+    PRIMARY KEY (DO_CODE, MH_CODE, CS_CODE)
+);

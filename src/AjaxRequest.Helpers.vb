@@ -38,4 +38,16 @@ Partial Public Class AjaxRequest
             "Confirmed: <span id='spnAppConfirmed'>" & nConfirmed & "</span> Standby: <span id='spnAppStandBy'>" & nStandBy & "</span></div>"
     End Function
 
+    ''' <summary>
+    ''' Whether the doctor consults on dDate in the hospital: not when its weekday (MON, TUE…) is
+    ''' among the doctor's non-consulting days in dtNonConsulting (rows of GetNonConsultingDays).
+    ''' </summary>
+    Private Function DoctorHaveConsultation(ByVal DoCode As String, ByVal dDate As Date, ByVal Hospital As String, ByVal dtNonConsulting As DataTable) As Boolean
+        Dim sDay As String = dDate.ToString("ddd", System.Globalization.CultureInfo.InvariantCulture).ToUpper()
+        For Each dr As DataRow In dtNonConsulting.Select("[DO_CODE]='" & DoCode.Replace("'", "''") & "' AND [MH_CODE]='" & Hospital.Replace("'", "''") & "'")
+            If dr("DOC_NONCON").ToString().ToUpper().Contains(sDay) Then Return False
+        Next
+        Return True
+    End Function
+
 End Class

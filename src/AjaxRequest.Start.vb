@@ -106,6 +106,10 @@ Partial Public Class AjaxRequest
                 AppDayView(Request("Hospital"), Request("sDate"), Request("sDoctors"), RequestValue("nCurrentPage", "0"), RequestValue("nDisplayCount", "7"), RequestValue("bShowScheduledDoctors", "True"), RequestValue("TimeFormatCAS", ""))
             Case "AppWeekView"
                 AppWeekView(Request("Hospital"), Request("sDate"), Request("sDoctors"), RequestValue("nCurrentPage", "0"), RequestValue("TimeFormatCAS", ""))
+            Case "AppToken_DayView"
+                AppToken_DayView(Request("Hospital"), Request("sDate"), Request("sDoctors"), RequestValue("nCurrentPage", "0"), RequestValue("nDisplayCount", "7"), RequestValue("bShowScheduledDoctors", "True"))
+            Case "AppToken_WeekView"
+                AppToken_WeekView(Request("Hospital"), Request("sDate"), Request("sDoctors"), RequestValue("nCurrentPage", "0"))
         End Select
     End Sub
 

@@ -67,8 +67,21 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' The non-consulting weekdays (DOC_NONCON, e.g. SAT,SUN) of the doctors sDoctors of hospital MhCode.
         ''' </summary>
         Public Function GetNonConsultingDays(ByVal sDoctors As String, ByVal MhCode As String) As DataTable
-            Return _db.GetDataTable("SELECT DO_CODE, DOC_NONCON FROM VW_DOCTOR WHERE MH_CODE = @mhcode AND (@doctors = '-1' OR DO_CODE = ANY(string_to_array(@doctors, ',')))",
+            Return _db.GetDataTable("SELECT DO_CODE, MH_CODE, DOC_NONCON FROM VW_DOCTOR WHERE MH_CODE = @mhcode AND (@doctors = '-1' OR DO_CODE = ANY(string_to_array(@doctors, ',')))",
                 "mhcode", MhCode, "doctors", sDoctors)
+        End Function
+
+        ''' <summary>
+        ''' The token sessions in hospital MhCode of the doctors sDoctors (codes separated by commas, -1 for
+        ''' all), of the session CsCode only unless it is empty: tokens (SSN_ADVBOOK), first non-priority
+        ''' token (SSN_ADVSTART), minutes a token (SSN_DURATION) and start, in session order.
+        ''' </summary>
+        Public Function GetDocTokenSettings(ByVal sDoctors As String, ByVal MhCode As String, ByVal CsCode As String) As DataTable
+            Return _db.GetDataTable("SELECT T.DO_CODE, D.DOC_NAME, T.CS_CODE, C.CSC_DESC, C.CSN_STIME, T.SSN_ADVBOOK, T.SSN_ADVSTART, T.SSN_DURATION, T.DOD_CON_STARTDT " &
+                "FROM DOCTOKENSETTINGS T JOIN DOCTOR D ON D.DO_CODE = T.DO_CODE JOIN CONSULTSESSION C ON C.CS_CODE = T.CS_CODE " &
+                "WHERE T.MH_CODE = @mhcode AND (@cscode = '' OR T.CS_CODE = @cscode) AND (@doctors = '-1' OR T.DO_CODE = ANY(string_to_array(@doctors, ','))) " &
+                "ORDER BY D.DOC_NAME, CAST(C.CSN_STIME AS time)",
+                "mhcode", MhCode, "cscode", CsCode, "doctors", sDoctors)
         End Function
 
     End Class

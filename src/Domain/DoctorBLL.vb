@@ -52,13 +52,27 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "spcode", SpCode, "filter", sFilter)
         End Function
 
+        Private Const DoctorDtoQuery As String = "SELECT * FROM (SELECT D.DO_CODE AS DoCode, D.DOC_NAME AS DocName, COALESCE(P.DPC_DESC, '') AS Speciality " &
+            "FROM DOCTOR D LEFT JOIN DEPARTMENT P ON P.DP_CODE = D.DP_CODE) X WHERE "
+
         ''' <summary>
         ''' The doctors meeting the criteria, on the fields DoCode, DocName and Speciality.
         ''' </summary>
         Public Function Retrieve(ByVal objCriteria As Criteria) As List(Of DoctorDto)
+            Return ToDoctorList(_db.GetDataTable(DoctorDtoQuery & objCriteria.ToString() & " ORDER BY DocName"))
+        End Function
+
+        ''' <summary>
+        ''' The doctors sDoctors (codes separated by commas, -1 for all) that have token sessions, by name.
+        ''' </summary>
+        Public Function GetDoctorHaveAppCession(ByVal sDoctors As String) As List(Of DoctorDto)
+            Return ToDoctorList(_db.GetDataTable(DoctorDtoQuery & "DoCode IN (SELECT DO_CODE FROM DOCTOKENSETTINGS) " &
+                "AND (@doctors = '-1' OR DoCode = ANY(string_to_array(@doctors, ','))) ORDER BY DocName", "doctors", sDoctors))
+        End Function
+
+        Private Function ToDoctorList(ByVal dt As DataTable) As List(Of DoctorDto)
             Dim lst As New List(Of DoctorDto)
-            For Each dr As DataRow In _db.GetDataTable("SELECT * FROM (SELECT D.DO_CODE AS DoCode, D.DOC_NAME AS DocName, COALESCE(P.DPC_DESC, '') AS Speciality " &
-                    "FROM DOCTOR D LEFT JOIN DEPARTMENT P ON P.DP_CODE = D.DP_CODE) X WHERE " & objCriteria.ToString() & " ORDER BY DocName").Rows
+            For Each dr As DataRow In dt.Rows
                 lst.Add(New DoctorDto With {.DoCode = dr("DoCode"), .DocName = dr("DocName"), .Speciality = dr("Speciality")})
             Next
             Return lst
