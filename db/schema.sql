@@ -16,7 +16,8 @@ CREATE TABLE DOCTOR (
     DOC_EMAIL  varchar(100),
     DOC_QUAL   varchar(100),
     DOC_REGNO  varchar(50),
-    DOC_HOD    varchar(1) NOT NULL DEFAULT 'N'   -- head of the department
+    DOC_HOD    varchar(1) NOT NULL DEFAULT 'N',  -- head of the department
+    DOC_SHOWSTANDBYAPP varchar(1)         -- Y: the scheduler shows standby appointments
 );
 
 CREATE VIEW VW_DOCTOR AS SELECT DO_CODE, DOC_NAME, DP_CODE, MH_CODE, DOC_NONCON FROM DOCTOR;
@@ -24,6 +25,8 @@ CREATE VIEW VW_DOCTOR AS SELECT DO_CODE, DOC_NAME, DP_CODE, MH_CODE, DOC_NONCON 
 CREATE TABLE DOCLEAVE (
     DO_CODE   varchar(20) NOT NULL,
     DO_DATE   date NOT NULL,
+    CS_CODE   varchar(20),              -- session on leave; none: every session
+    DOC_REMARKS varchar(500),
     PRIMARY KEY (DO_CODE, DO_DATE)
 );
 
@@ -110,7 +113,26 @@ CREATE TABLE APPBOOKING (
     APBK_EDITEDBY        varchar(20),
     APBK_CANCELLEDBY     varchar(20),
     APBK_CANCELLEDDATE   timestamp,
-    APBK_APPCANCELREMARK varchar(500)
+    APBK_APPCANCELREMARK varchar(500),
+    APBK_DOCTORCODE      varchar(20),
+    MH_CODE              varchar(20),
+    APBK_APPFROM         timestamp,
+    APBK_APPTO           timestamp,
+    APBK_APPSTANDBY      varchar(1) NOT NULL DEFAULT 'N',
+    APBK_APPARRIVALMARK  varchar(1) NOT NULL DEFAULT 'N',
+    APBK_APPCONFIRM      varchar(1) NOT NULL DEFAULT 'N',
+    APBK_APPREMARKS      varchar(500),
+    APBK_PTADDRESS       varchar(500),
+    APBK_LOCALHOSPITALCODE varchar(20),
+    APBK_APPFROMMODULE   varchar(2),        -- WP, PP (patient portal), MM
+    APBK_APPTOKEN        integer,
+    APBK_SESSIONCODE     varchar(20),
+    APPTYPE              varchar(1) NOT NULL DEFAULT 'A',
+    ADC_TELECONSULT      varchar(1) NOT NULL DEFAULT 'N',
+    ADC_CONSULTFEE       varchar(1) NOT NULL DEFAULT 'N',
+    VSC_FOLLOWUP         varchar(1) NOT NULL DEFAULT 'N',
+    OPDC_CODE            varchar(20),
+    NS_CODE              varchar(20)
 );
 
 CREATE TABLE OPREFERENCE (              -- a visit referred by another doctor
@@ -212,7 +234,8 @@ CREATE TABLE DIETGROUPCOMB (
 CREATE TABLE NURSESTATION (
     NS_CODE   varchar(20) PRIMARY KEY,
     NSC_DESC  varchar(200) NOT NULL,
-    OU_CODE   varchar(20) NOT NULL      -- outlet
+    OU_CODE   varchar(20) NOT NULL,     -- outlet
+    NSC_ALIAS varchar(20)
 );
 
 CREATE TABLE ROOM (
@@ -343,7 +366,10 @@ CREATE TABLE HOSPITALSETTINGS (
     HSN_DISCHARGEHOURS      integer NOT NULL DEFAULT 0,        -- hours a discharged in-patient stays listed
     HSC_HIDEDRHOMEPAGEDATA  varchar(1) NOT NULL DEFAULT 'N',
     HSC_SHOWADMITDATEINLIST varchar(1) NOT NULL DEFAULT 'N',
-    HSC_SHOWNSIPLIST        varchar(1) NOT NULL DEFAULT 'N'
+    HSC_SHOWNSIPLIST        varchar(1) NOT NULL DEFAULT 'N',
+    HSC_TIMEFORMAT     varchar(10),
+    HSC_TIMEFORMATTYPE varchar(10),
+    HSC_STANDBYCAS     varchar(1)         -- Y: standby appointments show in the scheduler
 );
 
 CREATE TABLE DOCTORSETTINGS (
@@ -666,4 +692,78 @@ CREATE TABLE GYNECOLOGY (
     LOCALEXAM varchar(2000), PLAN_TREATMENT varchar(2000), OTHER_REPORTS varchar(2000), US_FINDINGS varchar(2000),
     DM varchar(200), HT varchar(200), MALIGNANCY varchar(200), FH_OTHERS varchar(2000),
     BLOOD_DISORDER varchar(200), BLOOD_GROUP varchar(10), RH varchar(10), SMOKING varchar(200), SH_OTHERS varchar(2000)
+-- Appointment scheduler: ajaxrequest.aspx.vb (AppDayView), AjaxRequest.2.aspx.vb (AppWeekView)
+CREATE TABLE CONSULTSESSION (           -- consulting sessions; only the time of day counts
+    CS_CODE   varchar(20) PRIMARY KEY,
+    CSC_DESC  varchar(100) NOT NULL,
+    CSN_STIME timestamp NOT NULL,
+    CSN_ETIME timestamp NOT NULL
+);
+
+CREATE TABLE OPDCONSULTTYPE (
+    OPDC_CODE  varchar(20) PRIMARY KEY,
+    OPDC_SHORT varchar(10),
+    OPDC_DESC  varchar(100)
+);
+
+CREATE TABLE DOCSCHEDULE (              -- a doctor's session on the days from and to
+    SCH_CODE         varchar(20) PRIMARY KEY,
+    DO_CODE          varchar(20) NOT NULL,
+    MH_CODE          varchar(20) NOT NULL,
+    CS_CODE          varchar(20) NOT NULL,
+    SCD_FROMDATE     date NOT NULL,
+    SCD_TODATE       date NOT NULL,
+    SCN_SLOTDURATION integer NOT NULL,  -- minutes
+    SCC_TITLE        varchar(100),
+    SCT_BREAKSTART   time,
+    SCT_BREAKEND     time,
+    OPDC_CODE        varchar(20)
+);
+
+CREATE TABLE APPBLOCK (                 -- blocked appointment slots, by time or by token
+    APBLK_NO        integer PRIMARY KEY,
+    MH_CODE         varchar(20) NOT NULL,
+    AB_DOCTORCODE   varchar(20) NOT NULL,
+    AB_SESSIONCODE  varchar(20),
+    AB_APPFROM      timestamp NOT NULL,
+    AB_APPTO        timestamp NOT NULL,
+    APN_FROMTOKEN   integer,
+    APN_TOTOKEN     integer,
+    AB_BLOCKREMARKS varchar(500)
+);
+
+CREATE TABLE HOSPHOLIDAY (
+    MH_CODE   varchar(20) NOT NULL,
+    HOD_DATE  timestamp NOT NULL,
+    HOC_DESC  varchar(200)
+);
+
+CREATE TABLE USERRIGHTS (               -- a user's rights (Y or N) on a screen of an application
+    US_CODE     varchar(20) NOT NULL,
+    URC_APPCODE varchar(10) NOT NULL,
+    URC_MENU    varchar(100) NOT NULL,
+    MH_CODE     varchar(20) NOT NULL,
+    URC_ADD     varchar(1) NOT NULL DEFAULT 'N',
+    URC_EDIT    varchar(1) NOT NULL DEFAULT 'N',
+    URC_DELETE  varchar(1) NOT NULL DEFAULT 'N'
+);
+
+CREATE TABLE USERSPECIALRIGHTS (        -- special rights, granted to a user code or a user name
+    MH_CODE    varchar(20) NOT NULL,
+    USR_USER   varchar(100) NOT NULL,
+    USR_MODULE varchar(10) NOT NULL,
+    USR_TYPE   varchar(10) NOT NULL,
+    USR_RIGHT  varchar(50) NOT NULL
+);
+
+-- Token appointments: AjaxRequest.3.aspx.vb (AppToken_DayView), AjaxRequest.4.aspx.vb (AppToken_WeekView)
+CREATE TABLE DOCTOKENSETTINGS (         -- a doctor's token session
+    DO_CODE         varchar(20) NOT NULL,
+    MH_CODE         varchar(20) NOT NULL,
+    CS_CODE         varchar(20) NOT NULL,
+    SSN_ADVBOOK     integer NOT NULL,   -- tokens
+    SSN_ADVSTART    integer NOT NULL DEFAULT 1,   -- tokens below it are priority tokens
+    SSN_DURATION    integer,            -- minutes a token
+    DOD_CON_STARTDT timestamp,          -- consultation start, else the session's
+    PRIMARY KEY (DO_CODE, MH_CODE, CS_CODE)
 );

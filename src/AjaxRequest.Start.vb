@@ -114,6 +114,14 @@ Partial Public Class AjaxRequest
                 EMR_InfertilitySummary(Request("ptno"), Request("VisitNo"), Request("opnkey"), Request("docode"))
             Case "EMR_GynecSummary"
                 EMR_GynecSummary(Request("ptno"), Request("VisitNo"), Request("opnkey"), Request("docode"))
+            Case "AppDayView"
+                AppDayView(Request("Hospital"), Request("sDate"), Request("sDoctors"), RequestValue("nCurrentPage", "0"), RequestValue("nDisplayCount", "7"), RequestValue("bShowScheduledDoctors", "True"), RequestValue("TimeFormatCAS", ""))
+            Case "AppWeekView"
+                AppWeekView(Request("Hospital"), Request("sDate"), Request("sDoctors"), RequestValue("nCurrentPage", "0"), RequestValue("TimeFormatCAS", ""))
+            Case "AppToken_DayView"
+                AppToken_DayView(Request("Hospital"), Request("sDate"), Request("sDoctors"), RequestValue("nCurrentPage", "0"), RequestValue("nDisplayCount", "7"), RequestValue("bShowScheduledDoctors", "True"))
+            Case "AppToken_WeekView"
+                AppToken_WeekView(Request("Hospital"), Request("sDate"), Request("sDoctors"), RequestValue("nCurrentPage", "0"))
         End Select
     End Sub
 

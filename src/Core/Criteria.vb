@@ -1,28 +1,21 @@
 Namespace Cylaza.Mediware.CAS.Core
 
     ''' <summary>
-    ''' Conditions for a BLL's Retrieve, each on a DTO property: the operator, the value as SQL
-    ''' text (quoted by the caller, e.g. 'D1','D2' for IN) and the word joining it to the
-    ''' condition before (empty: AND).
+    ''' Conditions of a Retrieve, each a field, an operator and a value written as SQL; they are
+    ''' joined by the word given with each, AND when it is empty. The value list of IN goes in brackets.
     ''' </summary>
     Public Class Criteria
 
-        Public ReadOnly Property Items As New List(Of String())
+        Private ReadOnly _sql As New System.Text.StringBuilder()
 
-        Public Sub Add(ByVal FieldName As String, ByVal sOperator As String, ByVal sValue As String, ByVal sJoin As String)
-            Items.Add({FieldName, sOperator, sValue, sJoin})
+        Public Sub Add(ByVal sField As String, ByVal sOperator As String, ByVal sValue As String, ByVal sJoin As String)
+            If _sql.Length > 0 Then _sql.Append(" " & If(sJoin = "", "AND", sJoin) & " ")
+            _sql.Append(sField & " " & sOperator & " " & If(sOperator.ToUpper().EndsWith("IN"), "(" & sValue & ")", sValue))
         End Sub
 
-        ''' <summary>
-        ''' The conditions as SQL, each property named by its column in Columns; empty without any.
-        ''' </summary>
-        Public Function ToSql(ByVal Columns As Dictionary(Of String, String)) As String
-            Dim sb As New System.Text.StringBuilder()
-            For Each item As String() In Items
-                If sb.Length > 0 Then sb.Append(" " & If(item(3) = "", "AND", item(3)) & " ")
-                sb.Append(Columns(item(0)) & " " & item(1) & If(item(1).ToUpper() = "IN", " (" & item(2) & ")", " " & item(2)))
-            Next
-            Return sb.ToString()
+        ''' <summary>The conditions as a WHERE clause body; no condition gives 1 = 1.</summary>
+        Public Overrides Function ToString() As String
+            Return If(_sql.Length = 0, "1 = 1", _sql.ToString())
         End Function
 
     End Class

@@ -52,16 +52,28 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "spcode", SpCode, "filter", sFilter)
         End Function
 
+        Private Const DoctorDtoQuery As String = "SELECT * FROM (SELECT D.DO_CODE AS DoCode, D.DOC_NAME AS DocName, COALESCE(P.DPC_DESC, '') AS Speciality " &
+            "FROM DOCTOR D LEFT JOIN DEPARTMENT P ON P.DP_CODE = D.DP_CODE) X WHERE "
+
         ''' <summary>
-        ''' The doctors meeting the criteria (on DoCode, DocName, Speciality), by name; the
-        ''' speciality is the doctor's department.
+        ''' The doctors meeting the criteria, on the fields DoCode, DocName and Speciality.
         ''' </summary>
         Public Function Retrieve(ByVal objCriteria As Criteria) As List(Of DoctorDto)
-            Dim sCondition As String = objCriteria.ToSql(New Dictionary(Of String, String) From {{"DoCode", "D.DO_CODE"}, {"DocName", "D.DOC_NAME"}, {"Speciality", "P.DPC_DESC"}})
+            Return ToDoctorList(_db.GetDataTable(DoctorDtoQuery & objCriteria.ToString() & " ORDER BY DocName"))
+        End Function
+
+        ''' <summary>
+        ''' The doctors sDoctors (codes separated by commas, -1 for all) that have token sessions, by name.
+        ''' </summary>
+        Public Function GetDoctorHaveAppCession(ByVal sDoctors As String) As List(Of DoctorDto)
+            Return ToDoctorList(_db.GetDataTable(DoctorDtoQuery & "DoCode IN (SELECT DO_CODE FROM DOCTOKENSETTINGS) " &
+                "AND (@doctors = '-1' OR DoCode = ANY(string_to_array(@doctors, ','))) ORDER BY DocName", "doctors", sDoctors))
+        End Function
+
+        Private Function ToDoctorList(ByVal dt As DataTable) As List(Of DoctorDto)
             Dim lst As New List(Of DoctorDto)
-            For Each dr As DataRow In _db.GetDataTable("SELECT D.DO_CODE, D.DOC_NAME, COALESCE(P.DPC_DESC, '') AS DPC_DESC FROM DOCTOR D LEFT JOIN DEPARTMENT P ON P.DP_CODE = D.DP_CODE" &
-                    If(sCondition = "", "", " WHERE " & sCondition) & " ORDER BY D.DOC_NAME").Rows
-                lst.Add(New DoctorDto With {.DoCode = dr("DO_CODE"), .DocName = dr("DOC_NAME"), .Speciality = dr("DPC_DESC")})
+            For Each dr As DataRow In dt.Rows
+                lst.Add(New DoctorDto With {.DoCode = dr("DoCode"), .DocName = dr("DocName"), .Speciality = dr("Speciality")})
             Next
             Return lst
         End Function
