@@ -692,6 +692,8 @@ CREATE TABLE GYNECOLOGY (
     LOCALEXAM varchar(2000), PLAN_TREATMENT varchar(2000), OTHER_REPORTS varchar(2000), US_FINDINGS varchar(2000),
     DM varchar(200), HT varchar(200), MALIGNANCY varchar(200), FH_OTHERS varchar(2000),
     BLOOD_DISORDER varchar(200), BLOOD_GROUP varchar(10), RH varchar(10), SMOKING varchar(200), SH_OTHERS varchar(2000)
+);
+
 -- Appointment scheduler: ajaxrequest.aspx.vb (AppDayView), AjaxRequest.2.aspx.vb (AppWeekView)
 CREATE TABLE CONSULTSESSION (           -- consulting sessions; only the time of day counts
     CS_CODE   varchar(20) PRIMARY KEY,
