@@ -216,7 +216,10 @@ CREATE TABLE PROCEDUREMASTER (
     PD_INACTIVE varchar(1) NOT NULL DEFAULT 'N',
     DP_CODE     varchar(20),
     PDC_NURSEPROC varchar(1) NOT NULL DEFAULT 'N',
-    PDC_ALIASNAME varchar(60)
+    PDC_ALIASNAME varchar(60),
+    PDC_REPTYPE varchar(1) NOT NULL DEFAULT 'N',   -- how its result is reported: N/I/X a value, F free form, R scanned, M/C/L/P culture, ...
+    PG_CODE     varchar(20),                       -- procedure group
+    PDN_ORDER   integer NOT NULL DEFAULT 0
 );
 
 CREATE TABLE PROCFAVOURITE (
@@ -344,7 +347,9 @@ CREATE TABLE BILLMAST (
     BMC_STATUS varchar(20) NOT NULL DEFAULT 'Billed',
     PRD_DATE   timestamp,                -- prescribed on
     BMD_DATE   timestamp NOT NULL,       -- billed on
-    BMD_COLL   timestamp                 -- sample collected on
+    BMD_COLL   timestamp,                -- sample collected on
+    BMC_DOCVIEWREMARKS  varchar(500),    -- doctor's remarks on viewing the results
+    BMC_PTINFORMREMARKS varchar(500)     -- remarks on informing the patient
 );
 
 CREATE TABLE TESTRESULT (
@@ -354,7 +359,22 @@ CREATE TABLE TESTRESULT (
     TSC_RESULT    varchar(500),
     TSC_FLAG      varchar(1) NOT NULL DEFAULT 'N',   -- N normal, A abnormal, P panic
     TSD_CHECKDATE timestamp,             -- completed on
-    TSC_DOCVIEWED varchar(1) NOT NULL DEFAULT 'N'
+    TSC_DOCVIEWED varchar(1) NOT NULL DEFAULT 'N',
+    BMC_CNT       integer NOT NULL DEFAULT 1,        -- line of the bill
+    TSN_RESULT    numeric,               -- a numeric result, with its normal range
+    TSN_FROM_NORM numeric,
+    TSN_TO_NORM   numeric,
+    TSC_NORMAL    varchar(200),          -- normal value of a text result
+    TSC_UNITS     varchar(50),
+    TSC_RESULTSYMBOL varchar(10),
+    TSC_REMARKS   varchar(500),
+    TSC_ADVICE    varchar(500),
+    TSC_CHECKED   varchar(1) NOT NULL DEFAULT 'Y',   -- P provisional
+    TSC_RESULTHIDE varchar(1) NOT NULL DEFAULT 'N',  -- Y shown to the ordering doctor only
+    TSC_RESULTTEXT text,                 -- free-form or scanned result (RTF or text)
+    TSC_RESULTINFILE varchar(1) NOT NULL DEFAULT 'N', -- Y the scanned result is a file
+    TSC_RESULTFILEPATH varchar(500),
+    TSC_RESULTFILENAME varchar(200)
 );
 
 -- EMR look-ups
@@ -465,4 +485,101 @@ CREATE TABLE IPINVESTIGATION (
     PD_CODE     varchar(20) NOT NULL,
     IID_REQDATE timestamp NOT NULL,
     IIC_REMARKS varchar(500)
+);
+
+-- AjaxRequest_Nursing.vb: laboratory results by kind, each on a line (BMC_SLNO, BMC_CNT) of a bill
+CREATE TABLE PROCGROUP (
+    PG_CODE   varchar(20) PRIMARY KEY,
+    PGC_DESC  varchar(200) NOT NULL,
+    PGN_ORDER integer NOT NULL DEFAULT 0
+);
+
+CREATE TABLE IMMNORMALVALUE (           -- normal values of a test reported with several ranges
+    PD_CODE          varchar(20) NOT NULL,
+    IMN_ORDER        integer NOT NULL DEFAULT 0,
+    IMM_NORMVAL_DESC varchar(200),
+    IMM_NORMVAL_FROM numeric NOT NULL DEFAULT 0,
+    IMM_NORMVAL_TO   numeric NOT NULL DEFAULT 0
+);
+
+CREATE TABLE GTTRESULT (                -- glucose tolerance
+    BMC_SLNO   varchar(20) NOT NULL,
+    BMC_CNT    integer NOT NULL,
+    GTN_ORDER  integer NOT NULL,
+    GTC_DESC   varchar(100),
+    GTC_FAST   varchar(20),
+    GTC_UNIT   varchar(20),
+    GTC_NORMAL varchar(50),
+    GTC_URINE  varchar(20),
+    GTC_URUNIT varchar(20)
+);
+
+CREATE TABLE DIFFCOUNT (                -- differential count
+    BMC_SLNO   varchar(20) NOT NULL,
+    BMC_CNT    integer NOT NULL,
+    DCC_NEUTRO varchar(10), DCC_LYMPH varchar(10), DCC_EOSIN varchar(10), DCC_MONO varchar(10), DCC_BASO varchar(10),
+    DCC_BLAST varchar(10), DCC_PMYELO varchar(10), DCC_MYELO varchar(10), DCC_MMYELO varchar(10), DCC_OTHERS varchar(100)
+);
+
+CREATE TABLE MICRORESULT (              -- culture: investigation, specimen, organisms and their growth
+    BMC_SLNO  varchar(20) NOT NULL,
+    BMC_CNT   integer NOT NULL,
+    MIC_DESC  varchar(200),
+    SMC_DESC  varchar(200),
+    ORC_DESC1 varchar(200), ORC_DESC2 varchar(200), ORC_DESC3 varchar(200), ORC_DESC4 varchar(200),
+    GRC_DESC1 varchar(100), GRC_DESC2 varchar(100), GRC_DESC3 varchar(100), GRC_DESC4 varchar(100)
+);
+
+CREATE TABLE MICROSENSITIVITY (         -- an antibiotic's sensitivity for each organism
+    BMC_SLNO      varchar(20) NOT NULL,
+    BMC_CNT       integer NOT NULL,
+    ANC_DESC      varchar(200) NOT NULL,
+    MRC_SEN1 varchar(5), MRC_SEN2 varchar(5), MRC_SEN3 varchar(5), MRC_SEN4 varchar(5),
+    ANC_MINIMUM   varchar(20),          -- minimum zone
+    MRC_OPINION   varchar(500),
+    MRC_ANTITAKEN varchar(1),
+    DOZE          varchar(50),
+    DURATION      varchar(50)
+);
+
+CREATE TABLE HISTOPATHOLOGY (
+    BMC_SLNO           varchar(20) NOT NULL,
+    TSC_MAIN_PDCODESUB varchar(20) NOT NULL,   -- the procedure reported
+    HPC_SPECIMEN       varchar(20) NOT NULL,
+    HPD_RECVD          timestamp,
+    HPD_REPORTON       timestamp,
+    HPC_SITETAKEN      varchar(500),
+    HPC_CLINICAL       varchar(4000),
+    HPC_DIAGNOSIS      varchar(4000),
+    HPC_HISTORY        varchar(4000),   -- gross description
+    HPC_MICROSCOPIC    varchar(4000),
+    HDC_COMMENT        varchar(4000)
+);
+
+CREATE TABLE SEMENANALYSIS (
+    BMC_SLNO varchar(20) NOT NULL,
+    BMC_CNT  integer NOT NULL,
+    COLOUR varchar(50), VOLUME varchar(50), REACTION varchar(50), ODOUR varchar(50), LIQUIFICATION varchar(50), VISCOSITY varchar(50),
+    ACT_MOTLE_FIRST varchar(20), ACT_MOTLE_SECOND varchar(20), SLUG_MOTLE_FIRST varchar(20), SLUG_MOTLE_SECOND varchar(20),
+    NON_MOTLE_FIRST varchar(20), NON_MOTLE_SECOND varchar(20),
+    NORMAL_FORMS varchar(20), ABNORMAL_FORMS varchar(20), GIANT_HEAD varchar(20), MICRO_HEAD varchar(20), DOUBLE_HEAD varchar(20),
+    LONG_NECK varchar(20), LONG_BIFID_TAIL varchar(20),
+    PUS_CELLS varchar(20), PUC_CELLS_UNIT varchar(20), PUC_CELLS_NORMAL varchar(50), RBCS varchar(20), RBCS_UNIT varchar(20), RBCS_NORMAL varchar(50),
+    PARASITES varchar(20), PARASITES_UNIT varchar(20), PARASITES_NORMAL varchar(50), EPITH_CELLS varchar(20), EPITH_CELLS_UNIT varchar(20),
+    EPITH_CELLS_NORMAL varchar(50), IMMATURE_CELLS varchar(20), APPROX_SPERM varchar(20), APRX_SPERM_UNIT varchar(20), APRX_SPERM_NORMAL varchar(50),
+    ABS_SPERM_COUNT varchar(20), ABS_SPERM_UNIT varchar(20), ABS_SPERM_NORMAL varchar(50), FRUCT_ESTIMATION varchar(20), FRUCT_ESTIMATION_NORMAL varchar(50)
+);
+
+CREATE TABLE STOOLRESULT (
+    BMC_SLNO varchar(20) NOT NULL,
+    BMC_CNT  integer NOT NULL,
+    SRC_PUS varchar(50), SRC_RBC varchar(50), SRC_OVA varchar(50), SRC_CYST varchar(50), SRC_TRUPO varchar(50),
+    SRC_OTHERS varchar(200), SRC_OCCULT varchar(50)
+);
+
+CREATE TABLE URINEMICRO (               -- urine microscopy
+    BMC_SLNO varchar(20) NOT NULL,
+    BMC_CNT  integer NOT NULL,
+    URC_PUS varchar(50), URC_RBC varchar(50), URC_EPITH varchar(50), URC_CRYSTAL varchar(50), URC_CAST varchar(50), URC_PARASITE varchar(50),
+    REMARKS varchar(500)
 );

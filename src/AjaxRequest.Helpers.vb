@@ -16,4 +16,51 @@ Partial Public Class AjaxRequest
         End Select
     End Function
 
+    ''' <summary>
+    ''' Closes the results table (div, table, tbody) that rows of value results (report types N, I, X)
+    ''' were written into, if any (iRow rows); iRow goes back to 0 so that the next such row opens one.
+    ''' </summary>
+    Private Function NIXString(ByRef iRow As Integer) As String
+        If iRow = 0 Then Return ""
+        iRow = 0
+        Return "</tbody></table></div>"
+    End Function
+
+    ''' <summary>
+    ''' The title of a result written as a report: the test's name and date, its group as the tooltip;
+    ''' written once for a procedure (sPdHeader keeps the procedure last titled).
+    ''' </summary>
+    Private Function Categorize(ByRef sPdHeader As String, ByVal sPdCode As String, ByVal sGroup As Object, ByVal dDate As Object, ByVal sTestName As Object) As String
+        If sPdHeader = sPdCode Then Return ""
+        sPdHeader = sPdCode
+        Return "<div class='Items' title='" & HttpUtility.HtmlAttributeEncode(Convert.ToString(sGroup)) & "'>" & Convert.ToString(sTestName) & " - " &
+            CDate(dDate).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "</div>"
+    End Function
+
+    ''' <summary>
+    ''' Line breaks (CR LF, CR or LF) as HTML line breaks.
+    ''' </summary>
+    Private Function NL2BR(ByVal sText As String) As String
+        Return sText.Replace(vbCrLf, "<br/>").Replace(vbCr, "<br/>").Replace(vbLf, "<br/>")
+    End Function
+
+    ''' <summary>
+    ''' An RTF result as HTML (bHtml; as a whole page with bFullDocument) or as text, a line for each
+    ''' paragraph; the conversion is RtfPipe's. Anything that is not RTF is returned as it is.
+    ''' </summary>
+    Private Function ConvertRtfToText(ByVal sRtf As String, ByVal bHtml As Boolean, ByVal bFullDocument As Boolean) As String
+        If Not sRtf.TrimStart().StartsWith("{\rtf") Then Return sRtf
+        Dim settings As New RtfPipe.RtfHtmlSettings()
+        If bFullDocument Then settings = settings.WithFullDocument()
+        If bHtml Then Return RtfPipe.Rtf.ToHtml(sRtf, settings)
+        Dim doc As New System.Xml.Linq.XDocument()
+        Using writer As System.Xml.XmlWriter = doc.CreateWriter()
+            RtfPipe.Rtf.ToHtml(sRtf, writer, settings)
+        End Using
+        For Each br As System.Xml.Linq.XElement In doc.Descendants().Where(Function(e) e.Name.LocalName = "br").ToList()
+            br.ReplaceWith(vbCrLf)
+        Next
+        Return String.Join(vbCrLf, doc.Descendants().Where(Function(e) e.Name.LocalName = "p").Select(Function(e) e.Value))
+    End Function
+
 End Class

@@ -102,6 +102,8 @@ Partial Public Class AjaxRequest
                 Response.Write(LD_SetMHCode(Request("MHCode"), Request("CNRCode"), Request("countername")))
             Case "DT_LoadDietSummary"
                 DT_LoadDietSummary(Request("sPatientNo"), Request("VisitIpNo"), Request("OPIP"))
+            Case "LoadLabResult"
+                LoadLabResult(Request("hidFdte"), Request("hidTdte"))
         End Select
     End Sub
 

@@ -5,7 +5,7 @@ Imports System.Net.Mail
 Imports System.Text
 Imports System.Data.SqlClient
 
-Imports Cylaza.Sysatro.CAS.Domain
+Imports Cylaza.Mediware.CAS.Domain
 Imports Cylaza.Sysatro.CAS.CrossCutting
 Imports System.Web.Services
 Imports System.Web.Script.Services
@@ -85,7 +85,7 @@ Partial Class AjaxRequest
                     strHTML = strHTML & "<h4>Investigation Result <img src='../img/minimize16.png' border='0' class='DocMaximize FLR' title='Minimize View' /></h4>"
 
                 Else
-                    strHTML = strHTML & "<h4>Investigation Result - " & datFdte.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture) & " <img src='../img/minimize16.png' border='0' class='DocMaximize FLR' title='Minimize View' /></h4>"
+                    strHTML = strHTML & "<h4>Investigation Result - " & datFdte.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & " <img src='../img/minimize16.png' border='0' class='DocMaximize FLR' title='Minimize View' /></h4>"
 
                 End If
 
@@ -407,7 +407,7 @@ Partial Class AjaxRequest
 
                                         BMD_COLL = dtGtt.Rows(0).Item("BMD_COLL")
                                         ' Change 12 hours ampm
-                                        strTestName = BMD_COLL.ToString("hh:mm:ss tt", Globalization.CultureInfo.InvariantCulture)
+                                        strTestName = BMD_COLL.ToString("hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture)
                                         newconstr.Append("<div class='ReportHeader'>Sample Date:</div>" & objgen.GetDateString(dtGtt.Rows(0).Item("BMD_COLL"), "dd/MM/yyyy") & "</br>")
 
                                         newconstr.Append("<div class='ReportHeader'>Time:</div>" & strTestName & "</br>")

@@ -43,9 +43,9 @@ Public Class GenFunction
     End Function
 
     ''' <summary>
-    ''' Formats a date value; a null or DBNull value gives an empty string.
+    ''' Formats a date value (by default as dd/MM/yyyy); a null or DBNull value gives an empty string.
     ''' </summary>
-    Public Function GetDateString(ByVal oDate As Object, ByVal sFormat As String) As String
+    Public Function GetDateString(ByVal oDate As Object, Optional ByVal sFormat As String = "dd/MM/yyyy") As String
         If oDate Is Nothing OrElse IsDBNull(oDate) Then Return ""
         Return CDate(oDate).ToString(sFormat, CultureInfo.InvariantCulture)
     End Function
