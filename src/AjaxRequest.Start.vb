@@ -122,6 +122,8 @@ Partial Public Class AjaxRequest
                 AppToken_DayView(Request("Hospital"), Request("sDate"), Request("sDoctors"), RequestValue("nCurrentPage", "0"), RequestValue("nDisplayCount", "7"), RequestValue("bShowScheduledDoctors", "True"))
             Case "AppToken_WeekView"
                 AppToken_WeekView(Request("Hospital"), Request("sDate"), Request("sDoctors"), RequestValue("nCurrentPage", "0"))
+            Case "LoadLabResult"
+                LoadLabResult(Request("hidFdte"), Request("hidTdte"))
         End Select
     End Sub
 
