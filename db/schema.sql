@@ -16,7 +16,8 @@ CREATE TABLE DOCTOR (
     DOC_EMAIL  varchar(100),
     DOC_QUAL   varchar(100),
     DOC_REGNO  varchar(50),
-    DOC_HOD    varchar(1) NOT NULL DEFAULT 'N'   -- head of the department
+    DOC_HOD    varchar(1) NOT NULL DEFAULT 'N',  -- head of the department
+    DOC_MODULES varchar(50)             -- modules the doctor works in, e.g. 'CD,OP'
 );
 
 CREATE VIEW VW_DOCTOR AS SELECT DO_CODE, DOC_NAME, DP_CODE, MH_CODE, DOC_NONCON FROM DOCTOR;
@@ -324,7 +325,8 @@ CREATE TABLE BCSTOCKDETAIL (            -- its bags, and the patient a bag was i
 
 -- Settings
 CREATE TABLE HOSPITALSETTINGS (
-    HSC_WEBIMAGEPATH varchar(200)
+    HSC_WEBIMAGEPATH varchar(200),
+    HSC_DEFAULTUNITOFTEMP varchar(1)    -- F or C
 );
 
 CREATE TABLE DOCTORSETTINGS (
@@ -465,4 +467,220 @@ CREATE TABLE IPINVESTIGATION (
     PD_CODE     varchar(20) NOT NULL,
     IID_REQDATE timestamp NOT NULL,
     IIC_REMARKS varchar(500)
+);
+
+-- Nurses' assessment (ajaxrequest.9)
+
+CREATE TABLE CAREDESKSETTINGS (
+    MH_CODE             varchar(20) PRIMARY KEY,
+    CDC_MEDHISTHEAD     varchar(100),
+    CDC_PASTMEDHISTHEAD varchar(100),
+    CDC_PAINSCALE       varchar(1)      -- W: Wong-Baker faces scale, else numeric scale
+);
+
+CREATE TABLE CHECKLIST (                -- dynamic forms
+    CK_CODE   varchar(20) PRIMARY KEY,
+    CKL_NAME  varchar(200) NOT NULL
+);
+
+CREATE TABLE DYNFORMENTRY (
+    PT_NO     varchar(20) NOT NULL,
+    CK_CODE   varchar(20) NOT NULL,
+    DFC_OPIP  varchar(1) NOT NULL,      -- O or I
+    DFD_DATE  timestamp NOT NULL
+);
+
+CREATE TABLE ALLERGYTYPE (
+    AT_CODE   varchar(1) PRIMARY KEY,   -- E, F, P, S, O
+    ATC_DESC  varchar(100) NOT NULL
+);
+
+CREATE TABLE PATIENTALLERGY (
+    PA_SLNO         integer PRIMARY KEY,
+    PT_NO           varchar(20) NOT NULL,
+    PAC_TYPE        varchar(1) NOT NULL DEFAULT '',   -- D drug, X other, empty: a general note (NKA)
+    IT_CODE         varchar(20),        -- drug
+    AT_CODE         varchar(1),         -- other allergy's type
+    PAC_OTHERALLERGY varchar(500),
+    PAC_REMARKS     varchar(500)
+);
+
+CREATE TABLE PATIENTKIN (
+    PT_NO       varchar(20) NOT NULL,
+    VSC_SLNO    varchar(20) NOT NULL,
+    PKC_CONTACTPERSON varchar(200),
+    PKC_CONTACTNO     varchar(30)
+);
+
+CREATE TABLE VACCINE (
+    VC_CODE   varchar(20) PRIMARY KEY,
+    VCC_DESC  varchar(200) NOT NULL
+);
+
+CREATE TABLE PATIMMUNIZATION (
+    PT_NO          varchar(20) NOT NULL,
+    VC_CODE        varchar(20) NOT NULL,
+    DO_CODE        varchar(20),
+    PID_DUEDATE    timestamp,
+    PID_ENDDUEDATE timestamp,
+    PID_GIVENDATE  timestamp,
+    PIC_REMARKS    varchar(500)
+);
+
+CREATE TABLE NURSE (
+    NR_SLNO   integer PRIMARY KEY,
+    NR_NAME   varchar(200) NOT NULL
+);
+
+CREATE TABLE TRIAGEMASTER (
+    TR_CODE     varchar(20) PRIMARY KEY,
+    TRC_NAME    varchar(100) NOT NULL,
+    TRC_DEFAULT varchar(1) NOT NULL     -- the triage code (E, U, L, N, I, O, W, D, R) it stands for
+);
+
+CREATE TABLE NURSEASSESSMENT (          -- a nurse's entry of a visit; NA_CODE is its form (e.g. ERASSESSMENT)
+    NA_SLNO   integer PRIMARY KEY,
+    NA_CODE   varchar(20) NOT NULL,
+    PT_NO     varchar(20) NOT NULL,
+    VSC_SLNO  varchar(20),
+    DO_CODE   varchar(20),
+    MH_CODE   varchar(20),
+    US_CODE   varchar(20),
+    ENT_DATE  timestamp NOT NULL,
+    -- notes and general information
+    NURSE_NOTES varchar(4000), NAC_COMPLAINT varchar(4000), PASTHISTORY varchar(4000), NAC_FAMHISTORY varchar(4000),
+    MODE_ARRIVAL varchar(1), OPC_MODE_ARRIVAL varchar(100), ACCOMPANIED varchar(1), OPC_ACCOMPANIED varchar(100),
+    NAN_WAITINGINFORMED varchar(1), NAN_WAITINGTIME varchar(20),
+    -- vitals
+    TEMPERATURE numeric, OPN_PULSE numeric, OPN_RESPIRATION numeric, OPN_SBP numeric, OPN_DBP numeric, OPN_WEIGHT numeric,
+    OPN_HEIGHT numeric, BMI numeric, NAN_BSA numeric, HR numeric, HC numeric, OPN_BIRTHWEIGHT numeric, WC numeric,
+    HIP_CIRC numeric, MIDARM_CIRC numeric, HEADNECK_CIRC numeric, SPO2 numeric, CRT numeric, BLOOD_GLUCOSE numeric,
+    PAINSCORE_VITAL numeric, NAC_EWS numeric,
+    -- psychological (Y flags)
+    CHANGE_BEHAVIOUR varchar(1), HYPERACTIVE varchar(1), PSYCHO_NONE varchar(1), WITHDRAWN varchar(1), DEPRESSION varchar(1),
+    SCHOOL_ANX varchar(1), NERVOUS varchar(1), ANX varchar(1), UNCOOP varchar(1), ANGRY varchar(1), AGITATED varchar(1),
+    COMBATIVE varchar(1), AGGRESSIVE varchar(1), COMMUNICATE varchar(1), CRYING varchar(1), IRRITABLE varchar(1),
+    OTHER varchar(1), OPC_PHY_OTHER varchar(200),
+    -- social
+    OPC_LIVING varchar(100), OPC_RELATION varchar(100), OPN_NO_PEOPLE numeric, OPC_FATHER varchar(100), SMOKING varchar(1),
+    NO_SIG numeric, QUIT varchar(1), QUIT_WHEN varchar(50), ALCOHOL varchar(1), NO_ALCOHOL numeric, ALCOHOLQUIT varchar(1),
+    ALCOHOLQUIT_WHEN varchar(50), JOB varchar(1), EDUCATION varchar(1), INSURANCE varchar(1),
+    -- pain
+    PAIN varchar(1), PAIN_SCORE varchar(2), RADIATION varchar(1), RADIATION_REMARK varchar(200),
+    -- nutrition
+    NORMAL_DIET varchar(1), SPECIAL_DIET varchar(1), OPC_SPECIAL_DIET varchar(200), BMI_RANGE varchar(1), BREAST_FEED varchar(1),
+    BREAST_FREQ varchar(50), BREAST_DURATION varchar(50), BREAST_SOLIDS varchar(1), BOTTLE_FORMULA varchar(1), BOTTLE_TYPE varchar(100),
+    BOTTLE_AMOUNT varchar(50), BOTTLE_FRQ varchar(50), TUBE_FEED varchar(1), TUBE_FORMULA varchar(100), TUBE_AMOUNT varchar(50),
+    TUVE_FREQ varchar(50), NAC_VEGNONVEG varchar(1),
+    -- functional
+    SELF_CARE varchar(1), SUPERVISION varchar(1), FEEDING varchar(1), TOILRTING varchar(1), HYGIENE varchar(1), AMBUTATION varchar(1),
+    MUSCULO varchar(1), DEFORMITIES varchar(1), AMPUTEE varchar(1), CONTRACTA varchar(1), BEDRIDDEN varchar(1), ASSIST_NONE varchar(1),
+    ASSIST_USE varchar(1), NUTRI_SCREEN varchar(1), NUTRI_SPECIFY varchar(200), FUNCT_SCREEN varchar(1), FUNCT_SPECIFY varchar(200),
+    -- medicine history
+    MEDICATION varchar(4000), NAC_PASTMEDICATION varchar(4000), IMMUN_UPTODATE varchar(1), TETANUS varchar(1), TETANUS_DATE timestamp,
+    VIAGRA varchar(1),
+    -- growth and development (2 met, 3 not met)
+    SOCIAL_SMILE varchar(1), TEETH varchar(1), SAT varchar(1), WALK varchar(1), WORDS varchar(1), SENTENCE varchar(1), TOILET varchar(1),
+    NAC_VISITWITHIN42TO75 varchar(1),
+    -- triage, respiration, breath sounds, LMP, diabetic self care
+    TRIAGE_DATE timestamp, TRIAGE varchar(1), RESP_TYPE varchar(1), RESP_REMARKS varchar(200), RESP_PEFR numeric,
+    BREATH_NORMAL varchar(1), BREATH_RIGHT varchar(100), BREATH_LEFT varchar(100),
+    LMP_DATE timestamp, LMP_WEEKS numeric, LMP_OTHER varchar(1), LMP_REMARKS varchar(200),
+    BG_CODE numeric, BG_DESC varchar(200), INJ_CODE numeric, INJ_DESC varchar(200), NEE_CODE numeric, NEE_DESC varchar(200),
+    IN_CODE numeric, IN_DESC varchar(200),
+    -- neurological
+    NEURO_ALERT varchar(1), NEURO_PAIN varchar(1), NEURO_VOICE varchar(1), NEURO_UNRESPONSE varchar(1), CHANGE_VISION varchar(1),
+    CHANGE_HEARING varchar(1), CHANGE_SPEAKING varchar(1), CHANGE_AMBULATION varchar(1), CHANGE_OTHER varchar(1),
+    CHANGE_REMARKS varchar(200), NAN_EYEOPENING numeric, NAN_MOTORRESPONSE numeric, NAN_VERBALRESPONSE numeric, NEURO_GCS numeric,
+    -- emergency registration
+    NAD_ATTENDDATETIME timestamp, NAD_INFORMDATE timestamp, NAC_ATTENDDOCODE varchar(20), NAC_TRIAGENURSE integer,
+    NAD_TRIAGENURSEDATE timestamp, NAC_ERNURSERECEIVED integer, NAD_ERNURSEDATE timestamp, FILE_REQUEST varchar(1),
+    NAC_LOCATION varchar(100),
+    -- obstetric
+    NAN_GRAVIDA numeric, NAN_ABORTION numeric, NAC_ALIVE varchar(10), NAN_PARA numeric,
+    -- investigations
+    NAC_LAB varchar(1000), NAC_XRAY varchar(1000), NAC_ECG varchar(1000), NAC_REFERAL varchar(1000), NAC_OTHERS varchar(1000),
+    -- admission / discharge
+    NAC_LWBS varchar(1), NAC_ADMISSIONTO varchar(100), NAD_ADMDISTIME varchar(30), NAC_DISCHARGETO varchar(6),
+    NAC_ERDISCHARGEBY varchar(1), NAC_PRESCRIPTION varchar(1), NAC_SICKLEAVE varchar(1), NAC_ATTESTED varchar(1),
+    NAC_INSTRUCTIONGIVEN varchar(1), NAC_INSTRUCTIONS varchar(6)
+);
+
+CREATE TABLE PAINCHARACTER (
+    NCH_CODE  varchar(20) PRIMARY KEY,
+    NCHC_DESC varchar(100) NOT NULL
+);
+
+CREATE TABLE NURSEPAIN (                -- pain sites of an entry; NCH_CODE holds character codes, comma separated
+    NA_CODE      varchar(20) NOT NULL,
+    NA_SLNO      integer NOT NULL,
+    NP_SLNO      integer NOT NULL,
+    NP_LOCATION  varchar(100),
+    NP_INTENSITY varchar(50),
+    NCH_CODE     varchar(100),
+    NP_FREQ      varchar(50),
+    NP_DURATION  varchar(50),
+    NP_RADIATION varchar(100)
+);
+
+CREATE TABLE NURSECATEGORY (            -- functional assessment categories
+    NC_CODE   varchar(20) PRIMARY KEY,
+    NC_DESC   varchar(200) NOT NULL
+);
+
+CREATE TABLE NURSEFUNCTIONAL (
+    NA_CODE   varchar(20) NOT NULL,
+    NA_SLNO   integer NOT NULL,
+    SLNO      integer NOT NULL,
+    NC_CODE   varchar(20) NOT NULL,
+    NF_SCORE  numeric,
+    NF_DESC   varchar(200)
+);
+
+CREATE TABLE NURSEREPORT (
+    NA_CODE   varchar(20) NOT NULL,
+    NA_SLNO   integer NOT NULL,
+    NRD_DATE  timestamp NOT NULL,
+    NRC_DESC  varchar(4000),
+    US_CODE   varchar(20)
+);
+
+CREATE TABLE NURSEPROC (                -- nursing procedures done in an entry
+    NA_SLNO   integer NOT NULL,
+    PD_CODE   varchar(20) NOT NULL
+);
+
+CREATE TABLE OPCONSULT (                -- an out-patient (or ER) consultation
+    OPN_KEY    integer PRIMARY KEY,
+    PT_NO      varchar(20) NOT NULL,
+    VSC_SLNO   varchar(20) NOT NULL,
+    DO_CODE    varchar(20),
+    MH_CODE    varchar(20),
+    OPC_CANCEL varchar(1) NOT NULL DEFAULT 'N'
+);
+
+CREATE TABLE ERMEDICATION (             -- medicines given in the ER on a consultation
+    OPN_KEY      integer NOT NULL,
+    IT_CODE      varchar(20) NOT NULL,
+    ERC_DOSAGE   varchar(20),
+    ERC_UOM      varchar(20),
+    ERC_ROUTE    varchar(50),
+    DO_CODE      varchar(20),           -- ordered by
+    ERD_EDITTIME timestamp NOT NULL,
+    ERD_GIVENTIME timestamp,
+    ERC_GIVENBY  varchar(20),           -- users
+    ERC_CHECKEDBY varchar(20)
+);
+
+CREATE TABLE ERINFUSION (
+    OPN_KEY      integer NOT NULL,
+    IT_CODE      varchar(20) NOT NULL,  -- fluid
+    EID_ORDERDATE timestamp NOT NULL,
+    EIC_INFTIME  varchar(20),
+    EIC_ADDITIVES varchar(200),
+    DO_CODE      varchar(20),
+    EID_STARTTIME timestamp,
+    EID_ENDTIME  timestamp,
+    EIC_GIVENBY  varchar(20),
+    EIC_CHECKEDBY varchar(20)
 );

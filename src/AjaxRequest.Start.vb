@@ -102,6 +102,8 @@ Partial Public Class AjaxRequest
                 Response.Write(LD_SetMHCode(Request("MHCode"), Request("CNRCode"), Request("countername")))
             Case "DT_LoadDietSummary"
                 DT_LoadDietSummary(Request("sPatientNo"), Request("VisitIpNo"), Request("OPIP"))
+            Case "EMR_NursesAssessment"
+                EMR_NursesAssessment(Request("sPatientNo"), Request("sDoctor"), Request("sOpnKey"), Request("Mhcode"))
         End Select
     End Sub
 

@@ -26,6 +26,13 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return dto
         End Function
 
+        ''' <summary>
+        ''' The nurses whose name holds sWord.
+        ''' </summary>
+        Public Function GetNurses(ByVal sWord As String) As DataTable
+            Return _db.GetDataTable("SELECT NR_SLNO, NR_NAME FROM NURSE WHERE NR_NAME ILIKE '%' || @word || '%' ORDER BY NR_NAME", "word", sWord)
+        End Function
+
     End Class
 
 End Namespace

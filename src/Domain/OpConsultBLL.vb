@@ -1,3 +1,5 @@
+Imports Cylaza.Mediware.CAS.Core
+
 Namespace Cylaza.Mediware.CAS.Domain
 
     Public Class OpConsultBLL
@@ -20,6 +22,17 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return _db.GetDataTable("SELECT APBK_PTNO AS PT_NO, APBK_NOTES AS PTC_REMARKS FROM APPBOOKING WHERE APBK_PTNO = @ptno AND APBK_SLNO = @bkslno " &
                 "AND (CAST(@appdate AS date) = DATE '0001-01-01' OR CAST(APBK_APPDATE AS date) = CAST(@appdate AS date))",
                 "ptno", PtNo, "appdate", AppDate, "bkslno", BkSlno)
+        End Function
+
+        ''' <summary>
+        ''' The consultation of the patient's visit to the doctor, cancelled (Y) or not (N); an empty one when there is none.
+        ''' </summary>
+        Public Function GetOpConsultation(ByVal VisitNo As String, ByVal PtNo As String, ByVal DoCode As String, ByVal Cancelled As String) As OpConsultDto
+            Dim dto As New OpConsultDto()
+            Dim dt As DataTable = _db.GetDataTable("SELECT OPN_KEY FROM OPCONSULT WHERE VSC_SLNO = @visitno AND PT_NO = @ptno AND DO_CODE = @docode AND OPC_CANCEL = @cancel",
+                "visitno", VisitNo, "ptno", PtNo, "docode", DoCode, "cancel", Cancelled)
+            If dt.Rows.Count > 0 Then dto.OpnKey = dt.Rows(0)("OPN_KEY")
+            Return dto
         End Function
 
     End Class
