@@ -603,7 +603,8 @@ CREATE TABLE NURSEASSESSMENT (          -- a nurse's entry of a visit; NA_CODE i
     -- admission / discharge
     NAC_LWBS varchar(1), NAC_ADMISSIONTO varchar(100), NAD_ADMDISTIME varchar(30), NAC_DISCHARGETO varchar(6),
     NAC_ERDISCHARGEBY varchar(1), NAC_PRESCRIPTION varchar(1), NAC_SICKLEAVE varchar(1), NAC_ATTESTED varchar(1),
-    NAC_INSTRUCTIONGIVEN varchar(1), NAC_INSTRUCTIONS varchar(6)
+    NAC_INSTRUCTIONGIVEN varchar(1), NAC_INSTRUCTIONS varchar(6),
+    NAD_ARRIVALTIME timestamp           -- ER arrival
 );
 
 CREATE TABLE PAINCHARACTER (
@@ -683,4 +684,35 @@ CREATE TABLE ERINFUSION (
     EID_ENDTIME  timestamp,
     EIC_GIVENBY  varchar(20),
     EIC_CHECKEDBY varchar(20)
+);
+
+-- ER discharge summary (AjaxRequest.23)
+CREATE TABLE OPDIAGNOSIS (
+    PT_NO       varchar(20) NOT NULL,
+    OPN_KEY     integer NOT NULL,
+    DO_CODE     varchar(20),
+    ICD_CODE    varchar(20) NOT NULL,
+    ICD_DESC    varchar(500),
+    ICD_VERSION varchar(10),
+    ICD_LEVEL   integer NOT NULL,       -- 1 principal, 2 secondary
+    ICD_TYPE    integer NOT NULL        -- 1 provisional
+);
+
+CREATE TABLE OPDISCHARGE (              -- ER discharge of a visit
+    PT_NO       varchar(20) NOT NULL,
+    VSC_SLNO    varchar(20) NOT NULL,
+    DO_CODE     varchar(20),
+    MH_CODE     varchar(20),
+    ODC_DISDATE timestamp,
+    ODC_ADMISSIONREASON varchar(4000),
+    ODC_COMORBID        varchar(4000),
+    ODC_FINDINGS        varchar(4000),
+    ODC_DISCHARGECONDITION varchar(4000),
+    ODC_FOLLOWUPAPPREQ  varchar(1),     -- Y, N
+    ODC_MEDICATIONINSTRUCTION varchar(1),
+    ODC_DIETINSTRUCTION varchar(1),
+    ODC_HOMECAREINSTRUCTION varchar(1),
+    ODC_TRANSPORTATIONMODE varchar(2),  -- 1 own transport, 4 ambulance, else others
+    ODC_TRANSPORTATIONOTHDESC varchar(200),
+    ODC_OTHERINSTRUCTION varchar(4000)
 );

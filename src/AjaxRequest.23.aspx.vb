@@ -8,8 +8,8 @@ Imports System.Data
 Imports System.IO
 Imports System.Text
 Imports System.Globalization
-Imports Cylaza.Sysatro.CAS.Core
-Imports Cylaza.Sysatro.CAS.Domain
+Imports Cylaza.Mediware.CAS.Core
+Imports Cylaza.Mediware.CAS.Domain
 Partial Public Class AjaxRequest
     Inherits System.Web.UI.Page
 #Region "Web Methods"
@@ -27,11 +27,11 @@ Partial Public Class AjaxRequest
         Dim sBuf As New StringBuilder
         Dim sOptValue As New StringBuilder
         Dim dtHsp As New HospitalSettingsDto()
-        Dim objBLLSettings As New Cylaza.Sysatro.CAS.Domain.SettingsBLL()
-        Dim objBLLdyn As New Cylaza.Sysatro.CAS.Domain.DynBLL()
+        Dim objBLLSettings As New Cylaza.Mediware.CAS.Domain.SettingsBLL()
+        Dim objBLLdyn As New Cylaza.Mediware.CAS.Domain.DynBLL()
         Dim dtAdm As New DataTable
         Dim iRowCount As Integer = 0
-        Dim objBLLctrldsk As New Cylaza.Sysatro.CAS.Domain.CareDeskBLL
+        Dim objBLLctrldsk As New Cylaza.Mediware.CAS.Domain.CareDeskBLL
         Dim dtDisch As New DataTable
         Dim strTmp As String = ""
         Dim dtArrivalTime As DateTime = Date.Now()

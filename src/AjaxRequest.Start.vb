@@ -104,6 +104,8 @@ Partial Public Class AjaxRequest
                 DT_LoadDietSummary(Request("sPatientNo"), Request("VisitIpNo"), Request("OPIP"))
             Case "EMR_NursesAssessment"
                 EMR_NursesAssessment(Request("sPatientNo"), Request("sDoctor"), Request("sOpnKey"), Request("Mhcode"))
+            Case "EMR_ERDischargeSummary"
+                EMR_ERDischargeSummary(Request("sPatientNo"), Request("sDoctor"), Request("visitno"))
         End Select
     End Sub
 

@@ -29,6 +29,32 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "ptno", PtNo, "visitno", VisitNo)
         End Function
 
+        ''' <summary>
+        ''' The nurses' entries of form NaCode for the patient's visit, oldest first.
+        ''' </summary>
+        Public Function GetNurseNotes(ByVal PtNo As String, ByVal VisitNo As String, ByVal NaCode As String) As DataTable
+            Return _db.GetDataTable("SELECT NA_SLNO, ENT_DATE FROM NURSEASSESSMENT WHERE PT_NO = @ptno AND VSC_SLNO = @visitno AND NA_CODE = @nacode ORDER BY ENT_DATE",
+                "ptno", PtNo, "visitno", VisitNo, "nacode", NaCode)
+        End Function
+
+        ''' <summary>
+        ''' The arrival time kept in the nurse's entry NaSlno of form NaCode entered at EntryTime (to the second), for the
+        ''' patient's visit to the doctor; Location narrows it to entries made there (empty: anywhere).
+        ''' </summary>
+        Public Function LoadArrivalDate(ByVal EntryTime As Date, ByVal NaSlno As Integer, ByVal Location As String, ByVal PtNo As String, ByVal DoCode As String, ByVal VisitNo As String, ByVal NaCode As String) As DataTable
+            Return _db.GetDataTable("SELECT NAD_ARRIVALTIME FROM NURSEASSESSMENT WHERE NA_SLNO = @naslno AND date_trunc('second', ENT_DATE) = @enttime " &
+                "AND (@location = '' OR NAC_LOCATION = @location) AND PT_NO = @ptno AND DO_CODE = @docode AND VSC_SLNO = @visitno AND NA_CODE = @nacode",
+                "naslno", NaSlno, "enttime", EntryTime, "location", Location, "ptno", PtNo, "docode", DoCode, "visitno", VisitNo, "nacode", NaCode)
+        End Function
+
+        ''' <summary>
+        ''' The ER discharge of the patient's visit to the doctor in hospital MhCode.
+        ''' </summary>
+        Public Function loadERDischargeSummary(ByVal DoCode As String, ByVal PtNo As String, ByVal VisitNo As String, ByVal MhCode As String) As DataTable
+            Return _db.GetDataTable("SELECT * FROM OPDISCHARGE WHERE DO_CODE = @docode AND PT_NO = @ptno AND VSC_SLNO = @visitno AND MH_CODE = @mhcode",
+                "docode", DoCode, "ptno", PtNo, "visitno", VisitNo, "mhcode", MhCode)
+        End Function
+
     End Class
 
 End Namespace

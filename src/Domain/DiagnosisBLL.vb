@@ -22,6 +22,15 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return True
         End Function
 
+        ''' <summary>
+        ''' The diagnoses of the patient's consultation OpnKey, by DoCode and of ICD version IcdVersion (each empty: any).
+        ''' </summary>
+        Public Function LoadDiagnosis(ByVal PtNo As String, ByVal OpnKey As Integer, ByVal DoCode As String, ByVal IcdVersion As String) As DataTable
+            Return _db.GetDataTable("SELECT ICD_CODE, ICD_DESC, ICD_VERSION, ICD_LEVEL, ICD_TYPE FROM OPDIAGNOSIS WHERE PT_NO = @ptno AND OPN_KEY = @opnkey " &
+                "AND (@docode = '' OR DO_CODE = @docode) AND (@version = '' OR ICD_VERSION = @version) ORDER BY ICD_LEVEL, ICD_CODE",
+                "ptno", PtNo, "opnkey", OpnKey, "docode", DoCode, "version", IcdVersion)
+        End Function
+
     End Class
 
 End Namespace

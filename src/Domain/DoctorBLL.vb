@@ -50,6 +50,14 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "spcode", SpCode, "filter", sFilter)
         End Function
 
+        ''' <summary>
+        ''' The consultation key of the patient's visit to the doctor in hospital MhCode.
+        ''' </summary>
+        Public Function GetOpnKey(ByVal DoCode As String, ByVal PtNo As String, ByVal VisitNo As String, ByVal MhCode As String) As DataTable
+            Return _db.GetDataTable("SELECT OPN_KEY FROM OPCONSULT WHERE DO_CODE = @docode AND PT_NO = @ptno AND VSC_SLNO = @visitno AND MH_CODE = @mhcode",
+                "docode", DoCode, "ptno", PtNo, "visitno", VisitNo, "mhcode", MhCode)
+        End Function
+
     End Class
 
 End Namespace

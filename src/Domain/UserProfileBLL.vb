@@ -1,0 +1,16 @@
+Namespace Cylaza.Mediware.CAS.Domain
+
+    Public Class UserProfileBLL
+
+        Private ReadOnly _db As New ClassDbFunctions()
+
+        ''' <summary>
+        ''' The users matching sCondition (a condition on USERS A, or empty: all).
+        ''' </summary>
+        Public Function GetDatatable(ByVal sCondition As String) As DataTable
+            Return _db.GetDataTable("SELECT A.US_CODE AS UserCode, A.USC_NAME AS UserName FROM USERS A" & If(sCondition = "", "", " WHERE " & sCondition) & " ORDER BY A.USC_NAME")
+        End Function
+
+    End Class
+
+End Namespace
