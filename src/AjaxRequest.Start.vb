@@ -124,6 +124,10 @@ Partial Public Class AjaxRequest
                 AppToken_WeekView(Request("Hospital"), Request("sDate"), Request("sDoctors"), RequestValue("nCurrentPage", "0"))
             Case "LoadLabResult"
                 LoadLabResult(Request("hidFdte"), Request("hidTdte"))
+            Case "EMR_NursesAssessment"
+                EMR_NursesAssessment(Request("sPatientNo"), Request("sDoctor"), Request("sOpnKey"), Request("Mhcode"))
+            Case "EMR_ERDischargeSummary"
+                EMR_ERDischargeSummary(Request("sPatientNo"), Request("sDoctor"), Request("visitno"))
         End Select
     End Sub
 

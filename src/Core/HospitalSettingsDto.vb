@@ -7,6 +7,7 @@ Namespace Cylaza.Mediware.CAS.Core
         Public Property HideDrHomePageData As String = "N"
         Public Property ShowAdmitDateInList As String = "N"
         Public Property ShowNSIplist As String = "N"
+        Public Property DefaultUnitOfTemp As String = ""
     End Class
 
 End Namespace

@@ -26,6 +26,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             dto.HideDrHomePageData = row("HSC_HIDEDRHOMEPAGEDATA")
             dto.ShowAdmitDateInList = row("HSC_SHOWADMITDATEINLIST")
             dto.ShowNSIplist = row("HSC_SHOWNSIPLIST")
+            dto.DefaultUnitOfTemp = Convert.ToString(row("HSC_DEFAULTUNITOFTEMP"))
             Return dto
         End Function
 

@@ -23,6 +23,13 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return dto
         End Function
 
+        ''' <summary>
+        ''' The users matching sCondition (a condition on USERS A, or empty: all).
+        ''' </summary>
+        Public Function GetDatatable(ByVal sCondition As String) As DataTable
+            Return _db.GetDataTable("SELECT A.US_CODE AS UserCode, A.USC_NAME AS UserName FROM USERS A" & If(sCondition = "", "", " WHERE " & sCondition) & " ORDER BY A.USC_NAME")
+        End Function
+
     End Class
 
 End Namespace
