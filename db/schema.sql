@@ -466,3 +466,61 @@ CREATE TABLE IPINVESTIGATION (
     IID_REQDATE timestamp NOT NULL,
     IIC_REMARKS varchar(500)
 );
+
+-- CSSD, dialysis and physiotherapy appointments (AjaxRequest.13)
+CREATE TABLE CSSDBOOKING (
+    CBN_SLNO          integer PRIMARY KEY,
+    EQ_CODE           varchar(20) NOT NULL,   -- equipment
+    CBD_STARTTIME     timestamp NOT NULL,
+    CBD_ENDTIME       timestamp NOT NULL,
+    CBC_REMARKS       varchar(500),
+    CBC_ENTUSER       varchar(20),
+    CBC_CANCEL        varchar(1) NOT NULL DEFAULT 'N',
+    CBC_CANCELREMARKS varchar(500)
+);
+
+CREATE TABLE DIALYSISVISIT (
+    DV_SLNO   integer NOT NULL,
+    PT_NO     varchar(20) NOT NULL,
+    DO_CODE   varchar(20) NOT NULL,
+    DVD_DATE  timestamp NOT NULL
+);
+
+CREATE TABLE DIALBOOKING (              -- the patient's details as booked
+    DBN_SLNO        integer PRIMARY KEY,
+    DV_SLNO         integer NOT NULL,
+    PT_NO           varchar(20) NOT NULL DEFAULT '',
+    DBC_PTNAME      varchar(200),
+    DBC_PTSEX       varchar(1),
+    DBD_PTDOB       timestamp,
+    DBC_PTADD1      varchar(200),
+    DBC_PTEMAIL     varchar(100),
+    DBC_PTMOBILE    varchar(20),
+    DBD_BOOKDATE    timestamp NOT NULL,
+    DBD_BOOKFRMTIME timestamp NOT NULL,
+    DBD_BOOKTOTIME  timestamp NOT NULL,
+    DBC_CONFIRM     varchar(1) NOT NULL DEFAULT 'N',
+    DBC_MARK        varchar(1) NOT NULL DEFAULT 'N',   -- arrived
+    DBD_ENTDATE     timestamp,
+    DBD_EDITDATE    timestamp
+);
+
+CREATE TABLE PHYSIOAPPOINTMENT (
+    PAN_SLNO     integer PRIMARY KEY,
+    PT_NO        varchar(20) NOT NULL DEFAULT '',
+    PTC_PTNAME   varchar(200),
+    PTC_SEX      varchar(1),
+    PTD_DOB      timestamp,
+    PTC_ADD1     varchar(200),
+    PTC_EMAIL    varchar(100),
+    PTC_MOBILE   varchar(20),
+    DO_CODE      varchar(20) NOT NULL DEFAULT '',
+    PAD_BOOKDATE timestamp NOT NULL,
+    PAD_FROMTIME timestamp NOT NULL,
+    PAD_TOTIME   timestamp NOT NULL,
+    PTC_CONFIRM  varchar(1) NOT NULL DEFAULT 'N',
+    PTC_MARK     varchar(1) NOT NULL DEFAULT 'N',   -- arrived
+    PAD_ENTDATE  timestamp NOT NULL,
+    PAD_EDITDATE timestamp,
+    US_CODE      varchar(20) NOT NULL   -- last edited by
+);

@@ -102,6 +102,12 @@ Partial Public Class AjaxRequest
                 Response.Write(LD_SetMHCode(Request("MHCode"), Request("CNRCode"), Request("countername")))
             Case "DT_LoadDietSummary"
                 DT_LoadDietSummary(Request("sPatientNo"), Request("VisitIpNo"), Request("OPIP"))
+            Case "CopyAppointmentRadio"
+                CopyAppointmentRadio(Request("nAppBlockSlno"), Request("AppBKLhcode"), Request("EquipmentCode"), Request("sNewAppDate"), Request("sNewAppTime"), Request("nNewToken"), Request("sNewScheduleSerial"), Request("sMode"))
+            Case "GetAppointmentInfoDialysis"
+                GetAppointmentInfoDialysis(Request("Bkslno"), Request("lhcode"), Request("SlotSerial"))
+            Case "GetAppointmentInfoPhysio"
+                GetAppointmentInfoPhysio(Request("Bkslno"), Request("lhcode"), Request("SlotSerial"))
         End Select
     End Sub
 

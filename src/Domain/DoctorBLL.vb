@@ -33,7 +33,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' given; an empty code leaves out its condition.
         ''' </summary>
         Public Function GetDatatable(ByVal sCondition As String, ByVal DoCode As String, ByVal DpCode As String, ByVal MhCode As String) As DataTable
-            Return _db.GetDataTable("SELECT D.DO_CODE AS DoCode, D.DOC_NAME AS DocName, D.DP_CODE AS DepartmentCode, P.DPC_DESC " &
+            Return _db.GetDataTable("SELECT D.DO_CODE AS DoCode, D.DOC_NAME AS DocName, D.DP_CODE AS DepartmentCode, P.DPC_DESC, P.DPC_DESC AS DocSpeciality " &
                 "FROM DOCTOR D LEFT JOIN DEPARTMENT P ON P.DP_CODE = D.DP_CODE " &
                 "WHERE (@docode = '' OR D.DO_CODE = @docode) AND (@dpcode = '' OR D.DP_CODE = @dpcode) AND (@mhcode = '' OR D.MH_CODE = @mhcode)" &
                 If(sCondition = "", "", " AND (" & sCondition & ")") & " ORDER BY D.DOC_NAME",
