@@ -92,7 +92,8 @@ CREATE TABLE EXTADMISSION (             -- admissions of empanelled (external) d
 
 CREATE TABLE USERS (
     US_CODE   varchar(20) PRIMARY KEY,
-    USC_NAME  varchar(100) NOT NULL
+    USC_NAME  varchar(100) NOT NULL,
+    USC_LOGIN varchar(50)               -- login name
 );
 
 CREATE TABLE APPBOOKING (
@@ -324,7 +325,8 @@ CREATE TABLE BCSTOCKDETAIL (            -- its bags, and the patient a bag was i
 
 -- Settings
 CREATE TABLE HOSPITALSETTINGS (
-    HSC_WEBIMAGEPATH varchar(200)
+    HSC_WEBIMAGEPATH varchar(200),
+    HSC_BLLAUTHSTRING varchar(100)      -- the string the BLLs are built with
 );
 
 CREATE TABLE DOCTORSETTINGS (
@@ -523,4 +525,85 @@ CREATE TABLE PHYSIOAPPOINTMENT (
     PAD_ENTDATE  timestamp NOT NULL,
     PAD_EDITDATE timestamp,
     US_CODE      varchar(20) NOT NULL   -- last edited by
+);
+
+-- Module notifications (AjaxRequest.20)
+CREATE TABLE OUTSIDEPROCEDURE (         -- results of tests done outside, a row per result line
+    BMC_SLNO   varchar(20) NOT NULL,
+    PT_NO      varchar(20) NOT NULL,
+    PD_CODE    varchar(20) NOT NULL,
+    OPC_PARAM  varchar(100),
+    DO_CODE    varchar(20),
+    VSC_SLNO   varchar(20),
+    NS_CODE    varchar(20),
+    OPC_OPIP   varchar(1) NOT NULL,     -- O or I
+    OPD_DATE   timestamp NOT NULL,
+    OPN_STATUS integer NOT NULL DEFAULT 0   -- 1: result ready
+);
+
+CREATE TABLE MEDAPPROVAL (              -- medicines waiting for the doctor's approval
+    MA_SLNO    integer PRIMARY KEY,
+    PT_NO      varchar(20) NOT NULL,
+    DO_CODE    varchar(20) NOT NULL,
+    IT_CODE    varchar(20) NOT NULL,
+    MAC_STATUS varchar(1) NOT NULL DEFAULT 'P'   -- P pending, A approved, R rejected
+);
+
+CREATE TABLE INSQUERY (                 -- insurance queries to a doctor
+    IQ_SLNO     integer PRIMARY KEY,
+    PT_NO       varchar(20) NOT NULL,
+    DO_CODE     varchar(20) NOT NULL,
+    IQC_MODULE  varchar(5) NOT NULL,
+    IQC_QUERY   varchar(1000),
+    IQC_REPLIED varchar(1) NOT NULL DEFAULT 'N'
+);
+
+CREATE TABLE STOPCONSULTREQ (           -- requests to stop a doctor's consultation for a day
+    SC_SLNO    integer PRIMARY KEY,
+    MH_CODE    varchar(20) NOT NULL,
+    DO_CODE    varchar(20) NOT NULL,
+    SCD_DATE   date NOT NULL,
+    SCC_STATUS varchar(1) NOT NULL DEFAULT 'P'
+);
+
+CREATE TABLE VISITREQUISITION (
+    VR_SLNO    integer PRIMARY KEY,
+    PT_NO      varchar(20) NOT NULL,
+    MH_CODE    varchar(20) NOT NULL,
+    VRC_TYPE   varchar(1) NOT NULL,     -- V: visit
+    VRC_MODULE varchar(5) NOT NULL,
+    VRD_DATE   timestamp NOT NULL,
+    VRC_STATUS varchar(1) NOT NULL DEFAULT 'P'
+);
+
+CREATE TABLE PROCREQUISITION (
+    PR_SLNO    integer PRIMARY KEY,
+    PT_NO      varchar(20) NOT NULL,
+    MH_CODE    varchar(20) NOT NULL,
+    PD_CODE    varchar(20) NOT NULL,
+    PRD_DATE   timestamp NOT NULL,
+    PRC_STATUS varchar(1) NOT NULL DEFAULT 'P'
+);
+
+CREATE TABLE MENUMASTER (
+    CMENU_ID       integer PRIMARY KEY,
+    CMENU_UNIQUEID varchar(50) NOT NULL,
+    CMENU_NAME     varchar(100) NOT NULL,
+    CMENU_MODULE   varchar(5) NOT NULL,
+    CMENU_TYPE     varchar(1) NOT NULL,   -- S: screen
+    CMENU_PARENT   varchar(20) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE USERMENU (                 -- menu rights of a user in a hospital
+    MH_CODE   varchar(20) NOT NULL,
+    US_CODE   varchar(20) NOT NULL,
+    CMENU_ID  integer NOT NULL,
+    PRIMARY KEY (MH_CODE, US_CODE, CMENU_ID)
+);
+
+CREATE TABLE WASHINGLIST (              -- laundry washing lists
+    WL_SLNO    integer PRIMARY KEY,
+    MH_CODE    varchar(20) NOT NULL,
+    WLD_DATE   timestamp NOT NULL,
+    WLC_STATUS varchar(1) NOT NULL DEFAULT 'S'   -- S sent, A accepted, R rejected
 );

@@ -1,4 +1,4 @@
-Imports Cylaza.Sysatro.CAS.Domain
+Imports Cylaza.Mediware.CAS.Domain
 Imports System.Web
 Imports System.IO
 Imports DataTable = System.Data.DataTable

@@ -108,6 +108,20 @@ Partial Public Class AjaxRequest
                 GetAppointmentInfoDialysis(Request("Bkslno"), Request("lhcode"), Request("SlotSerial"))
             Case "GetAppointmentInfoPhysio"
                 GetAppointmentInfoPhysio(Request("Bkslno"), Request("lhcode"), Request("SlotSerial"))
+            Case "NS_GetNotifications"
+                NS_GetNotifications(Request("From"), RequestValue("NSCode", ""))
+            Case "OP_GetNotifications"
+                OP_GetNotifications(Request("DoCode"), Request("VsdDate"))
+            Case "CD_GetNotifications"
+                CD_GetNotifications(Request("DoCode"), Request("VsdDate"), Request("From"))
+            Case "CAS_GetNotifications"
+                CAS_GetNotifications(Request("AppDate"))
+            Case "PA_GetNotifications"
+                PA_GetNotifications(Request("DoCode"), Request("VsdDate"), Request("From"))
+            Case "LD_GetNotifications"
+                LD_GetNotifications(Request("DoCode"), Request("VsdDate"), Request("From"))
+            Case "DL_GetNotifications"
+                DL_GetNotifications(Request("DoCode"), Request("VsdDate"), Request("From"))
         End Select
     End Sub
 

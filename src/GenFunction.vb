@@ -25,9 +25,9 @@ Public Class GenFunction
     End Sub
 
     ''' <summary>
-    ''' Parses sDate in the given format; returns False and leaves dDate unchanged when it does not fit.
+    ''' Parses sDate in the given format (by default dd/MM/yyyy); returns False and leaves dDate unchanged when it does not fit.
     ''' </summary>
-    Public Function ConvertToDate(ByVal sDate As String, ByRef dDate As Date, ByVal sFormat As String) As Boolean
+    Public Function ConvertToDate(ByVal sDate As String, ByRef dDate As Date, Optional ByVal sFormat As String = "dd/MM/yyyy") As Boolean
         Dim dValue As Date
         If Not Date.TryParseExact(sDate, sFormat, CultureInfo.InvariantCulture, DateTimeStyles.None, dValue) Then Return False
         dDate = dValue

@@ -15,6 +15,12 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "slno", ApBkSlNo)
         End Function
 
+        ''' <summary>Pending procedure requisitions of hospital HoCode for the day AppDate.</summary>
+        Public Function GetPendingProcedures(ByVal AppDate As Date, ByVal HoCode As String) As DataTable
+            Return _db.GetDataTable("SELECT PR_SLNO, PT_NO, PD_CODE FROM PROCREQUISITION WHERE CAST(PRD_DATE AS date) = CAST(@date AS date) AND MH_CODE = @hocode AND PRC_STATUS = 'P'",
+                "date", AppDate, "hocode", HoCode)
+        End Function
+
     End Class
 
 End Namespace

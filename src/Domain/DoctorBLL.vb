@@ -50,6 +50,12 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "spcode", SpCode, "filter", sFilter)
         End Function
 
+        ''' <summary>The type of the doctor's department (P: physiotherapy); empty when unknown.</summary>
+        Public Function GetDoctorSpeciality(ByVal DoCode As String) As String
+            Dim dt As DataTable = _db.GetDataTable("SELECT COALESCE(P.DPC_DPTYPE, '') FROM DOCTOR D LEFT JOIN DEPARTMENT P ON P.DP_CODE = D.DP_CODE WHERE D.DO_CODE = @docode", "docode", DoCode)
+            Return If(dt.Rows.Count > 0, dt.Rows(0)(0), "")
+        End Function
+
     End Class
 
 End Namespace

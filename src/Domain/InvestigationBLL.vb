@@ -26,7 +26,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' </summary>
         Public Function GetResults(ByVal DoCode As String, ByVal PtNo As String, ByVal VisitNo As String, ByVal BillStatus As String, ByVal FromDate As Date, ByVal ToDate As Date,
                                    ByVal ResultStatus As Integer, ByVal NSCode As String, ByVal CallFrom As String, ByVal IpNo As String, ByVal PdCode As String,
-                                   ByVal BmcSlno As String, ByVal PdType As String, ByVal OPIP As String) As DataTable
+                                   ByVal BmcSlno As String, ByVal PdType As String, Optional ByVal OPIP As String = "") As DataTable
             Return _db.GetDataTable("SELECT B.BMC_SLNO, B.PT_NO, R.PD_CODE, M.PDC_DESC, COALESCE(R.TSC_PDCODESUB, R.PD_CODE) AS TSC_PDCODESUB, " &
                 "COALESCE(S.PDC_DESC, M.PDC_DESC) AS SUBPDC_DESC, B.PRD_DATE, B.BMD_DATE, R.TSD_CHECKDATE, " &
                 "CASE WHEN R.TSD_CHECKDATE IS NOT NULL THEN R.TSC_RESULT WHEN B.BMD_COLL IS NULL THEN 'Sample Pending' ELSE 'Sample Collected' END AS RESULT " &
@@ -43,6 +43,29 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "AND (@opip = '' OR B.BMC_OPIP = @opip) ORDER BY B.BMC_SLNO, R.PD_CODE, 5",
                 "docode", DoCode, "ptno", PtNo, "visitno", VisitNo, "billstatus", BillStatus, "fromdate", FromDate, "todate", ToDate, "status", ResultStatus,
                 "nscode", NSCode, "callfrom", CallFrom, "ipno", IpNo, "pdcode", PdCode, "bmcslno", BmcSlno, "pdtype", PdType, "opip", OPIP)
+        End Function
+
+        ''' <summary>
+        ''' Result lines of tests done outside, of status Status, dated FromDate to ToDate; CallFrom NS
+        ''' gives in-patients only. An empty value leaves out its condition.
+        ''' </summary>
+        Public Function GetOutsideProcedure(ByVal DoCode As String, ByVal PtNo As String, ByVal VisitNo As String, ByVal PdCode As String, ByVal FromDate As Date, ByVal ToDate As Date,
+                                            ByVal Status As Integer, ByVal NSCode As String, ByVal CallFrom As String) As DataTable
+            Return _db.GetDataTable("SELECT O.BMC_SLNO, O.PT_NO, O.PD_CODE, O.OPC_PARAM, O.OPD_DATE FROM OUTSIDEPROCEDURE O " &
+                "WHERE (@docode = '' OR O.DO_CODE = @docode) AND (@ptno = '' OR O.PT_NO = @ptno) AND (@visitno = '' OR O.VSC_SLNO = @visitno) " &
+                "AND (@pdcode = '' OR O.PD_CODE = @pdcode) AND CAST(O.OPD_DATE AS date) BETWEEN CAST(@fromdate AS date) AND CAST(@todate AS date) " &
+                "AND O.OPN_STATUS = @status AND (@nscode = '' OR O.NS_CODE = @nscode) AND (@callfrom <> 'NS' OR O.OPC_OPIP = 'I') ORDER BY O.BMC_SLNO, O.PD_CODE",
+                "docode", DoCode, "ptno", PtNo, "visitno", VisitNo, "pdcode", PdCode, "fromdate", FromDate, "todate", ToDate, "status", Status, "nscode", NSCode, "callfrom", CallFrom)
+        End Function
+
+        ''' <summary>
+        ''' One row counting the doctor's completed results not yet viewed (Result), and of them the
+        ''' abnormal and panic ones; of in-patients for CallFrom NS, else of out-patients.
+        ''' </summary>
+        Public Function GetResultAlerts(ByVal DoCode As String, ByVal CallFrom As String) As DataTable
+            Return _db.GetDataTable("SELECT COUNT(*) FILTER (WHERE R.TSC_FLAG = 'A') AS Abnormal, COUNT(*) FILTER (WHERE R.TSC_FLAG = 'P') AS Panic, COUNT(*) AS Result " &
+                "FROM BILLMAST B JOIN TESTRESULT R ON R.BMC_SLNO = B.BMC_SLNO WHERE B.DO_CODE = @docode AND R.TSD_CHECKDATE IS NOT NULL AND R.TSC_DOCVIEWED = 'N' " &
+                "AND B.BMC_OPIP = CASE @callfrom WHEN 'NS' THEN 'I' ELSE 'O' END", "docode", DoCode, "callfrom", CallFrom)
         End Function
 
     End Class

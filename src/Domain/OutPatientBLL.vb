@@ -22,6 +22,18 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "docode", DoCode, "fromdate", FromDate, "todate", ToDate, "ptno", PtNo, "status", EacStatus)
         End Function
 
+        ''' <summary>Pending stop-consultation requests of hospital HoCode for the day sDate (dd/MM/yyyy).</summary>
+        Public Function GetStopConsultationDet(ByVal HoCode As String, ByVal sDate As String) As DataTable
+            Return _db.GetDataTable("SELECT SC_SLNO, DO_CODE, SCD_DATE FROM STOPCONSULTREQ WHERE MH_CODE = @hocode AND SCD_DATE = TO_DATE(@date, 'dd/MM/yyyy') AND SCC_STATUS = 'P'",
+                "hocode", HoCode, "date", sDate)
+        End Function
+
+        ''' <summary>Insurance queries to the doctor from module CallFrom not yet replied to.</summary>
+        Public Function GetInsuranceQuery(ByVal CallFrom As String, ByVal DoCode As String) As DataTable
+            Return _db.GetDataTable("SELECT IQ_SLNO, PT_NO, IQC_QUERY FROM INSQUERY WHERE IQC_MODULE = @callfrom AND DO_CODE = @docode AND IQC_REPLIED = 'N'",
+                "callfrom", CallFrom, "docode", DoCode)
+        End Function
+
     End Class
 
 End Namespace

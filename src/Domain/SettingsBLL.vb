@@ -23,6 +23,13 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return dto
         End Function
 
+        ''' <summary>The string the site gives the BLLs that check who builds them (appSetting BLLAuthString).</summary>
+        Public ReadOnly Property BLLAuthString As String
+            Get
+                Return System.Configuration.ConfigurationManager.AppSettings("BLLAuthString")
+            End Get
+        End Property
+
         Public Function GetBillCounter() As DataTable
             Return _db.GetDataTable("SELECT BC_CODE, BCC_DESC, OU_CODE FROM BILLCOUNTER ORDER BY BCC_DESC")
         End Function

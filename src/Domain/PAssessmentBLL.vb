@@ -1,0 +1,7 @@
+Namespace Cylaza.Mediware.CAS.Domain
+
+    Public Class PAssessmentBLL
+
+    End Class
+
+End Namespace
