@@ -99,7 +99,8 @@ CREATE TABLE EXTADMISSION (             -- admissions of empanelled (external) d
 
 CREATE TABLE USERS (
     US_CODE   varchar(20) PRIMARY KEY,
-    USC_NAME  varchar(100) NOT NULL
+    USC_NAME  varchar(100) NOT NULL,
+    USC_LOGIN varchar(50)               -- login name
 );
 
 CREATE TABLE APPBOOKING (
@@ -1134,4 +1135,143 @@ CREATE TABLE OPDISCHARGE (              -- ER discharge of a visit
     ODC_TRANSPORTATIONMODE varchar(2),  -- 1 own transport, 4 ambulance, else others
     ODC_TRANSPORTATIONOTHDESC varchar(200),
     ODC_OTHERINSTRUCTION varchar(4000)
+);
+
+-- CSSD, dialysis and physiotherapy appointments (AjaxRequest.13)
+CREATE TABLE CSSDBOOKING (
+    CBN_SLNO          integer PRIMARY KEY,
+    EQ_CODE           varchar(20) NOT NULL,   -- equipment
+    CBD_STARTTIME     timestamp NOT NULL,
+    CBD_ENDTIME       timestamp NOT NULL,
+    CBC_REMARKS       varchar(500),
+    CBC_ENTUSER       varchar(20),
+    CBC_CANCEL        varchar(1) NOT NULL DEFAULT 'N',
+    CBC_CANCELREMARKS varchar(500)
+);
+
+CREATE TABLE DIALYSISVISIT (
+    DV_SLNO   integer NOT NULL,
+    PT_NO     varchar(20) NOT NULL,
+    DO_CODE   varchar(20) NOT NULL,
+    DVD_DATE  timestamp NOT NULL
+);
+
+CREATE TABLE DIALBOOKING (              -- the patient's details as booked
+    DBN_SLNO        integer PRIMARY KEY,
+    DV_SLNO         integer NOT NULL,
+    PT_NO           varchar(20) NOT NULL DEFAULT '',
+    DBC_PTNAME      varchar(200),
+    DBC_PTSEX       varchar(1),
+    DBD_PTDOB       timestamp,
+    DBC_PTADD1      varchar(200),
+    DBC_PTEMAIL     varchar(100),
+    DBC_PTMOBILE    varchar(20),
+    DBD_BOOKDATE    timestamp NOT NULL,
+    DBD_BOOKFRMTIME timestamp NOT NULL,
+    DBD_BOOKTOTIME  timestamp NOT NULL,
+    DBC_CONFIRM     varchar(1) NOT NULL DEFAULT 'N',
+    DBC_MARK        varchar(1) NOT NULL DEFAULT 'N',   -- arrived
+    DBD_ENTDATE     timestamp,
+    DBD_EDITDATE    timestamp
+);
+
+CREATE TABLE PHYSIOAPPOINTMENT (
+    PAN_SLNO     integer PRIMARY KEY,
+    PT_NO        varchar(20) NOT NULL DEFAULT '',
+    PTC_PTNAME   varchar(200),
+    PTC_SEX      varchar(1),
+    PTD_DOB      timestamp,
+    PTC_ADD1     varchar(200),
+    PTC_EMAIL    varchar(100),
+    PTC_MOBILE   varchar(20),
+    DO_CODE      varchar(20) NOT NULL DEFAULT '',
+    PAD_BOOKDATE timestamp NOT NULL,
+    PAD_FROMTIME timestamp NOT NULL,
+    PAD_TOTIME   timestamp NOT NULL,
+    PTC_CONFIRM  varchar(1) NOT NULL DEFAULT 'N',
+    PTC_MARK     varchar(1) NOT NULL DEFAULT 'N',   -- arrived
+    PAD_ENTDATE  timestamp NOT NULL,
+    PAD_EDITDATE timestamp,
+    US_CODE      varchar(20) NOT NULL   -- last edited by
+);
+
+-- Module notifications (AjaxRequest.20)
+CREATE TABLE OUTSIDEPROCEDURE (         -- results of tests done outside, a row per result line
+    BMC_SLNO   varchar(20) NOT NULL,
+    PT_NO      varchar(20) NOT NULL,
+    PD_CODE    varchar(20) NOT NULL,
+    OPC_PARAM  varchar(100),
+    DO_CODE    varchar(20),
+    VSC_SLNO   varchar(20),
+    NS_CODE    varchar(20),
+    OPC_OPIP   varchar(1) NOT NULL,     -- O or I
+    OPD_DATE   timestamp NOT NULL,
+    OPN_STATUS integer NOT NULL DEFAULT 0   -- 1: result ready
+);
+
+CREATE TABLE MEDAPPROVAL (              -- medicines waiting for the doctor's approval
+    MA_SLNO    integer PRIMARY KEY,
+    PT_NO      varchar(20) NOT NULL,
+    DO_CODE    varchar(20) NOT NULL,
+    IT_CODE    varchar(20) NOT NULL,
+    MAC_STATUS varchar(1) NOT NULL DEFAULT 'P'   -- P pending, A approved, R rejected
+);
+
+CREATE TABLE INSQUERY (                 -- insurance queries to a doctor
+    IQ_SLNO     integer PRIMARY KEY,
+    PT_NO       varchar(20) NOT NULL,
+    DO_CODE     varchar(20) NOT NULL,
+    IQC_MODULE  varchar(5) NOT NULL,
+    IQC_QUERY   varchar(1000),
+    IQC_REPLIED varchar(1) NOT NULL DEFAULT 'N'
+);
+
+CREATE TABLE STOPCONSULTREQ (           -- requests to stop a doctor's consultation for a day
+    SC_SLNO    integer PRIMARY KEY,
+    MH_CODE    varchar(20) NOT NULL,
+    DO_CODE    varchar(20) NOT NULL,
+    SCD_DATE   date NOT NULL,
+    SCC_STATUS varchar(1) NOT NULL DEFAULT 'P'
+);
+
+CREATE TABLE VISITREQUISITION (
+    VR_SLNO    integer PRIMARY KEY,
+    PT_NO      varchar(20) NOT NULL,
+    MH_CODE    varchar(20) NOT NULL,
+    VRC_TYPE   varchar(1) NOT NULL,     -- V: visit
+    VRC_MODULE varchar(5) NOT NULL,
+    VRD_DATE   timestamp NOT NULL,
+    VRC_STATUS varchar(1) NOT NULL DEFAULT 'P'
+);
+
+CREATE TABLE PROCREQUISITION (
+    PR_SLNO    integer PRIMARY KEY,
+    PT_NO      varchar(20) NOT NULL,
+    MH_CODE    varchar(20) NOT NULL,
+    PD_CODE    varchar(20) NOT NULL,
+    PRD_DATE   timestamp NOT NULL,
+    PRC_STATUS varchar(1) NOT NULL DEFAULT 'P'
+);
+
+CREATE TABLE MENUMASTER (
+    CMENU_ID       integer PRIMARY KEY,
+    CMENU_UNIQUEID varchar(50) NOT NULL,
+    CMENU_NAME     varchar(100) NOT NULL,
+    CMENU_MODULE   varchar(5) NOT NULL,
+    CMENU_TYPE     varchar(1) NOT NULL,   -- S: screen
+    CMENU_PARENT   varchar(20) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE USERMENU (                 -- menu rights of a user in a hospital
+    MH_CODE   varchar(20) NOT NULL,
+    US_CODE   varchar(20) NOT NULL,
+    CMENU_ID  integer NOT NULL,
+    PRIMARY KEY (MH_CODE, US_CODE, CMENU_ID)
+);
+
+CREATE TABLE WASHINGLIST (              -- laundry washing lists
+    WL_SLNO    integer PRIMARY KEY,
+    MH_CODE    varchar(20) NOT NULL,
+    WLD_DATE   timestamp NOT NULL,
+    WLC_STATUS varchar(1) NOT NULL DEFAULT 'S'   -- S sent, A accepted, R rejected
 );

@@ -128,6 +128,26 @@ Partial Public Class AjaxRequest
                 EMR_NursesAssessment(Request("sPatientNo"), Request("sDoctor"), Request("sOpnKey"), Request("Mhcode"))
             Case "EMR_ERDischargeSummary"
                 EMR_ERDischargeSummary(Request("sPatientNo"), Request("sDoctor"), Request("visitno"))
+            Case "CopyAppointmentRadio"
+                CopyAppointmentRadio(Request("nAppBlockSlno"), Request("AppBKLhcode"), Request("EquipmentCode"), Request("sNewAppDate"), Request("sNewAppTime"), Request("nNewToken"), Request("sNewScheduleSerial"), Request("sMode"))
+            Case "GetAppointmentInfoDialysis"
+                GetAppointmentInfoDialysis(Request("Bkslno"), Request("lhcode"), Request("SlotSerial"))
+            Case "GetAppointmentInfoPhysio"
+                GetAppointmentInfoPhysio(Request("Bkslno"), Request("lhcode"), Request("SlotSerial"))
+            Case "NS_GetNotifications"
+                NS_GetNotifications(Request("From"), RequestValue("NSCode", ""))
+            Case "OP_GetNotifications"
+                OP_GetNotifications(Request("DoCode"), Request("VsdDate"))
+            Case "CD_GetNotifications"
+                CD_GetNotifications(Request("DoCode"), Request("VsdDate"), Request("From"))
+            Case "CAS_GetNotifications"
+                CAS_GetNotifications(Request("AppDate"))
+            Case "PA_GetNotifications"
+                PA_GetNotifications(Request("DoCode"), Request("VsdDate"), Request("From"))
+            Case "LD_GetNotifications"
+                LD_GetNotifications(Request("DoCode"), Request("VsdDate"), Request("From"))
+            Case "DL_GetNotifications"
+                DL_GetNotifications(Request("DoCode"), Request("VsdDate"), Request("From"))
         End Select
     End Sub
 

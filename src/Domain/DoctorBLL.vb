@@ -35,7 +35,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' given; an empty code leaves out its condition.
         ''' </summary>
         Public Function GetDatatable(ByVal sCondition As String, ByVal DoCode As String, ByVal DpCode As String, ByVal MhCode As String) As DataTable
-            Return _db.GetDataTable("SELECT D.DO_CODE AS DoCode, D.DOC_NAME AS DocName, D.DP_CODE AS DepartmentCode, P.DPC_DESC " &
+            Return _db.GetDataTable("SELECT D.DO_CODE AS DoCode, D.DOC_NAME AS DocName, D.DP_CODE AS DepartmentCode, P.DPC_DESC, P.DPC_DESC AS DocSpeciality " &
                 "FROM DOCTOR D LEFT JOIN DEPARTMENT P ON P.DP_CODE = D.DP_CODE " &
                 "WHERE (@docode = '' OR D.DO_CODE = @docode) AND (@dpcode = '' OR D.DP_CODE = @dpcode) AND (@mhcode = '' OR D.MH_CODE = @mhcode)" &
                 If(sCondition = "", "", " AND (" & sCondition & ")") & " ORDER BY D.DOC_NAME",
@@ -84,6 +84,12 @@ Namespace Cylaza.Mediware.CAS.Domain
         Public Function GetOpnKey(ByVal DoCode As String, ByVal PtNo As String, ByVal VisitNo As String, ByVal MhCode As String) As DataTable
             Return _db.GetDataTable("SELECT OPN_KEY FROM OPCONSULT WHERE DO_CODE = @docode AND PT_NO = @ptno AND VSC_SLNO = @visitno AND MH_CODE = @mhcode",
                 "docode", DoCode, "ptno", PtNo, "visitno", VisitNo, "mhcode", MhCode)
+        End Function
+
+        ''' <summary>The type of the doctor's department (P: physiotherapy); empty when unknown.</summary>
+        Public Function GetDoctorSpeciality(ByVal DoCode As String) As String
+            Dim dt As DataTable = _db.GetDataTable("SELECT COALESCE(P.DPC_DPTYPE, '') FROM DOCTOR D LEFT JOIN DEPARTMENT P ON P.DP_CODE = D.DP_CODE WHERE D.DO_CODE = @docode", "docode", DoCode)
+            Return If(dt.Rows.Count > 0, dt.Rows(0)(0), "")
         End Function
 
     End Class

@@ -17,6 +17,11 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "ORDER BY V.IPD_DATE, V.IP_NO", "docode", DoCode, "nscode", NsCode, "hours", DischargeHours, "close", Close)
         End Function
 
+        ''' <summary>The number of medicines waiting for the doctor's approval.</summary>
+        Public Function CheckMedicineApprovalPendingCount(ByVal DoCode As String) As Integer
+            Return CInt(_db.GetDataTable("SELECT COUNT(*) FROM MEDAPPROVAL WHERE DO_CODE = @docode AND MAC_STATUS = 'P'", "docode", DoCode).Rows(0)(0))
+        End Function
+
     End Class
 
 End Namespace

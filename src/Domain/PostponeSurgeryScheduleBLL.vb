@@ -1,0 +1,13 @@
+Namespace Cylaza.Mediware.CAS.Domain
+
+    Public Class PostponeSurgeryScheduleBLL
+
+        ''' <summary>
+        ''' Built with the string the site gives its BLLs (SettingsBLL.BLLAuthString).
+        ''' </summary>
+        Public Sub New(ByVal AuthString As String)
+        End Sub
+
+    End Class
+
+End Namespace
