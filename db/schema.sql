@@ -396,7 +396,8 @@ CREATE TABLE MEDDICTIONARY (
 CREATE TABLE EMRTEMPLATE (
     TMC_TYPE    varchar(20) NOT NULL,
     TMC_KEYWORD varchar(50) NOT NULL,
-    TMC_DESC    varchar(4000)
+    TMC_DESC    varchar(4000),
+    DO_CODE     varchar(20)             -- the doctor's own template; none: common
 );
 
 -- Outlets, bill counters and nursing parameters
@@ -465,4 +466,79 @@ CREATE TABLE IPINVESTIGATION (
     PD_CODE     varchar(20) NOT NULL,
     IID_REQDATE timestamp NOT NULL,
     IIC_REMARKS varchar(500)
+);
+
+-- AjaxRequest.24, AjaxRequest.25: quality incidents, user menus, chat and the drug database mapping
+CREATE TABLE INCIDENTMASTER (           -- incident categories
+    IM_CODE   varchar(20) PRIMARY KEY,
+    IMC_DESC  varchar(200) NOT NULL
+);
+
+CREATE TABLE INCIDENTTYPE (
+    ID_CODE   varchar(20) PRIMARY KEY,
+    IDC_DESC  varchar(200) NOT NULL,
+    IM_CODE   varchar(20) NOT NULL
+);
+
+CREATE TABLE HOSPLOCATION (
+    HL_CODE      varchar(20) PRIMARY KEY,
+    HLC_LOCATION varchar(200) NOT NULL
+);
+
+CREATE TABLE INCIDENTREPORT (
+    IR_NO            varchar(20) PRIMARY KEY,
+    IRD_DATE         timestamp NOT NULL,
+    IM_CODE          varchar(20),
+    ID_CODE          varchar(20),
+    HL_CODE          varchar(20),
+    IRC_CONCERNEDHOD varchar(20),       -- none: not yet sent to a head of department
+    INDSTATUS        varchar(1) NOT NULL DEFAULT 'E'   -- E entered
+);
+
+CREATE TABLE MENUMASTER (
+    CMENU_UNIQUEID varchar(50) PRIMARY KEY,
+    CMENU_DESC     varchar(200),
+    CMENU_MODULE   varchar(10) NOT NULL,  -- QA quality, LD laundry, ...
+    CMENU_TYPE     varchar(1) NOT NULL,   -- S screen
+    CMENU_PARENTID varchar(50)
+);
+
+CREATE TABLE USERMENU (                 -- the menus a user holds in a hospital
+    MH_CODE        varchar(20) NOT NULL,
+    US_CODE        varchar(20) NOT NULL,
+    CMENU_UNIQUEID varchar(50) NOT NULL,
+    PRIMARY KEY (MH_CODE, US_CODE, CMENU_UNIQUEID)
+);
+
+CREATE TABLE USERCHAT (
+    UCC_ID        integer PRIMARY KEY,
+    US_CODE       varchar(20) NOT NULL,   -- sender
+    MH_CODE       varchar(20) NOT NULL,
+    UCC_TOUSCODE  varchar(20),
+    UCC_MESSAGE   varchar(4000) NOT NULL,
+    UCC_GROUPCHAT varchar(1) NOT NULL DEFAULT 'N',
+    UCC_VIEWED    varchar(1) NOT NULL DEFAULT 'N',
+    UCD_DATE      timestamp NOT NULL
+);
+
+CREATE TABLE DRUGDBMAPPING (            -- our generics and items to the drug database's codes
+    DDB_TYPE     varchar(20) NOT NULL,    -- generic, item
+    DDB_CODE     varchar(20) NOT NULL,
+    DDB_EXTERNAL varchar(1) NOT NULL DEFAULT 'N',  -- Y: an external medicine
+    DDB_TSIC     varchar(20) NOT NULL
+);
+
+CREATE TABLE PATDRUGALLERGY (
+    PT_NO       varchar(20) NOT NULL,
+    DDA_CODE    varchar(20) NOT NULL,     -- the drug database's allergy code
+    PDA_REMARKS varchar(500)
+);
+
+CREATE TABLE PATDIAGNOSIS (
+    PT_NO       varchar(20) NOT NULL,
+    OPN_KEY     integer NOT NULL,         -- consultation
+    DO_CODE     varchar(20),
+    ICD_CODE    varchar(20) NOT NULL,
+    ICD_VERSION varchar(10) NOT NULL,
+    ICD_LEVEL   integer NOT NULL DEFAULT 1   -- 1 principal, 2 secondary
 );

@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports System.Web
 Imports System.Web.Script.Serialization
 Imports System.Web.Services
-Imports Cylaza.Sysatro.CAS.Domain
+Imports Cylaza.Mediware.CAS.Domain
 
 Partial Public Class AjaxRequest
     Inherits System.Web.UI.Page
@@ -62,10 +62,10 @@ Partial Public Class AjaxRequest
                         Dim patientBLL As New PatientBLL
                         Dim dtPatient As DataTable = patientBLL.GetPatientById(objPatient.patientId, "", "", "", "")
                         If Not IsNothing(dtPatient) AndAlso dtPatient.Rows.Count > 0 Then
-                            objPatient.gender = dtPatient(0)("PTC_SEX") & ""
-                            objPatient.monthAge = dtPatient(0)("PTN_MONTHAGE")
-                            objPatient.yearAge = dtPatient(0)("PTN_YEARAGE")
-                            objPatient.dayAge = dtPatient(0)("PTN_DAYAGE")
+                            objPatient.gender = dtPatient.Rows(0)("PTC_SEX") & ""
+                            objPatient.monthAge = dtPatient.Rows(0)("PTN_MONTHAGE")
+                            objPatient.yearAge = dtPatient.Rows(0)("PTN_YEARAGE")
+                            objPatient.dayAge = dtPatient.Rows(0)("PTN_DAYAGE")
                             ''Set patient as lactating
                             objPatient.lactating = True
                         End If

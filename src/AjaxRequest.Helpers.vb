@@ -16,4 +16,12 @@ Partial Public Class AjaxRequest
         End Select
     End Function
 
+    ''' <summary>
+    ''' One notification card: a bubble with the count beside the caption; the id, caption and link
+    ''' are encoded, the link opens on a click.
+    ''' </summary>
+    Private Function MakeNotificationCard(ByVal NotifyId As String, ByVal DisplayCaption As String, ByVal NotificationType As Integer, ByVal NotificationCount As Integer, ByVal RedirectUrl As String, Optional ByVal RequireTitleOnPopup As Boolean = False) As String
+        Return "<div id ='" & HttpUtility.HtmlAttributeEncode(NotifyId) & "' class='NotificationCard' title='" & HttpUtility.HtmlAttributeEncode(DisplayCaption) & "' data-showtitle='" & RequireTitleOnPopup & "' data-notifytype='" & NotificationType & "' data-count='" & NotificationCount & "' data-url='" & HttpUtility.HtmlAttributeEncode(RedirectUrl) & "' ><span><span class='NotifyBubbleLeft'>" & NotificationCount & "</span> " & HttpUtility.HtmlEncode(DisplayCaption) & "</span></div>"
+    End Function
+
 End Class

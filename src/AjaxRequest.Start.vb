@@ -102,6 +102,14 @@ Partial Public Class AjaxRequest
                 Response.Write(LD_SetMHCode(Request("MHCode"), Request("CNRCode"), Request("countername")))
             Case "DT_LoadDietSummary"
                 DT_LoadDietSummary(Request("sPatientNo"), Request("VisitIpNo"), Request("OPIP"))
+            Case "Quality_IncidentCategory"
+                Quality_IncidentCategory(Request("sWord"))
+            Case "Quality_IncidentType"
+                Quality_IncidentType(Request("Code"), Request("sWord"))
+            Case "Quality_GetNotifications"
+                Quality_GetNotifications()
+            Case "LoadLocation"
+                LoadLocation(Request("sWord"))
         End Select
     End Sub
 

@@ -19,6 +19,13 @@ Public Module Site
         Return Client.GetStringAsync("AjaxRequest.aspx?Method=" & query).Result
     End Function
 
+    ''' <summary>Signs in through the stand-in, then POSTs json to the page method AjaxRequest.aspx/name; returns the answer with its \u escapes undone.</summary>
+    Public Function PageMethod(ByVal name As String, ByVal json As String) As String
+        Client.GetStringAsync("SignIn.axd?HoCode=H1&UserCode=U1&UserName=nurse&DoCode=D1").Wait()
+        Dim answer As HttpResponseMessage = Client.PostAsync("AjaxRequest.aspx/" & name, New StringContent(json, Text.Encoding.UTF8, "application/json")).Result
+        Return Text.RegularExpressions.Regex.Unescape(answer.EnsureSuccessStatusCode().Content.ReadAsStringAsync().Result)
+    End Function
+
     ''' <summary>Runs SQL on the test database: seeds rows, or reads them back.</summary>
     Public Function Sql(ByVal text As String) As Object
         Using con As New NpgsqlConnection("Host=127.0.0.1;Port=5433;Database=cas;Username=postgres")

@@ -22,6 +22,17 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return True
         End Function
 
+
+        ''' <summary>
+        ''' The diagnoses of the patient's consultation OpnKey, by the doctor DoCode and of the level
+        ''' IcdLevel (1 principal, 2 secondary) where given.
+        ''' </summary>
+        Public Function LoadDiagnosis(ByVal PtNo As String, ByVal OpnKey As Long, ByVal DoCode As String, ByVal IcdLevel As String) As DataTable
+            Return _db.GetDataTable("SELECT ICD_CODE, ICD_VERSION, ICD_LEVEL, DO_CODE FROM PATDIAGNOSIS WHERE PT_NO = @ptno AND OPN_KEY = @opnkey " &
+                "AND (@docode = '' OR DO_CODE = @docode) AND (@level = '' OR CAST(ICD_LEVEL AS varchar) = @level) ORDER BY ICD_LEVEL, ICD_CODE",
+                "ptno", PtNo, "opnkey", OpnKey, "docode", DoCode, "level", IcdLevel)
+        End Function
+
     End Class
 
 End Namespace

@@ -16,6 +16,16 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "AND (@fscode = '' OR FS_CODE = @fscode) ORDER BY FSC_DESC", "fmcode", FMCode, "filter", Filter, "fscode", FsCode)
         End Function
 
+
+        ''' <summary>
+        ''' The drug database codes (DrugDbCode, also as DDB_TSIC) of the codes in sCodes (comma separated)
+        ''' of the kind sType (generic, item, ...); bExternal picks the mapping of external medicines.
+        ''' </summary>
+        Public Function GetDrugDbCode(ByVal sType As String, ByVal sCodes As String, ByVal bExternal As Boolean) As DataTable
+            Return _db.GetDataTable("SELECT DDB_TSIC AS DrugDbCode, DDB_TSIC FROM DRUGDBMAPPING WHERE DDB_TYPE = @type AND DDB_CODE = ANY(string_to_array(@codes, ',')) " &
+                "AND DDB_EXTERNAL = @external ORDER BY DDB_CODE", "type", sType, "codes", sCodes, "external", If(bExternal, "Y", "N"))
+        End Function
+
     End Class
 
 End Namespace

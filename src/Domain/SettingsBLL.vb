@@ -27,6 +27,18 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return _db.GetDataTable("SELECT BC_CODE, BCC_DESC, OU_CODE FROM BILLCOUNTER ORDER BY BCC_DESC")
         End Function
 
+
+        ''' <summary>
+        ''' The last nCount chat messages of the hospital that the user sent or got, or that went to the
+        ''' group, older than the message nLastChatId (0: the latest), newest first.
+        ''' </summary>
+        Public Function LoadChatHistory(ByVal UserCode As String, ByVal MhCode As String, ByVal nLastChatId As Double, ByVal nCount As Integer) As DataTable
+            Return _db.GetDataTable("SELECT C.UCC_ID, C.US_CODE, C.MH_CODE, C.UCC_TOUSCODE, C.UCC_MESSAGE, C.UCC_GROUPCHAT, C.UCC_VIEWED, C.UCD_DATE, U.USC_NAME " &
+                "FROM USERCHAT C LEFT JOIN USERS U ON U.US_CODE = C.US_CODE WHERE C.MH_CODE = @mhcode " &
+                "AND (C.US_CODE = @uscode OR C.UCC_TOUSCODE = @uscode OR C.UCC_GROUPCHAT = 'Y') AND (@lastid = 0 OR C.UCC_ID < @lastid) " &
+                "ORDER BY C.UCC_ID DESC LIMIT @count", "mhcode", MhCode, "uscode", UserCode, "lastid", nLastChatId, "count", nCount)
+        End Function
+
     End Class
 
 End Namespace

@@ -9,19 +9,30 @@ Imports System.Web.Hosting
 
 Public Module WebHost
 
+    Private Site As String
+    Private Host As AppHost
+
     Public Sub Main(ByVal args() As String)
-        Dim host As AppHost = CType(ApplicationHost.CreateApplicationHost(GetType(AppHost), "/", Path.GetFullPath(args(0))), AppHost)
+        Site = Path.GetFullPath(args(0))
+        Host = NewHost()
         Dim listener As New HttpListener()
         listener.Prefixes.Add("http://127.0.0.1:" & args(1) & "/")
         listener.Start()
         Console.WriteLine("Listening on http://127.0.0.1:" & args(1) & "/")
         Do
             Dim ctx As HttpListenerContext = listener.GetContext()
-            ThreadPool.QueueUserWorkItem(Sub() Serve(host, ctx))
+            ThreadPool.QueueUserWorkItem(Sub() Serve(ctx))
         Loop
     End Sub
 
-    Private Sub Serve(ByVal host As AppHost, ByVal ctx As HttpListenerContext)
+    ''' <summary>
+    ''' The site's application; a new one when ASP.NET has unloaded the old (Web.config or bin changed), as IIS restarts it.
+    ''' </summary>
+    Private Function NewHost() As AppHost
+        Return CType(ApplicationHost.CreateApplicationHost(GetType(AppHost), "/", Site), AppHost)
+    End Function
+
+    Private Sub Serve(ByVal ctx As HttpListenerContext)
         Try
             Dim body As New MemoryStream()
             ctx.Request.InputStream.CopyTo(body)
@@ -33,7 +44,15 @@ Public Module WebHost
             Dim status As Integer
             Dim outHeaders() As String = Nothing
             Dim outBody() As Byte = Nothing
-            host.Process(ctx.Request.HttpMethod, ctx.Request.Url.AbsolutePath, ctx.Request.Url.Query.TrimStart("?"c), headers.ToArray(), body.ToArray(), status, outHeaders, outBody)
+            Dim h As AppHost = Host
+            Try
+                h.Process(ctx.Request.HttpMethod, ctx.Request.Url.AbsolutePath, ctx.Request.Url.Query.TrimStart("?"c), headers.ToArray(), body.ToArray(), status, outHeaders, outBody)
+            Catch ex As AppDomainUnloadedException
+                SyncLock GetType(AppHost)
+                    If Host Is h Then Host = NewHost()
+                End SyncLock
+                Host.Process(ctx.Request.HttpMethod, ctx.Request.Url.AbsolutePath, ctx.Request.Url.Query.TrimStart("?"c), headers.ToArray(), body.ToArray(), status, outHeaders, outBody)
+            End Try
             ctx.Response.StatusCode = status
             For i As Integer = 0 To outHeaders.Length - 2 Step 2
                 If outHeaders(i) = "Content-Type" Then

@@ -1,0 +1,7 @@
+Namespace DrugDatabase
+
+    Public Class DrugInteractionHtml
+        Public Property html As String
+    End Class
+
+End Namespace
