@@ -464,7 +464,8 @@ CREATE TABLE MEDDICTIONARY (
 CREATE TABLE EMRTEMPLATE (
     TMC_TYPE    varchar(20) NOT NULL,
     TMC_KEYWORD varchar(50) NOT NULL,
-    TMC_DESC    varchar(4000)
+    TMC_DESC    varchar(4000),
+    DO_CODE     varchar(20)             -- the doctor's own template; none: common
 );
 
 -- Outlets, bill counters and nursing parameters
@@ -1253,25 +1254,76 @@ CREATE TABLE PROCREQUISITION (
     PRC_STATUS varchar(1) NOT NULL DEFAULT 'P'
 );
 
-CREATE TABLE MENUMASTER (
-    CMENU_ID       integer PRIMARY KEY,
-    CMENU_UNIQUEID varchar(50) NOT NULL,
-    CMENU_NAME     varchar(100) NOT NULL,
-    CMENU_MODULE   varchar(5) NOT NULL,
-    CMENU_TYPE     varchar(1) NOT NULL,   -- S: screen
-    CMENU_PARENT   varchar(20) NOT NULL DEFAULT ''
-);
-
-CREATE TABLE USERMENU (                 -- menu rights of a user in a hospital
-    MH_CODE   varchar(20) NOT NULL,
-    US_CODE   varchar(20) NOT NULL,
-    CMENU_ID  integer NOT NULL,
-    PRIMARY KEY (MH_CODE, US_CODE, CMENU_ID)
-);
-
 CREATE TABLE WASHINGLIST (              -- laundry washing lists
     WL_SLNO    integer PRIMARY KEY,
     MH_CODE    varchar(20) NOT NULL,
     WLD_DATE   timestamp NOT NULL,
     WLC_STATUS varchar(1) NOT NULL DEFAULT 'S'   -- S sent, A accepted, R rejected
 );
+
+-- AjaxRequest.24, AjaxRequest.25: quality incidents, user menus, chat and the drug database mapping
+CREATE TABLE INCIDENTMASTER (           -- incident categories
+    IM_CODE   varchar(20) PRIMARY KEY,
+    IMC_DESC  varchar(200) NOT NULL
+);
+
+CREATE TABLE INCIDENTTYPE (
+    ID_CODE   varchar(20) PRIMARY KEY,
+    IDC_DESC  varchar(200) NOT NULL,
+    IM_CODE   varchar(20) NOT NULL
+);
+
+CREATE TABLE HOSPLOCATION (
+    HL_CODE      varchar(20) PRIMARY KEY,
+    HLC_LOCATION varchar(200) NOT NULL
+);
+
+CREATE TABLE INCIDENTREPORT (
+    IR_NO            varchar(20) PRIMARY KEY,
+    IRD_DATE         timestamp NOT NULL,
+    IM_CODE          varchar(20),
+    ID_CODE          varchar(20),
+    HL_CODE          varchar(20),
+    IRC_CONCERNEDHOD varchar(20),       -- none: not yet sent to a head of department
+    INDSTATUS        varchar(1) NOT NULL DEFAULT 'E'   -- E entered
+);
+
+CREATE TABLE MENUMASTER (
+    CMENU_UNIQUEID varchar(50) PRIMARY KEY,
+    CMENU_DESC     varchar(200),
+    CMENU_MODULE   varchar(10) NOT NULL,  -- QA quality, LD laundry, ...
+    CMENU_TYPE     varchar(1) NOT NULL,   -- S screen
+    CMENU_PARENTID varchar(50)
+);
+
+CREATE TABLE USERMENU (                 -- the menus a user holds in a hospital
+    MH_CODE        varchar(20) NOT NULL,
+    US_CODE        varchar(20) NOT NULL,
+    CMENU_UNIQUEID varchar(50) NOT NULL,
+    PRIMARY KEY (MH_CODE, US_CODE, CMENU_UNIQUEID)
+);
+
+CREATE TABLE USERCHAT (
+    UCC_ID        integer PRIMARY KEY,
+    US_CODE       varchar(20) NOT NULL,   -- sender
+    MH_CODE       varchar(20) NOT NULL,
+    UCC_TOUSCODE  varchar(20),
+    UCC_MESSAGE   varchar(4000) NOT NULL,
+    UCC_GROUPCHAT varchar(1) NOT NULL DEFAULT 'N',
+    UCC_VIEWED    varchar(1) NOT NULL DEFAULT 'N',
+    UCD_DATE      timestamp NOT NULL
+);
+
+CREATE TABLE DRUGDBMAPPING (            -- our generics and items to the drug database's codes
+    DDB_TYPE     varchar(20) NOT NULL,    -- generic, item
+    DDB_CODE     varchar(20) NOT NULL,
+    DDB_EXTERNAL varchar(1) NOT NULL DEFAULT 'N',  -- Y: an external medicine
+    DDB_TSIC     varchar(20) NOT NULL
+);
+
+CREATE TABLE PATDRUGALLERGY (
+    PT_NO       varchar(20) NOT NULL,
+    DDA_CODE    varchar(20) NOT NULL,     -- the drug database's allergy code
+    PDA_REMARKS varchar(500)
+);
+

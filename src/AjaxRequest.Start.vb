@@ -148,6 +148,14 @@ Partial Public Class AjaxRequest
                 LD_GetNotifications(Request("DoCode"), Request("VsdDate"), Request("From"))
             Case "DL_GetNotifications"
                 DL_GetNotifications(Request("DoCode"), Request("VsdDate"), Request("From"))
+            Case "Quality_IncidentCategory"
+                Quality_IncidentCategory(Request("sWord"))
+            Case "Quality_IncidentType"
+                Quality_IncidentType(Request("Code"), Request("sWord"))
+            Case "Quality_GetNotifications"
+                Quality_GetNotifications()
+            Case "LoadLocation"
+                LoadLocation(Request("sWord"))
         End Select
     End Sub
 

@@ -21,8 +21,8 @@ Public Class NotificationTests
             "INSERT INTO STOPCONSULTREQ VALUES (1,'H1','D1',CURRENT_DATE,'P'),(2,'H1','D2',CURRENT_DATE,'P'),(3,'H2','D1',CURRENT_DATE,'P'),(4,'H1','D1',CURRENT_DATE - 1,'P');" &
             "INSERT INTO VISITREQUISITION VALUES (1,'PT1','H1','V','OP',now(),'P'),(2,'PT2','H1','V','OP',now(),'D');" &
             "INSERT INTO PROCREQUISITION VALUES (1,'PT1','H1','CBC',now(),'P'),(2,'PT2','H1','LFT',now(),'P'),(3,'PT3','H1','LFT',now() - interval '1 day','P');" &
-            "INSERT INTO MENUMASTER VALUES (1,'WASHINGSENDAPPROVAL','Washing approval','LD','S',''),(2,'WASHINGLIST','Washing list','LD','S','');" &
-            "INSERT INTO USERMENU VALUES ('H1','U1',1),('H1','U1',2);" &
+            "INSERT INTO MENUMASTER VALUES ('WASHINGSENDAPPROVAL','Washing approval','LD','S',NULL),('WASHINGLIST','Washing list','LD','S',NULL);" &
+            "INSERT INTO USERMENU VALUES ('H1','U1','WASHINGSENDAPPROVAL'),('H1','U1','WASHINGLIST');" &
             "INSERT INTO WASHINGLIST VALUES (1,'H1',now(),'S'),(2,'H1',now(),'S'),(3,'H1',now(),'A');")
     End Sub
 
@@ -79,9 +79,9 @@ Public Class NotificationTests
 
     <Test>
     Public Sub WithoutTheMenuRightOrAnythingWaiting_OnlyTheFixedCardsAreWritten()
-        Sql("DELETE FROM USERMENU WHERE CMENU_ID = 1")
+        Sql("DELETE FROM USERMENU WHERE CMENU_UNIQUEID = 'WASHINGSENDAPPROVAL'")
         Assert.AreEqual("", Job("LD_GetNotifications&DoCode=D1&VsdDate=&From=LD"))
-        Sql("INSERT INTO USERMENU VALUES ('H1','U1',1)")
+        Sql("INSERT INTO USERMENU VALUES ('H1','U1','WASHINGSENDAPPROVAL')")
         Assert.AreEqual("", Job("NS_GetNotifications&From=NS&NSCode=NS9"))
         Assert.AreEqual("", Job("PA_GetNotifications&DoCode=D1&VsdDate=14/12/2026&From=CD"))
         Assert.AreEqual("", Job("DL_GetNotifications&DoCode=D1&VsdDate=&From=LD"))

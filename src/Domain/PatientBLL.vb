@@ -5,13 +5,14 @@ Namespace Cylaza.Mediware.CAS.Domain
         Private ReadOnly _db As New ClassDbFunctions()
 
         ''' <summary>
-        ''' The patient PtNo, if the name holds PtName and the sex, salutation and nationality
-        ''' codes match (an empty value leaves out its condition).
+        ''' The patient PtNo with the age in years, months and days; the name (part), sex, nationality
+        ''' and salutation narrow it where given.
         ''' </summary>
-        Public Function GetPatientById(ByVal PtNo As String, ByVal PtName As String, ByVal Sex As String, ByVal SaCode As String, ByVal NtCode As String) As DataTable
-            Return _db.GetDataTable("SELECT P.* FROM PATIENT P WHERE P.PT_NO = @ptno AND P.PTC_PTNAME ILIKE '%' || @name || '%' " &
-                "AND (@sex = '' OR P.PTC_SEX = @sex) AND (@sacode = '' OR P.SA_CODE = @sacode) AND (@ntcode = '' OR P.NT_CODE = @ntcode)",
-                "ptno", PtNo, "name", PtName, "sex", Sex, "sacode", SaCode, "ntcode", NtCode)
+        Public Function GetPatientById(ByVal PtNo As String, ByVal PtName As String, ByVal Sex As String, ByVal NtCode As String, ByVal SaCode As String) As DataTable
+            Return _db.GetDataTable("SELECT PT_NO, PTC_PTNAME, PTC_SEX, PTD_DOB, EXTRACT(YEAR FROM AGE(CURRENT_DATE, PTD_DOB)) AS PTN_YEARAGE, " &
+                "EXTRACT(MONTH FROM AGE(CURRENT_DATE, PTD_DOB)) AS PTN_MONTHAGE, EXTRACT(DAY FROM AGE(CURRENT_DATE, PTD_DOB)) AS PTN_DAYAGE FROM PATIENT " &
+                "WHERE PT_NO = @ptno AND PTC_PTNAME ILIKE '%' || @name || '%' AND (@sex = '' OR PTC_SEX = @sex) AND (@ntcode = '' OR NT_CODE = @ntcode) " &
+                "AND (@sacode = '' OR SA_CODE = @sacode)", "ptno", PtNo, "name", PtName, "sex", Sex, "ntcode", NtCode, "sacode", SaCode)
         End Function
 
     End Class
