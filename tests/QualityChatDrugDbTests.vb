@@ -7,7 +7,7 @@ Public Class QualityChatDrugDbTests
     <OneTimeSetUp>
     Public Sub Seed()
         Sql("TRUNCATE USERS, MEDDICTIONARY, EMRTEMPLATE, INCIDENTMASTER, INCIDENTTYPE, HOSPLOCATION, INCIDENTREPORT, MENUMASTER, USERMENU, USERCHAT, DRUGDBMAPPING, PATIENT, PATDRUGALLERGY, OPDIAGNOSIS;" &
-            "INSERT INTO USERS (US_CODE, USC_NAME, USC_LOGIN) VALUES ('U1','nurse','nurse'),('U2','Dr Ravi'),('U3','Anna');" &
+            "INSERT INTO USERS (US_CODE, USC_NAME, USC_LOGIN) VALUES ('U1','nurse','nurse'),('U2','Dr Ravi',NULL),('U3','Anna',NULL);" &
             "INSERT INTO MEDDICTIONARY (MDC_WORD) VALUES ('fever'),('fervent'),('cough');" &
             "INSERT INTO EMRTEMPLATE (TMC_TYPE, TMC_KEYWORD, TMC_DESC, DO_CODE) VALUES ('HPI','cough','Cough & cold',NULL),('HPI','cold','Cold only','D1'),('EXAM','chest','Chest clear','D2'),('EXAM','cornea','Clear cornea','D1'),('ROS','cns','Normal',NULL);" &
             "INSERT INTO INCIDENTMASTER VALUES ('C1','Medication error'),('C2','Patient fall'),('C3','Equipment failure');" &
