@@ -16,7 +16,8 @@ CREATE TABLE DOCTOR (
     DOC_EMAIL  varchar(100),
     DOC_QUAL   varchar(100),
     DOC_REGNO  varchar(50),
-    DOC_HOD    varchar(1) NOT NULL DEFAULT 'N'   -- head of the department
+    DOC_HOD    varchar(1) NOT NULL DEFAULT 'N',  -- head of the department
+    DOC_CASUALTY varchar(1) NOT NULL DEFAULT 'N' -- casualty (emergency) doctor
 );
 
 CREATE VIEW VW_DOCTOR AS SELECT DO_CODE, DOC_NAME, DP_CODE, MH_CODE, DOC_NONCON FROM DOCTOR;
@@ -55,7 +56,9 @@ CREATE TABLE PATIENT (
     PTC_SEX    varchar(1),              -- M or F
     PTD_DOB    timestamp,
     PTC_PHOTO  varchar(200),            -- file under the web image path
-    NT_CODE    varchar(20)
+    NT_CODE    varchar(20),
+    PTC_MOBILE varchar(20),
+    PTC_PTTYPE varchar(2)               -- VI: VIP, VV: VVIP
 );
 
 CREATE TABLE NATIONALITY (
@@ -324,12 +327,14 @@ CREATE TABLE BCSTOCKDETAIL (            -- its bags, and the patient a bag was i
 
 -- Settings
 CREATE TABLE HOSPITALSETTINGS (
-    HSC_WEBIMAGEPATH varchar(200)
+    HSC_WEBIMAGEPATH varchar(200),
+    HSC_APPOINTMENTMODE integer NOT NULL DEFAULT 0   -- 0 slot time, 1 token
 );
 
 CREATE TABLE DOCTORSETTINGS (
     DO_CODE                 varchar(20) PRIMARY KEY,
-    DSC_ENABLETEXTSELECTION varchar(1) NOT NULL DEFAULT 'N'
+    DSC_ENABLETEXTSELECTION varchar(1) NOT NULL DEFAULT 'N',
+    DSC_CONSULTTYPE         varchar(1) NOT NULL DEFAULT 'N'   -- Y: New/Old by VSC_FIRST (consult schedule)
 );
 
 -- Investigations: a bill of procedures and their test results
@@ -465,4 +470,42 @@ CREATE TABLE IPINVESTIGATION (
     PD_CODE     varchar(20) NOT NULL,
     IID_REQDATE timestamp NOT NULL,
     IIC_REMARKS varchar(500)
+);
+
+-- Out-patient visits: AjaxRequest.10
+CREATE TABLE SCHEME (
+    SC_CODE   varchar(20) PRIMARY KEY,
+    SCC_NAME  varchar(200) NOT NULL
+);
+
+CREATE TABLE VISIT (
+    VSC_SLNO         varchar(20) PRIMARY KEY,
+    PT_NO            varchar(20) NOT NULL,
+    DO_CODE          varchar(20) NOT NULL,
+    VSD_DATE         timestamp NOT NULL,      -- arrival
+    VSC_STATUS       varchar(1) NOT NULL,     -- P arrived, A/B pre-consult, S being seen, C consulted, O completed, R reopened, ...
+    VSC_FIRST        varchar(10),             -- N new, F first, R revisit, R[IP]
+    VSC_ENT          varchar(1),              -- N new, C converted reference
+    VSC_USER         varchar(20),             -- registered by
+    VSN_TOKEN        integer,
+    VSD_APPTIME      timestamp,               -- appointment time
+    VSD_CONSULTSTART timestamp,
+    VSC_RESULTREADY  varchar(1) NOT NULL DEFAULT 'N',
+    VSC_REOPENSTATUS varchar(1) NOT NULL DEFAULT 'N',   -- R reopened, C re-consulted
+    VSC_OBSERVATION  varchar(1),              -- Y in observation, D discharged from it
+    VSC_ROOM         varchar(50),             -- observation room and bed
+    VSC_BED          varchar(50),
+    VSC_TRIAGE       varchar(10),
+    INS_SLNO         varchar(20),             -- insurance
+    SC_CODE          varchar(20),             -- scheme
+    VSC_EMERGENCY    varchar(1),
+    VSC_MLC          varchar(1),
+    VSC_FOLLOWUP     varchar(1),
+    VSC_TELECONSULT  varchar(1)
+);
+
+CREATE TABLE TRIAGEMASTER (
+    TSC_DEFAULT varchar(10) PRIMARY KEY,      -- triage code
+    TSC_DESC    varchar(100) NOT NULL,
+    TSC_COLOR   varchar(20)
 );

@@ -828,17 +828,6 @@ Partial Public Class AjaxRequest
         End Try
     End Sub
 
-    ''' <summary>
-    ''' Returns "" for Nothing or DBNull. Anything else is converted with CStr and HTML-encoded, and
-    ''' the result is used both as element text and inside attribute values.
-    ''' </summary>
-    Private Function HtmlText(ByVal value As Object) As String
-        If value Is Nothing OrElse IsDBNull(value) Then
-            Return ""
-        End If
-        Return HttpUtility.HtmlEncode(CStr(value))
-    End Function
-
 #End Region
 
 End Class

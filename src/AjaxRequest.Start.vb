@@ -102,6 +102,8 @@ Partial Public Class AjaxRequest
                 Response.Write(LD_SetMHCode(Request("MHCode"), Request("CNRCode"), Request("countername")))
             Case "DT_LoadDietSummary"
                 DT_LoadDietSummary(Request("sPatientNo"), Request("VisitIpNo"), Request("OPIP"))
+            Case "CD_GetCareDeskpatients"
+                CD_GetCareDeskpatients(Request("DoCode"), Request("Screen"), Request("FromDate"), RequestValue("ToDate", ""), RequestValue("UserCode", ""), RequestValue("PageCode", ""), RequestValue("TriageCat", ""))
         End Select
     End Sub
 

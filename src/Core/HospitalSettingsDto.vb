@@ -2,6 +2,13 @@ Namespace Cylaza.Mediware.CAS.Core
 
     Public Class HospitalSettingsDto
         Public Property WebImagePath As String = ""
+        Public Property AppointmentMode As AppointmentModes = AppointmentModes.Slot
+
+        ''' <summary>How appointments are given: by slot time or by token.</summary>
+        Public Enum AppointmentModes
+            Slot = 0
+            Token = 1
+        End Enum
     End Class
 
 End Namespace

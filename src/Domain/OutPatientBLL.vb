@@ -22,6 +22,29 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "docode", DoCode, "fromdate", FromDate, "todate", ToDate, "ptno", PtNo, "status", EacStatus)
         End Function
 
+        ''' <summary>
+        ''' Out-patient visits of the doctor (All or empty: any) that arrived from FromDate to ToDate, with
+        ''' the patient's details. The care desk (CallFrom CD) lists those UserCode registered (empty:
+        ''' any user). ListType Y gives casualty doctors' visits, of TriageCat (empty: any); OB gives
+        ''' visits given an observation bed.
+        ''' </summary>
+        Public Function GetOutPatientList(ByVal DoCode As String, ByVal FromDate As Date, ByVal ToDate As Date, ByVal UserCode As String, ByVal CallFrom As String, ByVal ListType As String, ByVal TriageCat As String) As DataTable
+            Return _db.GetDataTable("SELECT V.VSC_SLNO, V.PT_NO, V.DO_CODE, X.DOC_NAME, V.VSD_DATE, to_char(V.VSD_DATE, 'HH12:MI:SS AM') AS VISIT, V.VSC_STATUS, V.VSC_FIRST, V.VSC_ENT, " &
+                "COALESCE(DS.DSC_CONSULTTYPE, 'N') AS consultType, V.VSN_TOKEN, to_char(V.VSD_APPTIME, 'HH12:MI AM') AS VSD_APPTIME, V.VSD_CONSULTSTART AS ConsultStartTime, " &
+                "V.VSC_RESULTREADY, V.VSC_REOPENSTATUS, V.VSC_OBSERVATION, V.VSC_ROOM AS Room, V.VSC_BED AS BedDesc, V.VSC_TRIAGE, V.INS_SLNO, V.SC_CODE AS SchemeCode, " &
+                "V.VSC_EMERGENCY AS EMERGENCY, V.VSC_MLC, V.VSC_FOLLOWUP, V.VSC_TELECONSULT, P.PTC_PTNAME AS PATIENTNAME, P.PTC_PHOTO AS PATIENTPHOTO, P.PTC_SEX, " &
+                "P.PTC_MOBILE, P.PTC_PTTYPE AS PTTYPE, S.SAC_ALIAS, N.NTC_DESC AS NATIONALITY, date_part('year', age(P.PTD_DOB)) AS PTN_YEARAGE, " &
+                "date_part('month', age(P.PTD_DOB)) AS MONTHAGE, date_part('day', age(P.PTD_DOB)) AS DAYAGE, " &
+                "(SELECT MIN(I.DSC_TYPE) FROM PATINFDISEASE F JOIN INFDISEASE I ON I.DS_CODE = F.DS_CODE " &
+                "WHERE F.PT_NO = V.PT_NO AND (F.PTD_RELEASEDATE IS NULL OR F.PTD_RELEASEDATE > now())) AS INFECTSTATUS " &
+                "FROM VISIT V JOIN PATIENT P ON P.PT_NO = V.PT_NO JOIN DOCTOR X ON X.DO_CODE = V.DO_CODE LEFT JOIN DOCTORSETTINGS DS ON DS.DO_CODE = V.DO_CODE " &
+                "LEFT JOIN SALUTATION S ON S.SA_CODE = P.SA_CODE LEFT JOIN NATIONALITY N ON N.NT_CODE = P.NT_CODE " &
+                "WHERE (@docode IN ('', 'All') OR V.DO_CODE = @docode) AND CAST(V.VSD_DATE AS date) BETWEEN CAST(@fromdate AS date) AND CAST(@todate AS date) " &
+                "AND (@callfrom <> 'CD' OR @usercode = '' OR V.VSC_USER = @usercode) AND (@listtype <> 'Y' OR X.DOC_CASUALTY = 'Y') " &
+                "AND (@listtype <> 'OB' OR V.VSC_BED IS NOT NULL) AND (@triagecat = '' OR V.VSC_TRIAGE = @triagecat) ORDER BY V.VSD_DATE",
+                "docode", DoCode, "fromdate", FromDate, "todate", ToDate, "usercode", UserCode, "callfrom", CallFrom, "listtype", ListType, "triagecat", TriageCat)
+        End Function
+
     End Class
 
 End Namespace

@@ -18,8 +18,11 @@ Namespace Cylaza.Mediware.CAS.Domain
 
         Public Function GetHospitalSettings() As HospitalSettingsDto
             Dim dto As New HospitalSettingsDto()
-            Dim dt As DataTable = _db.GetDataTable("SELECT HSC_WEBIMAGEPATH FROM HOSPITALSETTINGS")
-            If dt.Rows.Count > 0 Then dto.WebImagePath = Convert.ToString(dt.Rows(0)("HSC_WEBIMAGEPATH"))
+            Dim dt As DataTable = _db.GetDataTable("SELECT * FROM HOSPITALSETTINGS")
+            If dt.Rows.Count > 0 Then
+                dto.WebImagePath = Convert.ToString(dt.Rows(0)("HSC_WEBIMAGEPATH"))
+                dto.AppointmentMode = CType(dt.Rows(0)("HSC_APPOINTMENTMODE"), HospitalSettingsDto.AppointmentModes)
+            End If
             Return dto
         End Function
 
