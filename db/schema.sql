@@ -58,7 +58,9 @@ CREATE TABLE PATIENT (
     PTC_PHOTO  varchar(200),            -- file under the web image path
     NT_CODE    varchar(20),
     PTC_MOBILE varchar(20),
-    PTC_PTTYPE varchar(2)               -- VI: VIP, VV: VVIP
+    PTC_PTTYPE varchar(2),              -- VI: VIP, VV: VVIP
+    PTC_LOPHONE varchar(20),
+    PTC_SCANNED varchar(1)              -- Y: has attached files
 );
 
 CREATE TABLE NATIONALITY (
@@ -95,7 +97,8 @@ CREATE TABLE EXTADMISSION (             -- admissions of empanelled (external) d
 
 CREATE TABLE USERS (
     US_CODE   varchar(20) PRIMARY KEY,
-    USC_NAME  varchar(100) NOT NULL
+    USC_NAME  varchar(100) NOT NULL,
+    DO_CODE   varchar(20)               -- the user's default doctor
 );
 
 CREATE TABLE APPBOOKING (
@@ -110,7 +113,16 @@ CREATE TABLE APPBOOKING (
     APBK_EDITEDBY        varchar(20),
     APBK_CANCELLEDBY     varchar(20),
     APBK_CANCELLEDDATE   timestamp,
-    APBK_APPCANCELREMARK varchar(500)
+    APBK_APPCANCELREMARK varchar(500),
+    APBK_DOCTORCODE      varchar(20),
+    MH_CODE              varchar(20),
+    CS_CODE              varchar(20),   -- session
+    APBK_APPFROM         timestamp,     -- slot start
+    APBK_APPTOKEN        integer,
+    APBK_PTMOBILE        varchar(20),
+    APBK_APPCONFIRM      varchar(1) NOT NULL DEFAULT 'N',
+    APBK_APPARRIVALMARK  varchar(1) NOT NULL DEFAULT 'N',
+    ADC_TELECONSULT      varchar(1)
 );
 
 CREATE TABLE OPREFERENCE (              -- a visit referred by another doctor
@@ -328,13 +340,23 @@ CREATE TABLE BCSTOCKDETAIL (            -- its bags, and the patient a bag was i
 -- Settings
 CREATE TABLE HOSPITALSETTINGS (
     HSC_WEBIMAGEPATH varchar(200),
-    HSC_APPOINTMENTMODE integer NOT NULL DEFAULT 0   -- 0 slot time, 1 token
+    HSC_APPOINTMENTMODE integer NOT NULL DEFAULT 0,  -- 0 slot time, 1 token
+    HSC_DOCWISEPATREMARKS     varchar(1) NOT NULL DEFAULT 'N',   -- remarks kept per doctor
+    HSC_SHOWPATIENTTYPEINLIST varchar(1) NOT NULL DEFAULT 'N'
 );
 
 CREATE TABLE DOCTORSETTINGS (
     DO_CODE                 varchar(20) PRIMARY KEY,
     DSC_ENABLETEXTSELECTION varchar(1) NOT NULL DEFAULT 'N',
-    DSC_CONSULTTYPE         varchar(1) NOT NULL DEFAULT 'N'   -- Y: New/Old by VSC_FIRST (consult schedule)
+    DSC_CONSULTTYPE         varchar(1) NOT NULL DEFAULT 'N',  -- Y: New/Old by VSC_FIRST (consult schedule)
+    DSC_DISPTOKEN           varchar(1) NOT NULL DEFAULT 'N',  -- token display button
+    DSC_EXTERNALREFERRENCE  varchar(1) NOT NULL DEFAULT 'N',
+    DSC_ORDERBYTOKEN        varchar(1) NOT NULL DEFAULT 'N',
+    DSC_SHOWAPPTIMEINPATLIST varchar(1) NOT NULL DEFAULT 'N', -- Y all, A booked patients only
+    DSC_TOKENDISPTV         varchar(1) NOT NULL DEFAULT 'N',
+    DSC_WITHPTNAME          varchar(1) NOT NULL DEFAULT 'N',  -- token display shows the name
+    DSC_WITHPTNO            varchar(1) NOT NULL DEFAULT 'N',
+    DSC_BEINGSEENOPT        varchar(1) NOT NULL DEFAULT 'N'
 );
 
 -- Investigations: a bill of procedures and their test results
@@ -501,11 +523,44 @@ CREATE TABLE VISIT (
     VSC_EMERGENCY    varchar(1),
     VSC_MLC          varchar(1),
     VSC_FOLLOWUP     varchar(1),
-    VSC_TELECONSULT  varchar(1)
+    VSC_TELECONSULT  varchar(1),
+    VSC_RECONSULT    varchar(1) NOT NULL DEFAULT 'N',
+    VSN_SERIALNO     integer,
+    CS_CODE          varchar(20),             -- session
+    APBK_SLNO        integer,                 -- the booking it came from
+    CR_CODE          varchar(20)              -- consulting room
 );
 
 CREATE TABLE TRIAGEMASTER (
     TSC_DEFAULT varchar(10) PRIMARY KEY,      -- triage code
     TSC_DESC    varchar(100) NOT NULL,
     TSC_COLOR   varchar(20)
+);
+
+-- Out-patient and appointment list of the EMR: AjaxRequest.5
+CREATE TABLE CONSULTSESSION (
+    CS_CODE   varchar(20) PRIMARY KEY,
+    CSC_DESC  varchar(100) NOT NULL,
+    CSC_ALIAS varchar(20),
+    CSN_STIME timestamp                       -- start time
+);
+
+CREATE TABLE CONSULTROOM (
+    CR_CODE   varchar(20) PRIMARY KEY,
+    CRC_DESC  varchar(100) NOT NULL
+);
+
+CREATE TABLE DOCTOKENSETTINGS (                -- a doctor's token session in a hospital
+    DO_CODE         varchar(20) NOT NULL,
+    MH_CODE         varchar(20) NOT NULL,
+    CS_CODE         varchar(20) NOT NULL,
+    SSN_DURATION    integer,                  -- minutes a token
+    DOD_CON_STARTDT timestamp,                -- the doctor's own start
+    PRIMARY KEY (DO_CODE, MH_CODE, CS_CODE)
+);
+
+CREATE TABLE DOCREMARKS (                      -- a doctor's remarks on a patient
+    PT_NO       varchar(20) NOT NULL,
+    DO_CODE     varchar(20) NOT NULL,
+    DRC_REMARKS varchar(2000)
 );

@@ -296,7 +296,7 @@ Partial Public Class AjaxRequest
                         If HospitaSetDto.AppointmentMode = 0 Then
                             If Not IsDBNull(dr("AppointmentTime")) Then
                                 Dim apptime As DateTime = dr("AppointmentTime")
-                                strBuilder.AppendLine("<td>" & apptime.ToString("hh:mm:ss tt", Globalization.CultureInfo.InvariantCulture) & "</td>")
+                                strBuilder.AppendLine("<td>" & apptime.ToString("hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture) & "</td>")
                             Else
                                 strBuilder.AppendLine("<td></td>")
                             End If
@@ -612,7 +612,7 @@ Partial Public Class AjaxRequest
                         Else
                             If Not IsDBNull(dr("AppointmentTime")) Then
                                 Dim apptime As DateTime = dr("AppointmentTime")
-                                strBuilder.AppendLine("<td>" & apptime.ToString("hh:mm:ss tt", Globalization.CultureInfo.InvariantCulture) & "</td>")
+                                strBuilder.AppendLine("<td>" & apptime.ToString("hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture) & "</td>")
 
                             Else
                                 strBuilder.AppendLine("<td></td>")
@@ -1149,7 +1149,7 @@ Partial Public Class AjaxRequest
                             strBuilder.AppendLine("<td>" & dr("VSN_SERIALNO") & "</td>") 'column token
                             If Not IsDBNull(dr("AppointmentTime")) Then
                                 Dim apptime As DateTime = dr("AppointmentTime")
-                                strBuilder.AppendLine("<td>" & apptime.ToString("hh:mm:ss tt", Globalization.CultureInfo.InvariantCulture) & "</td>")
+                                strBuilder.AppendLine("<td>" & apptime.ToString("hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture) & "</td>")
                             Else
                                 strBuilder.AppendLine("<td></td>")
                             End If

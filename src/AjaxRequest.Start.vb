@@ -104,6 +104,8 @@ Partial Public Class AjaxRequest
                 DT_LoadDietSummary(Request("sPatientNo"), Request("VisitIpNo"), Request("OPIP"))
             Case "CD_GetCareDeskpatients"
                 CD_GetCareDeskpatients(Request("DoCode"), Request("Screen"), Request("FromDate"), RequestValue("ToDate", ""), RequestValue("UserCode", ""), RequestValue("PageCode", ""), RequestValue("TriageCat", ""))
+            Case "EMR_GetOp_App_List"
+                EMR_GetOp_App_List(Request("DoCode"), Request("Screen"), Request("FromDate"), RequestValue("ToDate", ""), RequestValue("CallFrom", ""))
         End Select
     End Sub
 

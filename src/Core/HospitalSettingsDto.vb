@@ -3,6 +3,8 @@ Namespace Cylaza.Mediware.CAS.Core
     Public Class HospitalSettingsDto
         Public Property WebImagePath As String = ""
         Public Property AppointmentMode As AppointmentModes = AppointmentModes.Slot
+        Public Property Docwisepatremarks As String = "N"
+        Public Property ShowPatientTypeInList As String = "N"
 
         ''' <summary>How appointments are given: by slot time or by token.</summary>
         Public Enum AppointmentModes

@@ -50,6 +50,20 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "spcode", SpCode, "filter", sFilter)
         End Function
 
+        ''' <summary>
+        ''' Whether DoCode is a casualty (emergency) doctor.
+        ''' </summary>
+        Public Function CheckCasualtyDoctor(ByVal DoCode As String) As Boolean
+            Return _db.GetDataTable("SELECT 1 FROM DOCTOR WHERE DO_CODE = @docode AND DOC_CASUALTY = 'Y'", "docode", DoCode).Rows.Count > 0
+        End Function
+
+        ''' <summary>
+        ''' The user's row with DO_CODE, the user's default doctor (null when none is set).
+        ''' </summary>
+        Public Function GetUserDefaultDoctor(ByVal UserCode As String) As DataTable
+            Return _db.GetDataTable("SELECT US_CODE, DO_CODE FROM USERS WHERE US_CODE = @uscode", "uscode", UserCode)
+        End Function
+
     End Class
 
 End Namespace

@@ -1,0 +1,7 @@
+Namespace Cylaza.Mediware.CAS.Domain
+
+    Public Class PostponeSurgeryScheduleBLL
+
+    End Class
+
+End Namespace
