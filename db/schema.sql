@@ -18,7 +18,8 @@ CREATE TABLE DOCTOR (
     DOC_REGNO  varchar(50),
     DOC_HOD    varchar(1) NOT NULL DEFAULT 'N',  -- head of the department
     DOC_SHOWSTANDBYAPP varchar(1),        -- Y: the scheduler shows standby appointments
-    DOC_MODULES varchar(50)             -- modules the doctor works in, e.g. 'CD,OP'
+    DOC_MODULES varchar(50),            -- modules the doctor works in, e.g. 'CD,OP'
+    DOC_CASUALTY varchar(1) NOT NULL DEFAULT 'N' -- casualty (emergency) doctor
 );
 
 CREATE VIEW VW_DOCTOR AS SELECT DO_CODE, DOC_NAME, DP_CODE, MH_CODE, DOC_NONCON FROM DOCTOR;
@@ -61,7 +62,9 @@ CREATE TABLE PATIENT (
     PTC_PHOTO  varchar(200),            -- file under the web image path
     NT_CODE    varchar(20),
     PTC_PTTYPE varchar(2),              -- VI VIP, VV VVIP
-    PTC_SCANNED varchar(1) NOT NULL DEFAULT 'N'   -- has scanned files
+    PTC_SCANNED varchar(1) NOT NULL DEFAULT 'N',  -- has scanned files
+    PTC_MOBILE varchar(20),
+    PTC_LOPHONE varchar(20)
 );
 
 CREATE TABLE NATIONALITY (
@@ -100,7 +103,8 @@ CREATE TABLE EXTADMISSION (             -- admissions of empanelled (external) d
 CREATE TABLE USERS (
     US_CODE   varchar(20) PRIMARY KEY,
     USC_NAME  varchar(100) NOT NULL,
-    USC_LOGIN varchar(50)               -- login name
+    USC_LOGIN varchar(50),              -- login name
+    DO_CODE   varchar(20)               -- the user's default doctor
 );
 
 CREATE TABLE APPBOOKING (
@@ -134,7 +138,8 @@ CREATE TABLE APPBOOKING (
     ADC_CONSULTFEE       varchar(1) NOT NULL DEFAULT 'N',
     VSC_FOLLOWUP         varchar(1) NOT NULL DEFAULT 'N',
     OPDC_CODE            varchar(20),
-    NS_CODE              varchar(20)
+    NS_CODE              varchar(20),
+    APBK_PTMOBILE        varchar(20)
 );
 
 CREATE TABLE OPREFERENCE (              -- a visit referred by another doctor
@@ -375,12 +380,24 @@ CREATE TABLE HOSPITALSETTINGS (
     HSC_TIMEFORMAT     varchar(10),
     HSC_TIMEFORMATTYPE varchar(10),
     HSC_STANDBYCAS     varchar(1),        -- Y: standby appointments show in the scheduler
-    HSC_DEFAULTUNITOFTEMP varchar(1)    -- F or C
+    HSC_DEFAULTUNITOFTEMP varchar(1),   -- F or C
+    HSC_APPOINTMENTMODE integer NOT NULL DEFAULT 0,  -- 0 slot time, 1 token
+    HSC_DOCWISEPATREMARKS     varchar(1) NOT NULL DEFAULT 'N',   -- remarks kept per doctor
+    HSC_SHOWPATIENTTYPEINLIST varchar(1) NOT NULL DEFAULT 'N'
 );
 
 CREATE TABLE DOCTORSETTINGS (
     DO_CODE                 varchar(20) PRIMARY KEY,
-    DSC_ENABLETEXTSELECTION varchar(1) NOT NULL DEFAULT 'N'
+    DSC_ENABLETEXTSELECTION varchar(1) NOT NULL DEFAULT 'N',
+    DSC_CONSULTTYPE         varchar(1) NOT NULL DEFAULT 'N',  -- Y: New/Old by VSC_FIRST (consult schedule)
+    DSC_DISPTOKEN           varchar(1) NOT NULL DEFAULT 'N',  -- token display button
+    DSC_EXTERNALREFERRENCE  varchar(1) NOT NULL DEFAULT 'N',
+    DSC_ORDERBYTOKEN        varchar(1) NOT NULL DEFAULT 'N',
+    DSC_SHOWAPPTIMEINPATLIST varchar(1) NOT NULL DEFAULT 'N', -- Y all, A booked patients only
+    DSC_TOKENDISPTV         varchar(1) NOT NULL DEFAULT 'N',
+    DSC_WITHPTNAME          varchar(1) NOT NULL DEFAULT 'N',  -- token display shows the name
+    DSC_WITHPTNO            varchar(1) NOT NULL DEFAULT 'N',
+    DSC_BEINGSEENOPT        varchar(1) NOT NULL DEFAULT 'N'
 );
 
 -- Investigations: a bill of procedures and their test results
@@ -723,7 +740,8 @@ CREATE TABLE CONSULTSESSION (           -- consulting sessions; only the time of
     CS_CODE   varchar(20) PRIMARY KEY,
     CSC_DESC  varchar(100) NOT NULL,
     CSN_STIME timestamp NOT NULL,
-    CSN_ETIME timestamp NOT NULL
+    CSN_ETIME timestamp NOT NULL,
+    CSC_ALIAS varchar(20)
 );
 
 CREATE TABLE OPDCONSULTTYPE (
@@ -954,9 +972,9 @@ CREATE TABLE NURSE (
 );
 
 CREATE TABLE TRIAGEMASTER (
-    TR_CODE     varchar(20) PRIMARY KEY,
-    TRC_NAME    varchar(100) NOT NULL,
-    TRC_DEFAULT varchar(1) NOT NULL     -- the triage code (E, U, L, N, I, O, W, D, R) it stands for
+    TSC_DEFAULT varchar(10) PRIMARY KEY,      -- triage code
+    TSC_DESC    varchar(100) NOT NULL,
+    TSC_COLOR   varchar(20)
 );
 
 CREATE TABLE NURSEASSESSMENT (          -- a nurse's entry of a visit; NA_CODE is its form (e.g. ERASSESSMENT)
@@ -1327,3 +1345,45 @@ CREATE TABLE PATDRUGALLERGY (
     PDA_REMARKS varchar(500)
 );
 
+-- Out-patient visits: AjaxRequest.10, AjaxRequest.5
+CREATE TABLE VISIT (
+    VSC_SLNO         varchar(20) PRIMARY KEY,
+    PT_NO            varchar(20) NOT NULL,
+    DO_CODE          varchar(20) NOT NULL,
+    VSD_DATE         timestamp NOT NULL,      -- arrival
+    VSC_STATUS       varchar(1) NOT NULL,     -- P arrived, A/B pre-consult, S being seen, C consulted, O completed, R reopened, ...
+    VSC_FIRST        varchar(10),             -- N new, F first, R revisit, R[IP]
+    VSC_ENT          varchar(1),              -- N new, C converted reference
+    VSC_USER         varchar(20),             -- registered by
+    VSN_TOKEN        integer,
+    VSD_APPTIME      timestamp,               -- appointment time
+    VSD_CONSULTSTART timestamp,
+    VSC_RESULTREADY  varchar(1) NOT NULL DEFAULT 'N',
+    VSC_REOPENSTATUS varchar(1) NOT NULL DEFAULT 'N',   -- R reopened, C re-consulted
+    VSC_OBSERVATION  varchar(1),              -- Y in observation, D discharged from it
+    VSC_ROOM         varchar(50),             -- observation room and bed
+    VSC_BED          varchar(50),
+    VSC_TRIAGE       varchar(10),
+    INS_SLNO         varchar(20),             -- insurance
+    SC_CODE          varchar(20),             -- scheme
+    VSC_EMERGENCY    varchar(1),
+    VSC_MLC          varchar(1),
+    VSC_FOLLOWUP     varchar(1),
+    VSC_TELECONSULT  varchar(1),
+    VSC_RECONSULT    varchar(1) NOT NULL DEFAULT 'N',
+    VSN_SERIALNO     integer,
+    CS_CODE          varchar(20),             -- session
+    APBK_SLNO        integer,                 -- the booking it came from
+    CR_CODE          varchar(20)              -- consulting room
+);
+
+CREATE TABLE CONSULTROOM (
+    CR_CODE   varchar(20) PRIMARY KEY,
+    CRC_DESC  varchar(100) NOT NULL
+);
+
+CREATE TABLE DOCREMARKS (                      -- a doctor's remarks on a patient
+    PT_NO       varchar(20) NOT NULL,
+    DO_CODE     varchar(20) NOT NULL,
+    DRC_REMARKS varchar(2000)
+);

@@ -156,6 +156,10 @@ Partial Public Class AjaxRequest
                 Quality_GetNotifications()
             Case "LoadLocation"
                 LoadLocation(Request("sWord"))
+            Case "CD_GetCareDeskpatients"
+                CD_GetCareDeskpatients(Request("DoCode"), Request("Screen"), Request("FromDate"), RequestValue("ToDate", ""), RequestValue("UserCode", ""), RequestValue("PageCode", ""), RequestValue("TriageCat", ""))
+            Case "EMR_GetOp_App_List"
+                EMR_GetOp_App_List(Request("DoCode"), Request("Screen"), Request("FromDate"), RequestValue("ToDate", ""), RequestValue("CallFrom", ""))
         End Select
     End Sub
 

@@ -84,7 +84,7 @@ Public Class NursesAssessmentTests
 
     <Test>
     Public Sub Settings_NameTheTemperatureUnitPainScaleHeadingsAndTriage()
-        Sql("UPDATE HOSPITALSETTINGS SET HSC_DEFAULTUNITOFTEMP = 'C'; DELETE FROM CAREDESKSETTINGS; INSERT INTO TRIAGEMASTER VALUES ('T2','Priority 2','U'),('T3','Priority 3','L')")
+        Sql("UPDATE HOSPITALSETTINGS SET HSC_DEFAULTUNITOFTEMP = 'C'; DELETE FROM CAREDESKSETTINGS; INSERT INTO TRIAGEMASTER VALUES ('U','Priority 2',NULL),('L','Priority 3',NULL)")
         Try
             Dim html As String = Job(Visit & "sPatientNo=PT1&pt_no=PT1&EntryDate=12/12/2026")
             StringAssert.Contains(" 98.6</b><sup>o</sup>C</td>", html)

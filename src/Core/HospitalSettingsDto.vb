@@ -8,6 +8,15 @@ Namespace Cylaza.Mediware.CAS.Core
         Public Property ShowAdmitDateInList As String = "N"
         Public Property ShowNSIplist As String = "N"
         Public Property DefaultUnitOfTemp As String = ""
+        Public Property AppointmentMode As AppointmentModes = AppointmentModes.Slot
+        Public Property Docwisepatremarks As String = "N"
+        Public Property ShowPatientTypeInList As String = "N"
+
+        ''' <summary>How appointments are given: by slot time or by token.</summary>
+        Public Enum AppointmentModes
+            Slot = 0
+            Token = 1
+        End Enum
     End Class
 
 End Namespace

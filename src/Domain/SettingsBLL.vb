@@ -11,8 +11,19 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' </summary>
         Public Function GetDoctorSettings(ByVal DoCode As String) As DoctorSettingsDto
             Dim dto As New DoctorSettingsDto()
-            Dim dt As DataTable = _db.GetDataTable("SELECT DSC_ENABLETEXTSELECTION FROM DOCTORSETTINGS WHERE DO_CODE = @docode", "docode", DoCode)
-            If dt.Rows.Count > 0 Then dto.EnableTextSelection = (dt.Rows(0)("DSC_ENABLETEXTSELECTION") = "Y")
+            Dim dt As DataTable = _db.GetDataTable("SELECT * FROM DOCTORSETTINGS WHERE DO_CODE = @docode", "docode", DoCode)
+            If dt.Rows.Count > 0 Then
+                dto.EnableTextSelection = (dt.Rows(0)("DSC_ENABLETEXTSELECTION") = "Y")
+                dto.ConsultType = dt.Rows(0)("DSC_CONSULTTYPE")
+                dto.DispToken = dt.Rows(0)("DSC_DISPTOKEN")
+                dto.ExternalReferrence = dt.Rows(0)("DSC_EXTERNALREFERRENCE")
+                dto.OrderByToken = dt.Rows(0)("DSC_ORDERBYTOKEN")
+                dto.ShowAppointmentTimeinPatList = dt.Rows(0)("DSC_SHOWAPPTIMEINPATLIST")
+                dto.TokenDispTV = dt.Rows(0)("DSC_TOKENDISPTV")
+                dto.WithPtName = dt.Rows(0)("DSC_WITHPTNAME")
+                dto.WithPtno = dt.Rows(0)("DSC_WITHPTNO")
+                dto.chkBeingSeenOpt = dt.Rows(0)("DSC_BEINGSEENOPT")
+            End If
             Return dto
         End Function
 
@@ -27,6 +38,9 @@ Namespace Cylaza.Mediware.CAS.Domain
             dto.ShowAdmitDateInList = row("HSC_SHOWADMITDATEINLIST")
             dto.ShowNSIplist = row("HSC_SHOWNSIPLIST")
             dto.DefaultUnitOfTemp = Convert.ToString(row("HSC_DEFAULTUNITOFTEMP"))
+            dto.AppointmentMode = CType(row("HSC_APPOINTMENTMODE"), HospitalSettingsDto.AppointmentModes)
+            dto.Docwisepatremarks = row("HSC_DOCWISEPATREMARKS")
+            dto.ShowPatientTypeInList = row("HSC_SHOWPATIENTTYPEINLIST")
             Return dto
         End Function
 
