@@ -18,8 +18,8 @@ Public Class EmrOpListTests
             "INSERT INTO SALUTATION (SA_CODE, SAC_ALIAS) VALUES ('MR','Mr.');" &
             "INSERT INTO NATIONALITY (NT_CODE, NTC_DESC) VALUES ('IN','Indian');" &
             "INSERT INTO PATIENT (PT_NO, SA_CODE, PTC_PTNAME, PTC_SEX, PTD_DOB, NT_CODE, PTC_MOBILE, PTC_LOPHONE, PTC_SCANNED) VALUES " &
-            "('PT1','MR','John Smith','M',current_date - interval '40 years 2 months 5 days','IN','999','0471','Y'),('PT2',NULL,'Mary Jones','F',current_date - interval '2 months',NULL,'888',NULL,NULL)," &
-            "('PT3',NULL,'Baby','F',NULL,NULL,NULL,NULL,NULL);" &
+            "('PT1','MR','John Smith','M',current_date - interval '40 years 2 months 5 days','IN','999','0471','Y'),('PT2',NULL,'Mary Jones','F',current_date - interval '2 months',NULL,'888',NULL,'N')," &
+            "('PT3',NULL,'Baby','F',NULL,NULL,NULL,NULL,'N');" &
             "INSERT INTO CONSULTSESSION (CS_CODE, CSC_DESC, CSC_ALIAS, CSN_STIME, CSN_ETIME) VALUES ('MOR','MORNING','AM','2026-01-01 09:00','2026-01-01 12:00');" &
             "INSERT INTO CONSULTROOM VALUES ('CR1','Room 1');" &
             "INSERT INTO DOCTOKENSETTINGS (DO_CODE, MH_CODE, CS_CODE, SSN_ADVBOOK, SSN_DURATION) VALUES ('D2','H1','MOR',20,10);" &
