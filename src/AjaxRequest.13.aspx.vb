@@ -98,6 +98,15 @@ Partial Public Class AjaxRequest
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Nothing and DBNull both become an empty string. Any other value is converted to text and
+    ''' HTML-encoded before it goes into the tooltip.
+    ''' </summary>
+    Private Shared Function HtmlText(ByVal value As Object) As String
+        If value Is Nothing OrElse IsDBNull(value) Then Return ""
+        Return HttpUtility.HtmlEncode(CStr(value))
+    End Function
+
     Private Sub GetAppointmentInfoDialysis(ByVal Bkslno As Long, ByVal lhcode As String, ByVal SlotSerial As String)
         Dim EmpBLL As New Cylaza.Mediware.CAS.Domain.DialysisBLL
         Dim AppDTO As New DialAppoinment

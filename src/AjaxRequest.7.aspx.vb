@@ -232,10 +232,6 @@ Partial Public Class AjaxRequest
         End Try
     End Sub
 
-    Private Shared Function HtmlText(ByVal value As Object) As String
-        Return HttpUtility.HtmlEncode(Convert.ToString(value))
-    End Function
-
     Private Shared Function JsArgument(ByVal value As String) As String
         Return HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(value).Replace("%", "%25"))
     End Function

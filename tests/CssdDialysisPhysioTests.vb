@@ -11,7 +11,7 @@ Public Class CssdDialysisPhysioTests
             "INSERT INTO DOCTOR (DO_CODE, DOC_NAME, DP_CODE) VALUES ('D1','JOHN SMITH','NEP'),('D5','ANNA LEE','PHY');" &
             "INSERT INTO USERS (US_CODE, USC_NAME) VALUES ('U1','Nurse One'),('U2','Clerk Two');" &
             "INSERT INTO PATIENT (PT_NO, PTC_PTNAME, PTC_SEX, PTD_DOB) VALUES ('PT1','RAVI','M',CURRENT_DATE - interval '30 years 2 months'),('PT2','SITA','F',NULL);" &
-            "INSERT INTO CSSDBOOKING (CBN_SLNO, EQ_CODE, CBD_STARTTIME, CBD_ENDTIME, CBC_REMARKS) VALUES (1,'AUTO1','2026-12-14 08:00','2026-12-14 08:30','Theatre set'),(2,'AUTO1','2026-12-14 09:00','2026-12-14 09:30','Ward set');" &
+            "INSERT INTO CSSDBOOKING (CBN_SLNO, EQ_CODE, CBD_STARTTIME, CBD_ENDTIME, CBC_REMARKS) VALUES (1,'AUTO1','2026-12-14 08:00','2026-12-14 08:30','Theatre set'),(2,'AUTO1','2026-12-14 09:00','2026-12-14 09:30','Ward set'),(3,'AUTO1','2026-12-14 10:00','2026-12-14 10:30','Spare set');" &
             "INSERT INTO DIALYSISVISIT VALUES (7,'PT1','D1','2026-12-01'),(7,'PT1','D5','2026-12-08');" &
             "INSERT INTO DIALBOOKING VALUES (1,7,'PT1','Ravi Kumar','M',NULL,'12 Main St','Ravi@Mail.com','555','2026-12-15','2026-12-15 07:30','2026-12-15 11:30','Y','N','2026-12-10 14:05','2026-12-11 09:15')," &
             "(2,9,'','Walk In <b>','F',CURRENT_DATE - interval '10 years',NULL,NULL,NULL,'2026-12-16','2026-12-16 08:00','2026-12-16 12:00','N','Y','2026-12-10 14:05',NULL);" &
@@ -36,8 +36,8 @@ Public Class CssdDialysisPhysioTests
         Assert.AreEqual("1", Job("CopyAppointmentRadio&nAppBlockSlno=2&AppBKLhcode=H1&EquipmentCode=AUTO3&sNewAppDate=21/12/2026&sNewAppTime=14:00%20-%2030&sMode=X"))
         Assert.AreEqual("2026-12-21 14:00:00 2026-12-21 14:30:00 Ward set N", Booking("AUTO3"))
         Assert.AreEqual("Y Cancelled Against Move", Sql("SELECT CBC_CANCEL || ' ' || CBC_CANCELREMARKS FROM CSSDBOOKING WHERE CBN_SLNO = 2"))
-        StringAssert.StartsWith("Cannot Move Appoinment. ", Job("CopyAppointmentRadio&nAppBlockSlno=1&AppBKLhcode=H1&EquipmentCode=" & New String("E"c, 21) & "&sNewAppDate=21/12/2026&sNewAppTime=14:00%20-%2030&sMode=X"))
-        Assert.AreEqual("Y", Sql("SELECT CBC_CANCEL FROM CSSDBOOKING WHERE CBN_SLNO = 1"))
+        StringAssert.StartsWith("Cannot Move Appoinment. ", Job("CopyAppointmentRadio&nAppBlockSlno=3&AppBKLhcode=H1&EquipmentCode=" & New String("E"c, 21) & "&sNewAppDate=21/12/2026&sNewAppTime=14:00%20-%2030&sMode=X"))
+        Assert.AreEqual("Y", Sql("SELECT CBC_CANCEL FROM CSSDBOOKING WHERE CBN_SLNO = 3"))
     End Sub
 
     <Test>
@@ -57,7 +57,7 @@ Public Class CssdDialysisPhysioTests
         StringAssert.Contains("<h1 class='tDoctor'>Dr.</h1>", html)
         StringAssert.Contains("<img src='img/Arrived.png'", html)
         StringAssert.Contains("<h1 class='tPatientName'>Walk In &lt;b&gt;</h1>                 <h1 class='tAge'>" & Date.Today.AddYears(-10).ToString("dd MMM yyyy") & " - 10 Years , F</h1>", html)
-        StringAssert.Contains("<h1 class='tTime'>08:00 To 12:00</h1>                 <h2 class='tDate'>", html)
+        StringAssert.Contains("<h1 class='tTime'>08:00 To 12:00</h1>                 <h2 class='tDate'>16/12/2026</h2>", html)
         StringAssert.Contains("Last Edited On:01/01/0001 12:00  By Nurse One", html)
     End Sub
 
