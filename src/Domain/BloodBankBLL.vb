@@ -7,7 +7,7 @@ Namespace Cylaza.Mediware.CAS.Domain
 
         Private ReadOnly _db As New ClassDbFunctions()
 
-        Private Const AllWordsIn As String = "NOT EXISTS (SELECT 1 FROM unnest(string_to_array(@filter, ' ')) W(w) WHERE W.w <> '' AND {0} NOT ILIKE '%' || W.w || '%')"
+        Friend Const AllWordsIn As String = "NOT EXISTS (SELECT 1 FROM unnest(string_to_array(@filter, ' ')) W(w) WHERE W.w <> '' AND {0} NOT ILIKE '%' || W.w || '%')"
 
         Public Function GetBloodComponents(ByVal sFilter As String) As DataTable
             Return _db.GetDataTable("SELECT BC_CODE, BCC_COMPONENTNAME FROM BLOODCOMPONENT WHERE " & String.Format(AllWordsIn, "BCC_COMPONENTNAME") & " ORDER BY BCC_COMPONENTNAME",

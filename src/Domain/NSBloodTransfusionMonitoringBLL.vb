@@ -11,8 +11,7 @@ Namespace Cylaza.Mediware.CAS.Domain
         Public Function GetBagDetails(ByVal sFilter As String, ByVal PtNo As String, ByVal IpNo As String, ByVal MhCode As String) As DataTable
             Return _db.GetDataTable("SELECT D.BCSD_FINALBAGNO, TO_CHAR(H.BCSH_PROCESSDATE, 'DD/MM/YYYY') AS BCSH_PROCESSDATE, TO_CHAR(H.BCSH_EXPIRYDATE, 'DD/MM/YYYY') AS BCSH_EXPIRYDATE, H.BLDGRP " &
                 "FROM BCSTOCKDETAIL D JOIN BCSTOCKHEADER H ON H.BCSH_SLNO = D.BCSH_SLNO " &
-                "WHERE NOT EXISTS (SELECT 1 FROM unnest(string_to_array(@filter, ' ')) W(w) WHERE W.w <> '' AND D.BCSD_FINALBAGNO NOT ILIKE '%' || W.w || '%') " &
-                "AND D.BCSD_ISSUEPTNO = @ptno AND D.BCSD_ISSUEIPNO = @ipno AND H.MH_CODE = @mhcode ORDER BY D.BCSD_FINALBAGNO",
+                "WHERE " & String.Format(BloodBankBLL.AllWordsIn, "D.BCSD_FINALBAGNO") & " AND D.BCSD_ISSUEPTNO = @ptno AND D.BCSD_ISSUEIPNO = @ipno AND H.MH_CODE = @mhcode ORDER BY D.BCSD_FINALBAGNO",
                 "filter", sFilter, "ptno", PtNo, "ipno", IpNo, "mhcode", MhCode)
         End Function
 
