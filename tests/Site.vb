@@ -26,6 +26,18 @@ Public Module Site
         Return Text.RegularExpressions.Regex.Unescape(answer.EnsureSuccessStatusCode().Content.ReadAsStringAsync().Result)
     End Function
 
+    ''' <summary>
+    ''' A day of the scheduler tests, formatted: the Monday at least 30 days ahead (the views give no new
+    ''' bookings within the grace time), plus n days.
+    ''' </summary>
+    Public Function BookingDay(ByVal n As Integer, ByVal fmt As String) As String
+        Dim d As Date = Date.Today.AddDays(30)
+        Do While d.DayOfWeek <> DayOfWeek.Monday
+            d = d.AddDays(1)
+        Loop
+        Return d.AddDays(n).ToString(fmt, System.Globalization.CultureInfo.InvariantCulture)
+    End Function
+
     ''' <summary>Runs SQL on the test database: seeds rows, or reads them back.</summary>
     Public Function Sql(ByVal text As String) As Object
         Using con As New NpgsqlConnection("Host=127.0.0.1;Port=5433;Database=cas;Username=postgres")
