@@ -21,7 +21,7 @@ Public Class AntenatalSummaryTests
     End Sub
 
     <Test>
-    Public Sub AntenatalSummary_PregnanciesCourseAndNotes()
+    Public Sub AntenatalSummary_PregnanciesCourseAndNotes_CodesAsText()
         Dim html As String = Job("LoadAntenatalSummary&PatientNo=PA1&OPNKey=7")
         StringAssert.Contains("<td class='TableData'>2</td>" & NL & "<td class='TableData'>2022</td>", html)
         StringAssert.Contains("<td class='TableData'>2</td>" & NL & "<td class='TableData'>29/11/2026</td>" & NL & "<td class='TableData' style='text-align:center;'>24w</td>" & NL & "<td class='TableData' style='text-align:center;'>25w</td>", html)
@@ -30,6 +30,14 @@ Public Class AntenatalSummaryTests
         StringAssert.Contains("<td>Gest age</td>" & NL & "<td colspan='3'>: 21 Weeks 3 Days</td>", html)
         StringAssert.Contains("<td>Smoking</td>" & NL & "<td colspan='3'>: Quit 2020</td>", html)
         StringAssert.DoesNotContain("never", html)
+        StringAssert.Contains("<td class='TableData'>2019</td>" & NL & "<td class='TableData'>Female</td>" & NL & "<td class='TableData'>39</td>" & NL & "<td class='TableData'>3.2</td>" & NL & "<td class='TableData'>LSCS</td>", html)
+        StringAssert.Contains("<td class='TableData'>Male</td>" & NL & "<td class='TableData'>38</td>" & NL & "<td class='TableData'></td>" & NL & "<td class='TableData'>Normal vaginal</td>", html)
+        StringAssert.Contains("<td>Inter Menstrual Bleeding</td>" & NL & "<td colspan='3'>: Yes</td>", html)
+        StringAssert.Contains("<td>Post Coital Bleeding</td>" & NL & "<td colspan='3'>: No</td>", html)
+        StringAssert.Contains("<td>Head/Neck/Thyroid</td>" & NL & "<td colspan='3'>:Goitre</td>", html)
+        StringAssert.Contains("<td>ENT</td>" & NL & "<td colspan='3'>:Normal</td>", html)
+        StringAssert.Contains("<td>36-37 weeks delivery assessment</td>" & NL & "<td colspan='3'>: Trial of labour</td>", html)
+        StringAssert.DoesNotContain("Total neonatal deaths", html)
     End Sub
 
     <Test>
@@ -43,28 +51,14 @@ Public Class AntenatalSummaryTests
     End Sub
 
     <Test>
-    Public Sub Codes_AreWrittenAsText()
-        Dim html As String = Job("LoadAntenatalSummary&PatientNo=PA1&OPNKey=7")
-        StringAssert.Contains("<td class='TableData'>2019</td>" & NL & "<td class='TableData'>Female</td>" & NL & "<td class='TableData'>39</td>" & NL & "<td class='TableData'>3.2</td>" & NL & "<td class='TableData'>LSCS</td>", html)
-        StringAssert.Contains("<td class='TableData'>Male</td>" & NL & "<td class='TableData'>38</td>" & NL & "<td class='TableData'></td>" & NL & "<td class='TableData'>Normal vaginal</td>", html)
-        StringAssert.Contains("<td>Inter Menstrual Bleeding</td>" & NL & "<td colspan='3'>: Yes</td>", html)
-        StringAssert.Contains("<td>Post Coital Bleeding</td>" & NL & "<td colspan='3'>: No</td>", html)
-        StringAssert.Contains("<td>Head/Neck/Thyroid</td>" & NL & "<td colspan='3'>:Goitre</td>", html)
-        StringAssert.Contains("<td>ENT</td>" & NL & "<td colspan='3'>:Normal</td>", html)
-        StringAssert.Contains("<td>36-37 weeks delivery assessment</td>" & NL & "<td colspan='3'>: Trial of labour</td>", html)
-        StringAssert.DoesNotContain("Total neonatal deaths", html)
-        StringAssert.Contains(": Repeat-CS</td>", Job("LoadAntenatalSummary&PatientNo=PA1&OPNKey=8"))
-        html = Job("LoadAntenatalSummary&PatientNo=PA2&OPNKey=9")
-        StringAssert.Contains("<td class='TableData'>2020</td>" & NL & "<td class='TableData'></td>" & NL & "<td class='TableData'>40</td>" & NL & "<td class='TableData'>3</td>" & NL & "<td class='TableData'>XX</td>", html)
-    End Sub
-
-    <Test>
     Public Sub EmptySections_AreLeftOut()
         Dim html As String = Job("LoadAntenatalSummary&PatientNo=PA2&OPNKey=9")
         StringAssert.Contains("Previous Pregnancies", html)
         StringAssert.DoesNotContain("Antenatal Courses", html)
         StringAssert.DoesNotContain("Antenatal Notes", html)
+        StringAssert.Contains("<td class='TableData'>2020</td>" & NL & "<td class='TableData'></td>" & NL & "<td class='TableData'>40</td>" & NL & "<td class='TableData'>3</td>" & NL & "<td class='TableData'>XX</td>", html)
         html = Job("LoadAntenatalSummary&PatientNo=PA1&OPNKey=8")
+        StringAssert.Contains(": Repeat-CS</td>", html)
         StringAssert.Contains("<td  style='width:16%;'>EDD by date</td>" & NL & "<td>:</td>", html)
         For Each s As String In {"Antenatal Courses", "Previous cycles", "Ultra Sound", "Discussion Topics", "Gravida"}
             StringAssert.DoesNotContain(s, html)

@@ -34,6 +34,8 @@ Public Class CareDeskTests
     <Test>
     Public Sub DefaultLayout_WaitingAndConsultedPatients_WithSummary()
         Dim html As String = Job(Job1 & "&DoCode=D1&ToDate=02/12/2026")
+        StringAssert.Contains("<td><img src='../Img/umbrella.png' title='Insured'/></td>", html)
+        StringAssert.Contains("<td><img src='../Img/scheme.png' title='Scheme'><div class='InfectionFlag' data-infdisptno='PT2'", html)
         StringAssert.Contains("value='Manage Appointments'", html)
         StringAssert.Contains("<td class='PendingPnt NewPnt'>PT1</td>", html)
         StringAssert.Contains("<img src='/img/PatientPhoto/pt1.jpg' style='width:20px;vertical-align: middle;' id='imgPatient'/>" & Environment.NewLine & "<span class='spnPatientName'>Mr. John Smith</span>", html)
@@ -84,9 +86,6 @@ Public Class CareDeskTests
         StringAssert.Contains("<span style='color:orangered;'>2</span>M  / Female</span></td>" & Environment.NewLine & "<td>Old</td>", html)
         StringAssert.Contains("max-width: 122px;overflow: hidden;vertical-align: middle;'> / Female</span></td>" & Environment.NewLine & "<td></td>", html)
         StringAssert.Contains("<span class='spnPatientName'>. Baby</span>", html)
-        html = Job(Job1 & "&DoCode=D1")
-        StringAssert.Contains("<td><img src='../Img/umbrella.png' title='Insured'/></td>", html)
-        StringAssert.Contains("<td><img src='../Img/scheme.png' title='Scheme'><div class='InfectionFlag' data-infdisptno='PT2'", html)
     End Sub
 
     <Test>

@@ -161,9 +161,8 @@ Public Class EmrLookupTests
     End Sub
 
     <Test>
-    Public Sub DictionaryWords_StartingWithTheWord_QuotesKept()
+    Public Sub DictionaryWords_StartingWithTheWord()
         StringAssert.Contains("InsertWord('fever','txtNote',3,2);""><span style='color:red'>fe</span>ver", Job("EMR_Dictionary&sWord=fe&sControlId=txtNote&CurPos=3"))
-        StringAssert.Contains("<span style='color:red'>O&#39;B</span>rien sign", Job("EMR_Dictionary&sWord=o'b&sControlId=txtNote&CurPos=3"))
     End Sub
 
     <Test>

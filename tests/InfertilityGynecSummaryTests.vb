@@ -33,6 +33,10 @@ Public Class InfertilityGynecSummaryTests
         StringAssert.Contains("<div class='PrintSubTitle'>Morphology</div>Normal - 4%", html)
         StringAssert.Contains("<tr><td>Endometrium</td><td>:</td><td>8 mm</td></tr>", html)
         StringAssert.DoesNotContain("SubText", html)
+        StringAssert.Contains("<div class='PrintSubTitle'>Pain</div>++" & Environment.NewLine & "<br/><div class='PrintSubTitle'>Clot</div>+" & Environment.NewLine, html)
+        StringAssert.Contains(">Infertility</td><td style='vertical-align:top;'>:</td><td style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>Primary</td>", html)
+        StringAssert.Contains("<tr><td>L O D</td><td>:</td><td>No</td></tr>", html)
+        StringAssert.DoesNotContain("T B", html)
     End Sub
 
     <Test>
@@ -71,28 +75,22 @@ Public Class InfertilityGynecSummaryTests
     End Sub
 
     <Test>
-    Public Sub Codes_AreWrittenAsText()
-        Dim html As String = Job("EMR_InfertilitySummary&ptno=PI1&VisitNo=V1&opnkey=11&docode=D1")
-        StringAssert.Contains("<div class='PrintSubTitle'>Pain</div>++" & Environment.NewLine & "<br/><div class='PrintSubTitle'>Clot</div>+" & Environment.NewLine, html)
-        StringAssert.Contains(">Infertility</td><td style='vertical-align:top;'>:</td><td style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>Primary</td>", html)
-        StringAssert.Contains("<tr><td>L O D</td><td>:</td><td>No</td></tr>", html)
-        StringAssert.DoesNotContain("T B", html)
-        html = Job("EMR_InfertilitySummary&ptno=PI1&VisitNo=V2&opnkey=12&docode=D1")
-        StringAssert.Contains("<div class='PrintSubTitle'>Pain</div>Spasmodic" & Environment.NewLine & "<br/><div class='PrintSubTitle'>Clot</div>++", html)
-        StringAssert.Contains(">Secondary</td>", html)
-        StringAssert.DoesNotContain("Medical History", html)
+    Public Sub CongestivePainCode_IsWrittenAsText()
         StringAssert.Contains("<div class='PrintSubTitle'>Pain</div>Congestive", Job("EMR_InfertilitySummary&ptno=PI1&VisitNo=V3&opnkey=13&docode=D2"))
-        StringAssert.Contains("<tr><td style='width:25%;'>Marital Status</td><td>:</td><td></td></tr>", Job("EMR_GynecSummary&ptno=PG1&VisitNo=G2&opnkey=22&docode=D1"))
     End Sub
 
     <Test>
     Public Sub EmptySections_AreLeftOut()
         Dim html As String = Job("EMR_InfertilitySummary&ptno=PI1&VisitNo=V2&opnkey=12&docode=D1")
+        StringAssert.Contains("<div class='PrintSubTitle'>Pain</div>Spasmodic" & Environment.NewLine & "<br/><div class='PrintSubTitle'>Clot</div>++", html)
+        StringAssert.Contains(">Secondary</td>", html)
+        StringAssert.DoesNotContain("Medical History", html)
         For Each s As String In {"Obst H/O", "Semen Analysis", "Laparoscopy", "Follicular Study", "Married for"}
             StringAssert.DoesNotContain(s, html)
         Next
         html = Job("EMR_GynecSummary&ptno=PG1&VisitNo=G2&opnkey=22&docode=D1")
         StringAssert.Contains("Gynecology History</div>", html)
+        StringAssert.Contains("<tr><td style='width:25%;'>Marital Status</td><td>:</td><td></td></tr>", html)
         For Each s As String In {"Complaint", "Obst History", "Remarks", "History & Findings", "Family History", "Social History", "L M P"}
             StringAssert.DoesNotContain(s, html)
         Next

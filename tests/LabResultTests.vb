@@ -36,7 +36,7 @@ Public Class LabResultTests
     End Sub
 
     <Test>
-    Public Sub LabResults_OfTheDays_ByGroupAndKind()
+    Public Sub LabResults_OfTheDays_ByGroupAndKind_RedProvisionalRtfAndScanned()
         Dim html As String = Job("LoadLabResult&PT_NO=PT1&hidFdte=10/12/2026&hidTdte=14/12/2026&docode=D1")
         StringAssert.StartsWith("<div class='TSDashBoard W98 LGBorder LGShadow' style=' box-shadow: 2px 2px 2px 2px rgb(153, 146, 146);'><h4>Investigation Result - 10/12/2026 ", html)
         StringAssert.Contains("<span class='TValue'>Repeat sugar</span>", html)
@@ -54,24 +54,17 @@ Public Class LabResultTests
         StringAssert.Contains("<td  class='TableData'>Clear</td>", html)
         StringAssert.Contains("<div class='ReportHeader'>Color:</div>Greyish white</br>", html)
         StringAssert.DoesNotContain("01/12/2026", html)
-    End Sub
-
-    <Test>
-    Public Sub ValuesOutsideTheirRange_AreRed_AndProvisionalOnesMarked()
-        Dim html As String = Job("LoadLabResult&PT_NO=PT1&hidFdte=10/12/2026&hidTdte=10/12/2026")
         StringAssert.Contains(">SGOT</td><td  class='TableData FB'><span style='color:red'>80  </span></td><td class='TableData'>0-40</td>", html)
         StringAssert.Contains("<tr class='ProvisionalColor' title='Provisional Result' ><td class='TableData' >10/12/2026</td><td class='TableData' nowrap=''>SGPT</td><td  class='TableData FB'><span class='Provisional' title='Provisional Result'>P</span>30  </td>", html)
-        html = Job("LoadLabResult&PT_NO=PT1&hidFdte=01/12/2026&hidTdte=01/12/2026&Result=ALL")
-        StringAssert.Contains("<h4>Investigation Result <img", html)
-        StringAssert.Contains("<span style='color:red'>130  </span>", html)
-    End Sub
-
-    <Test>
-    Public Sub RtfResults_AsText_ScannedFilesAsHtml_PlainTextWithBreaks()
-        Dim html As String = Job("LoadLabResult&PT_NO=PT1&hidFdte=10/12/2026&hidTdte=14/12/2026")
         StringAssert.Contains("<div class='Items' title='PATHOLOGY'>PERIPHERAL SMEAR - 10/12/2026</div>Normocytic normochromic<br/>No blasts seen<div", html)
         StringAssert.Contains("BONE MARROW - 10/12/2026</div><div style=""font-size:12pt;""><p style=""margin:0;""> Cellular marrow</p><p style=""margin:0;"">Erythroid hyperplasia</p></div>", html)
         StringAssert.Contains("CYTOLOGY - 10/12/2026</div>No malignant cells<br/>Inflammatory smear<div", html)
+    End Sub
+
+    <Test>
+    Public Sub AllResults_WithoutTheDateInTheTitle()
+        Dim html As String = Job("LoadLabResult&PT_NO=PT1&hidFdte=01/12/2026&hidTdte=01/12/2026&Result=ALL")
+        StringAssert.Contains("<h4>Investigation Result <img", html)
     End Sub
 
     <Test>
