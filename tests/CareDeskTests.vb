@@ -15,7 +15,7 @@ Public Class CareDeskTests
             "INSERT INTO SALUTATION (SA_CODE, SAC_ALIAS) VALUES ('MR','Mr.'),('MS','Ms');" &
             "INSERT INTO NATIONALITY (NT_CODE, NTC_DESC) VALUES ('IN','Indian');" &
             "INSERT INTO PATIENT (PT_NO, SA_CODE, PTC_PTNAME, PTC_SEX, PTD_DOB, PTC_PHOTO, NT_CODE, PTC_MOBILE) VALUES " &
-            "('PT1','MR','John Smith','M',current_date - interval '40 years 5 days','pt1.jpg','IN','999'),('PT2','MS','Mary Jones','F',current_date - interval '2 months',NULL,'IN','888')," &
+            "('PT1','MR','John Smith','M',current_date - interval '40 years 5 days','pt1.jpg','IN','999'),('PT2','MS','Mary Jones','F','" & BornAged(0, 2, 5, "yyyy-MM-dd") & "',NULL,'IN','888')," &
             "('PT3',NULL,'Baby','F',NULL,NULL,NULL,NULL);" &
             "INSERT INTO INFDISEASE (DS_CODE, DSC_DESC, DSC_TYPE) VALUES ('TB','Tuberculosis','CN');" &
             "INSERT INTO PATINFDISEASE (PT_NO, DS_CODE, PTD_STARTDATE) VALUES ('PT2','TB','2026-11-01');" &
@@ -83,7 +83,7 @@ Public Class CareDeskTests
         ' D2 schedules consults: F gives New, R Old, null a blank cell; D1 reads vsc_ent.
         Dim html As String = Job(Job1 & "&DoCode=D2")
         StringAssert.Contains("<span style='color:orangered;'>40</span>Y <span style='color:orangered;'>5</span>D / Male</span></td>" & Environment.NewLine & "<td>New</td>", html)
-        StringAssert.Contains("<span style='color:orangered;'>2</span>M  / Female</span></td>" & Environment.NewLine & "<td>Old</td>", html)
+        StringAssert.Contains("<span style='color:orangered;'>2</span>M <span style='color:orangered;'>5</span>D / Female</span></td>" & Environment.NewLine & "<td>Old</td>", html)
         StringAssert.Contains("max-width: 122px;overflow: hidden;vertical-align: middle;'> / Female</span></td>" & Environment.NewLine & "<td></td>", html)
         StringAssert.Contains("<span class='spnPatientName'>. Baby</span>", html)
     End Sub

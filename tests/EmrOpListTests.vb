@@ -18,7 +18,7 @@ Public Class EmrOpListTests
             "INSERT INTO SALUTATION (SA_CODE, SAC_ALIAS) VALUES ('MR','Mr.');" &
             "INSERT INTO NATIONALITY (NT_CODE, NTC_DESC) VALUES ('IN','Indian');" &
             "INSERT INTO PATIENT (PT_NO, SA_CODE, PTC_PTNAME, PTC_SEX, PTD_DOB, NT_CODE, PTC_MOBILE, PTC_LOPHONE, PTC_SCANNED) VALUES " &
-            "('PT1','MR','John Smith','M',current_date - interval '40 years 2 months 5 days','IN','999','0471','Y'),('PT2',NULL,'Mary Jones','F',current_date - interval '2 months',NULL,'888',NULL,'N')," &
+            "('PT1','MR','John Smith','M','" & BornAged(40, 2, 5, "yyyy-MM-dd") & "','IN','999','0471','Y'),('PT2',NULL,'Mary Jones','F','" & BornAged(0, 2, 5, "yyyy-MM-dd") & "',NULL,'888',NULL,'N')," &
             "('PT3',NULL,'Baby','F',NULL,NULL,NULL,NULL,'N');" &
             "INSERT INTO CONSULTSESSION (CS_CODE, CSC_DESC, CSC_ALIAS, CSN_STIME, CSN_ETIME) VALUES ('MOR','MORNING','AM','2026-01-01 09:00','2026-01-01 12:00');" &
             "INSERT INTO CONSULTROOM VALUES ('CR1','Room 1');" &
@@ -78,9 +78,9 @@ Public Class EmrOpListTests
         StringAssert.Contains("<div class='Completed RowLegend'>Completed</div><div style='width: 86px;' class='VisitReopen'>(R)</div>", html)
         StringAssert.Contains("<td><div class='BeingSeen RowLegend'>BeingSeen</div></td>", html)
         StringAssert.Contains("<td>09:30:00 AM</td>" & Environment.NewLine & "<td>02:05:09 PM</td>" & Environment.NewLine & "<td></td>" & Environment.NewLine & "<td><div class='Consulted RowLegend'>Consulted</div></td>", html)
-        ' 40Y 2M 5D gets the gender span; 2 months, with year 0, the plain gender.
+        ' 40Y 2M 5D gets the gender span; 2M 5D, with year 0, the plain gender.
         StringAssert.Contains("<span style='color:orangered;'>5</span>D / <span style='width: auto;", html)
-        StringAssert.Contains("<span style='color:orangered;'>2</span>M  / Female</td>", html)
+        StringAssert.Contains("<span style='color:orangered;'>2</span>M <span style='color:orangered;'>5</span>D / Female</td>", html)
         StringAssert.DoesNotContain("Triage", html)
         StringAssert.Contains("<div class='SummaryCount'>2</div>" & Environment.NewLine & "         <div class='SummaryNote'>Consulted Patients</div>", html)
         StringAssert.Contains("<div class='SummaryCount'>5</div>" & Environment.NewLine & "         <div class='SummaryNote'>Waiting Out-Patients</div>", html)

@@ -20,7 +20,7 @@ Public Class QualityChatDrugDbTests
             "INSERT INTO USERCHAT VALUES (1,'U2','H1','U1','Hello nurse','N','Y','2026-12-14 09:00'),(2,'U1','H1','U2','Hello doctor','N','N','2026-12-14 09:05'),(3,'U3','H1',NULL,'Meeting at 10','Y','N','2026-12-14 09:10')," &
             "(4,'U2','H1','U3','Private','N','N','2026-12-14 09:15'),(5,'U2','H2','U1','Other hospital','N','N','2026-12-14 09:20');" &
             "INSERT INTO DRUGDBMAPPING VALUES ('item','IT1','N','T100'),('item','EXT1','Y','T400'),('item','IT9','N','T999'),('generic','G1','N','T100'),('generic','G2','N','T200'),('generic','G3','N','T300'),('generic','G4','N','T400');" &
-            "INSERT INTO PATIENT (PT_NO, PTC_PTNAME, PTC_SEX, PTD_DOB) VALUES ('PT1','Mary','F',current_date - interval '30 years 2 months 5 days');" &
+            "INSERT INTO PATIENT (PT_NO, PTC_PTNAME, PTC_SEX, PTD_DOB) VALUES ('PT1','Mary','F','" & BornAged(30, 2, 5, "yyyy-MM-dd") & "');" &
             "INSERT INTO PATDRUGALLERGY VALUES ('PT1','A10',NULL),('PT1','A20','rash');" &
             "INSERT INTO OPDIAGNOSIS (PT_NO, OPN_KEY, DO_CODE, ICD_CODE, ICD_VERSION, ICD_LEVEL, ICD_TYPE) VALUES ('PT1',11,'D1','I10','ICD10',1,0),('PT1',11,'D1','E11','ICD10',2,0),('PT1',11,'D2','J45','ICD10',1,0),('PT1',12,'D1','K21','ICD10',1,0);")
     End Sub

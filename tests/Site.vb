@@ -38,6 +38,15 @@ Public Module Site
         Return d.AddDays(n).ToString(fmt, System.Globalization.CultureInfo.InvariantCulture)
     End Function
 
+    ''' <summary>
+    ''' The birth date, formatted, of a patient aged years, months and days today. It is counted back from the
+    ''' first of this month, which every month has, so the age reads the same on every day of the year.
+    ''' </summary>
+    Public Function BornAged(ByVal years As Integer, ByVal months As Integer, ByVal days As Integer, ByVal fmt As String) As String
+        Dim first As New Date(Date.Today.Year, Date.Today.Month, 1)
+        Return first.AddYears(-years).AddMonths(-months).AddDays(Date.Today.Day - 1 - days).ToString(fmt, System.Globalization.CultureInfo.InvariantCulture)
+    End Function
+
     ''' <summary>Runs SQL on the test database: seeds rows, or reads them back.</summary>
     Public Function Sql(ByVal text As String) As Object
         Using con As New NpgsqlConnection("Host=127.0.0.1;Port=5433;Database=cas;Username=postgres")

@@ -25,8 +25,8 @@ Namespace Cylaza.Mediware.CAS.Domain
                 dto.DBD_BOOKTOTIME = r("DBD_BOOKTOTIME")
                 dto.DBC_CONFIRM = r("DBC_CONFIRM")
                 dto.DBC_MARK = r("DBC_MARK")
-                If Not IsDBNull(r("DBD_ENTDATE")) Then dto.DBD_ENTDATE = r("DBD_ENTDATE")
-                If Not IsDBNull(r("DBD_EDITDATE")) Then dto.DBD_EDITDATE = r("DBD_EDITDATE")
+                dto.DBD_ENTDATE = r("DBD_ENTDATE")
+                dto.DBD_EDITDATE = r("DBD_EDITDATE")
             End If
             Return dto
         End Function
