@@ -42,7 +42,7 @@ Partial Class AjaxRequest
                     blTest = False
                     For Each dr As DataRow In dt.Select("")
                         If dr("Bmd_coll") = dateGroups(i) And dr("alias_name") = testGroups(j) Then
-                            res.AppendLine("<td class='Procedure'>" & dr("Result") & "")
+                            res.AppendLine("<td class='Procedure'>" & EncodeAttr(dr("Result")) & "")
                             res.AppendLine("<input type='hidden' id='hdnPdcode" & EncodeAttr(dr("PD_CODE")) & "' value='" & EncodeAttr(dr("PD_CODE")) & "'/>")
                             res.AppendLine("<input type='hidden' id='hdnDesc" & EncodeAttr(dr("Alias_Name")) & "' value='" & EncodeAttr(dr("Alias_Name")) & "'/></td>")
                             blTest = True
@@ -194,7 +194,7 @@ Partial Class AjaxRequest
                     Result += "</td>"
                     Result &= "<td>" & IIf(IsDBNull(dr("PtdStartDate")), "", dr("PtdStartDate")) & "</td>"
                     Result &= "<td>" & IIf(IsDBNull(dr("PtdReleaseDate")), "", dr("PtdReleaseDate")) & "</td>"
-                    Result &= "<td style='white-space:pre-wrap;word-break: break-word;'>" & IIf(IsDBNull(dr("Remarks")), "", dr("Remarks")) & "</td>"
+                    Result &= "<td style='white-space:pre-wrap;word-break: break-word;'>" & EncodeAttr(IIf(IsDBNull(dr("Remarks")), "", dr("Remarks"))) & "</td>"
                     Result += "</tr>"
                 Next
                 Result += "</div>"
@@ -263,7 +263,7 @@ Partial Class AjaxRequest
                 Result += " <tr><th style='width:1px'>Booked Time </th><td style='white-space:normal;'><span >" & dt.Rows(0)("ApBk_AppCreatedOn") & "</span></td></tr>"
                 Result += " <tr><th style='width:1px'>Cancelled By </th><td style='white-space:normal;'><span >" & dt.Rows(0)("CancelledUser") & "</span></td></tr>"
                 Result += " <tr><th style='width:1px'>Cancelled Time</th><td style='white-space:normal;'><span >" & dt.Rows(0)("ApBk_CancelledDate") & "</span></td></tr>"
-                Result += " <tr><th style='width:1px'>Reason </th><td style='white-space:normal;'><span >" & dt.Rows(0)("ApBk_AppCancelRemark") & "</span></td></tr>"
+                Result += " <tr><th style='width:1px'>Reason </th><td style='white-space:normal;'><span >" & EncodeAttr(dt.Rows(0)("ApBk_AppCancelRemark")) & "</span></td></tr>"
                 Result += "</table></div>"
                 Result += "</div>"
             End If
@@ -295,7 +295,7 @@ Partial Class AjaxRequest
                 Result += "<div style='overflow-y:auto;margin-top: -18px;'>"
                 Result += " <table style='width: 100%;padding: 0px;margin-top:0px' class='CommonTable'>"
                 Result += " <tr><th style='width:1px'>Notes:-</th></tr>"
-                Result += "<tr><td style='white-space:normal;'><span >" & dt.Rows(0)("PTC_REMARKS") & "</span></td></tr>"
+                Result += "<tr><td style='white-space:normal;'><span >" & EncodeAttr(dt.Rows(0)("PTC_REMARKS")) & "</span></td></tr>"
                 Result += "</table></div>"
                 Result += "</div>"
             End If

@@ -15,17 +15,17 @@ Public Class EmrLookupTests
             "INSERT INTO NATIONALITY VALUES ('IN','Indian');" &
             "INSERT INTO PATIENT VALUES ('PT1','MR','John Smith','M','1980-05-10','pt1.jpg','IN'),('PT2','MS','Mary Jones','F','2001-01-01',NULL,'IN');" &
             "INSERT INTO INFDISEASE VALUES ('TB','Tuberculosis','CN'),('HIV','HIV','VL');" &
-            "INSERT INTO PATINFDISEASE VALUES ('PT1','TB','2026-11-01',NULL,'on treatment'),('PT1','HIV','2026-10-01',NULL,NULL),('PT2','HIV','2026-01-01','2026-02-01','cleared');" &
+            "INSERT INTO PATINFDISEASE VALUES ('PT1','TB','2026-11-01',NULL,'on treatment'),('PT1','HIV','2026-10-01',NULL,NULL),('PT2','HIV','2026-01-01','2026-02-01','cleared'),('PT1','HIV','2025-01-01','2025-03-01','CD4 <b>low</b>');" &
             "INSERT INTO EXTADMISSION VALUES ('E1','PT1','V1','D1','X1','B-12','A','2026-12-01 08:00','2026-12-01 09:00',NULL),('E2','PT2','V2','D1','X1','B-14','A','2026-12-01 08:00','2026-12-01 10:00','2026-12-02'),('E3','PT2','V3','D2','X1','B-15','A','2026-12-01 08:00',NULL,NULL);" &
             "INSERT INTO HOSPITALSETTINGS VALUES ('/images');" &
             "INSERT INTO DOCTORSETTINGS VALUES ('D1','Y');" &
             "INSERT INTO USERS VALUES ('U1','Reception One'),('U2','Nurse Two');" &
-            "INSERT INTO APPBOOKING VALUES (101,'PT1','John Smith','2026-12-14 10:00','Bring old reports','Y','U1','2026-12-10 09:30',NULL,'U2','2026-12-12 08:00','Travelling'),(102,NULL,'Walk In','2026-12-14 11:00',NULL,'Y',NULL,'2026-12-10 09:45','U2','U1','2026-12-13 08:00','Duplicate'),(103,'PT2','Mary Jones','2026-12-15 11:00',NULL,'N','U1','2026-12-10 10:00',NULL,NULL,NULL,NULL);" &
+            "INSERT INTO APPBOOKING VALUES (101,'PT1','John Smith','2026-12-14 10:00','Bring old reports','Y','U1','2026-12-10 09:30',NULL,'U2','2026-12-12 08:00','Travelling'),(102,NULL,'Walk In','2026-12-14 11:00',NULL,'Y',NULL,'2026-12-10 09:45','U2','U1','2026-12-13 08:00','Duplicate'),(103,'PT2','Mary Jones','2026-12-15 11:00',NULL,'N','U1','2026-12-10 10:00',NULL,NULL,NULL,NULL),(104,'PT2','Mary Jones','2026-12-16 11:00','Come <b>fasting</b>','Y','U1','2026-12-10 10:30',NULL,'U2','2026-12-13 09:00','Patient <b>unwell</b>');" &
             "INSERT INTO OPREFERENCE VALUES ('PT1','V1','D2','H1','2026-12-01 10:30');" &
             "INSERT INTO PROCEDUREMASTER VALUES ('LFT','LIVER FUNCTION TEST','LAB','B','N',NULL,'N',NULL),('SGOT','SGOT','LAB','B','N',NULL,'N',NULL),('SGPT','SGPT','LAB','B','N',NULL,'N',NULL),('HB','HAEMOGLOBIN','LAB','B','N',NULL,'N','Hb'),('DRS','WOUND DRESSING','NUR','B','N',NULL,'Y',NULL),('INJ','INJECTION','NUR','B','N',NULL,'Y',NULL);" &
             "INSERT INTO PROCFAVOURITE VALUES ('D1','HB'),('D1','SGOT');" &
-            "INSERT INTO BILLMAST VALUES ('B1','PT1','D1','V1',NULL,NULL,'O','Billed','2026-12-10 09:00','2026-12-10 09:30','2026-12-10 10:00'),('B2','PT1','D1','V1',NULL,NULL,'O','Billed','2026-12-11 09:00','2026-12-11 09:30','2026-12-11 10:00');" &
-            "INSERT INTO TESTRESULT VALUES ('B1','LFT','SGOT','40','N','2026-12-10 15:00','N'),('B1','LFT','SGPT',NULL,'N',NULL,'N'),('B1','HB',NULL,'13.5','N','2026-12-10 14:00','N'),('B2','HB',NULL,NULL,'N',NULL,'N'),('B2','LFT','SGOT','55','A','2026-12-11 15:00','Y');" &
+            "INSERT INTO BILLMAST VALUES ('B1','PT1','D1','V1',NULL,NULL,'O','Billed','2026-12-10 09:00','2026-12-10 09:30','2026-12-10 10:00'),('B2','PT1','D1','V1',NULL,NULL,'O','Billed','2026-12-11 09:00','2026-12-11 09:30','2026-12-11 10:00'),('B3','PT1','D1','V1',NULL,NULL,'O','Billed','2026-12-10 08:00','2026-12-10 08:30','2026-12-10 08:45');" &
+            "INSERT INTO TESTRESULT VALUES ('B1','LFT','SGOT','40','N','2026-12-10 15:00','N'),('B1','LFT','SGPT',NULL,'N',NULL,'N'),('B1','HB',NULL,'13.5','N','2026-12-10 14:00','N'),('B2','HB',NULL,NULL,'N',NULL,'N'),('B2','LFT','SGOT','55','A','2026-12-11 15:00','Y'),('B3','HB',NULL,'<b>12.1</b>','N','2026-12-10 12:00','N');" &
             "INSERT INTO IMPLANT VALUES ('IM1','TITANIUM PLATE'),('IM2','KNEE PROSTHESIS');" &
             "INSERT INTO OTNOTES VALUES ('OT1','PT1','D1','I','2026-11-01'),('OT2','PT1','D2','I','2026-11-05'),('OT3','PT1','D1','O','2026-11-07');" &
             "INSERT INTO MEDCATEGORY VALUES ('MC1','ANTIBIOTIC'),('MC2','ANALGESIC');" &
@@ -81,6 +81,7 @@ Public Class EmrLookupTests
         StringAssert.Contains("<th>SGOT</th>" & Environment.NewLine & "<th>Hb</th>", html)
         StringAssert.Contains("<td>11/12/2026 10:00:00 AM</td>" & Environment.NewLine & "<td class='Procedure'>55", html)
         StringAssert.Contains("<td class='Procedure'>13.5" & Environment.NewLine & "<input type='hidden' id='hdnPdcodeHB' value='HB'/>", html)
+        StringAssert.Contains("<td class='Procedure'>&lt;b&gt;12.1&lt;/b&gt;" & Environment.NewLine, html)
         Assert.AreEqual("", Job("EMR_GetFavouriteProcResult&Pt_no=PT2&DoCode=D1"))
     End Sub
 
@@ -110,6 +111,7 @@ Public Class EmrLookupTests
         StringAssert.Contains("Diseases (Patient ID: PT1)", html)
         StringAssert.Contains("Tuberculosis</span><img id='imgalert' class='Vulnerable Contagious'", html)
         StringAssert.Contains("HIV</span><img id='imgalert' class='Vulnerable' title='Vulnerable'", html)
+        StringAssert.Contains("word-break: break-word;'>CD4 &lt;b&gt;low&lt;/b&gt;</td>", html)
         Assert.AreEqual("History Not Found", Job("GetPatientInfecDesceaseList&ptno=PT9"))
         Assert.AreEqual("", Job("GetPatientInfecDesceaseList&ptno=PT9&sAlert=Y"))
     End Sub
@@ -130,12 +132,14 @@ Public Class EmrLookupTests
         StringAssert.Contains("Cancelled (Patient Name: Walk In)", html)
         StringAssert.Contains("Booked By </th><td style='white-space:normal;'><span >Nurse Two</span>", html)
         Assert.AreEqual("", Job("GetPatientCancelledAppointment&ApBkSlNo=103"))
+        StringAssert.Contains("<span >Patient &lt;b&gt;unwell&lt;/b&gt;</span>", Job("GetPatientCancelledAppointment&ApBkSlNo=104"))
     End Sub
 
     <Test>
     Public Sub AppointmentNotes_OnTheVisitDate()
         StringAssert.Contains("<span >Bring old reports</span>", Job("GetPatientAppointNotes&ptno=PT1&bkslno=101&VisitDate=14/12/2026"))
         Assert.AreEqual("", Job("GetPatientAppointNotes&ptno=PT1&bkslno=101&VisitDate=15/12/2026"))
+        StringAssert.Contains("<span >Come &lt;b&gt;fasting&lt;/b&gt;</span>", Job("GetPatientAppointNotes&ptno=PT2&bkslno=104&VisitDate=16/12/2026"))
     End Sub
 
     <Test>
