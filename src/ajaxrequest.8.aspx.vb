@@ -90,7 +90,7 @@ Partial Class AjaxRequest
 
             For Each item As DataRow In data.Rows
 
-                sAll.AppendLine("<li><a href='javascript:void(0)' onclick=" & ControlChars.Quote & "javascript:InsertOPNotes('" & item("DOC_NAME").ToString.Replace("'", "\'") & "','" & item("OTNOTE_CODE") & "');" & ControlChars.Quote & ">" & "Dana " & GenFunction.HighlightWord(item("DOC_NAME").ToString, sWord, "") & "</a></li>")
+                sAll.AppendLine("<li><a href='javascript:void(0)' onclick=" & ControlChars.Quote & "javascript:InsertOPNotes('" & item("DOC_NAME").ToString.Replace("'", "\'") & "','" & item("OTNOTE_CODE") & "');" & ControlChars.Quote & ">" & CDate(item("OTD_DATE")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & " " & GenFunction.HighlightWord(item("DOC_NAME").ToString, sWord, "") & "</a></li>")
 
             Next
 
@@ -192,7 +192,7 @@ Partial Class AjaxRequest
                             sAll.AppendLine("<tr id='tr" & item("BMC_SLNO") & item("pd_code") & "'>")
                             sAll.AppendLine("<td>" & CStr(iCount))
                             sAll.AppendLine("<td style='font-weight:bold;white-space:pre-wrap;'>" & item("PDC_DESC") & "</td>")
-                            sAll.AppendLine("<td style='white-space:pre-wrap;'>" & item("result") & "</td>")
+                            sAll.AppendLine("<td style='white-space:pre-wrap;'>" & HttpUtility.HtmlEncode(item("result").ToString) & "</td>")
                             If Not IsDBNull(item("prd_date")) Then
                                 sAll.AppendLine("<td style='white-space:pre-wrap;'>" & objGen.GetDateString(item("prd_date"), "dd/MM/yyyy hh:mm:ss tt") & "</td>")
                             Else
@@ -222,8 +222,11 @@ Partial Class AjaxRequest
                         sAll.AppendLine("<tr  class='tr" & item("BMC_SLNO") & item("pd_code") & "'>")
                         sAll.AppendLine("<td></td>")
                         sAll.AppendLine("<td style='white-space:pre-wrap;'>(" & CStr(iCount1) & ") &nbsp;&nbsp;" & item("SUBPDC_DESC") & "</td>")
-                        sAll.AppendLine("<td style='white-space:pre-wrap;'>" & item("result") & "</td>")
+                        sAll.AppendLine("<td style='white-space:pre-wrap;'>" & HttpUtility.HtmlEncode(item("result").ToString) & "</td>")
                         sAll.AppendLine("<td></td>")
+                        If status <> 1 Then
+                            sAll.AppendLine("<td></td>")
+                        End If
 
                         If Not IsDBNull(item("tsd_checkdate")) Then
                             sAll.AppendLine("<td style='white-space:pre-wrap;'>" & objGen.GetDateString(item("tsd_checkdate"), "dd/MM/yyyy hh:mm:ss tt") & "</td>")
@@ -236,7 +239,7 @@ Partial Class AjaxRequest
                         sAll.AppendLine("<tr>")
                         sAll.AppendLine("<td>" & CStr(iCount))
                         sAll.AppendLine("<td style='white-space:pre-wrap;'>" & item("SUBPDC_DESC") & "</td>")
-                        sAll.AppendLine("<td style='white-space:pre-wrap;'>" & item("result") & "</td>")
+                        sAll.AppendLine("<td style='white-space:pre-wrap;'>" & HttpUtility.HtmlEncode(item("result").ToString) & "</td>")
                         If Not IsDBNull(item("prd_date")) Then
                             sAll.AppendLine("<td style='white-space:pre-wrap;'>" & objGen.GetDateString(item("prd_date"), "dd/MM/yyyy hh:mm:ss tt") & "</td>")
                         Else
@@ -249,10 +252,12 @@ Partial Class AjaxRequest
                         End If
 
 
-                        If Not IsDBNull(item("tsd_checkdate")) Then
-                            sAll.AppendLine("<td style='white-space:pre-wrap;'>" & objGen.GetDateString(item("tsd_checkdate"), "dd/MM/yyyy hh:mm:ss tt") & "</td>")
-                        Else
-                            sAll.AppendLine("<td></td>")
+                        If status <> 1 Then
+                            If Not IsDBNull(item("tsd_checkdate")) Then
+                                sAll.AppendLine("<td style='white-space:pre-wrap;'>" & objGen.GetDateString(item("tsd_checkdate"), "dd/MM/yyyy hh:mm:ss tt") & "</td>")
+                            Else
+                                sAll.AppendLine("<td></td>")
+                            End If
                         End If
                         sAll.AppendLine("</tr>")
                     End If
@@ -300,7 +305,7 @@ Partial Class AjaxRequest
 
             For Each item As DataRow In data.Rows
 
-                sAll.AppendLine("<li><a href=" & ControlChars.Quote & "javascript:InsertMedCategory('" & item("MEDCATDESC") & "','" & item("MEDCATCODE") & "');" & ControlChars.Quote & ">" & GenFunction.HighlightWord(item("MEDCATDESC").ToString, sWord, "") & "</a></li>")
+                sAll.AppendLine("<li><a href=" & ControlChars.Quote & "javascript:InsertMedCategory('" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(item("MEDCATDESC").ToString).Replace("%", "%25")) & "','" & item("MEDCATCODE") & "');" & ControlChars.Quote & ">" & GenFunction.HighlightWord(item("MEDCATDESC").ToString, sWord, "") & "</a></li>")
 
             Next
 

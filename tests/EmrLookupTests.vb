@@ -28,7 +28,7 @@ Public Class EmrLookupTests
             "INSERT INTO TESTRESULT VALUES ('B1','LFT','SGOT','40','N','2026-12-10 15:00','N'),('B1','LFT','SGPT',NULL,'N',NULL,'N'),('B1','HB',NULL,'13.5','N','2026-12-10 14:00','N'),('B2','HB',NULL,NULL,'N',NULL,'N'),('B2','LFT','SGOT','55','A','2026-12-11 15:00','Y'),('B3','HB',NULL,'<b>12.1</b>','N','2026-12-10 12:00','N');" &
             "INSERT INTO IMPLANT VALUES ('IM1','TITANIUM PLATE'),('IM2','KNEE PROSTHESIS');" &
             "INSERT INTO OTNOTES VALUES ('OT1','PT1','D1','I','2026-11-01'),('OT2','PT1','D2','I','2026-11-05'),('OT3','PT1','D1','O','2026-11-07');" &
-            "INSERT INTO MEDCATEGORY VALUES ('MC1','ANTIBIOTIC'),('MC2','ANALGESIC');" &
+            "INSERT INTO MEDCATEGORY VALUES ('MC1','ANTIBIOTIC'),('MC2','ANALGESIC'),('MC3','ANTIMALARIAL (CHILDREN''S)');" &
             "INSERT INTO DOSAGESCHEDULE VALUES ('F1','TAB','Once daily'),('F2','TAB','Twice daily'),('F3','SYP','Twice daily 5ml');" &
             "INSERT INTO MEDDICTIONARY VALUES ('fever'),('fatigue'),('O''Brien sign');" &
             "INSERT INTO EMRTEMPLATE VALUES ('HPI','cough','Cough & cold'),('EXAM','cornea','Clear');")
@@ -43,7 +43,7 @@ Public Class EmrLookupTests
     <Test>
     Public Sub PreviousOpNotes_OfTheDoctorForOPOrIP()
         Dim html As String = Job("EMR_GetPreviousOpNotes&Pt_no=PT1&DoCode=D1&opip=I")
-        StringAssert.Contains("InsertOPNotes('DR ANNA','OT1');", html)
+        StringAssert.Contains("InsertOPNotes('DR ANNA','OT1');"">01/11/2026 DR ANNA</a>", html)
         StringAssert.DoesNotContain("OT2", html)
         StringAssert.DoesNotContain("OT3", html)
     End Sub
@@ -64,7 +64,8 @@ Public Class EmrLookupTests
         Dim html As String = Job("EMR_GetPendingInvestigation&Pt_no=PT1&DoCode=D1&opip=O&status=2&FDate=10/12/2026&TDate=11/12/2026")
         StringAssert.Contains("<th style='white-space:pre-wrap;'>Completed Date</th>", html)
         StringAssert.Contains("<td style='white-space:pre-wrap;'>HAEMOGLOBIN</td>" & Environment.NewLine & "<td style='white-space:pre-wrap;'>13.5</td>", html)
-        StringAssert.Contains("10/12/2026 03:00:00 PM", html)
+        StringAssert.Contains("(1) &nbsp;&nbsp;SGOT</td>" & Environment.NewLine & "<td style='white-space:pre-wrap;'>40</td>" & Environment.NewLine & "<td></td>" & Environment.NewLine & "<td></td>" & Environment.NewLine & "<td style='white-space:pre-wrap;'>10/12/2026 03:00:00 PM</td>", html)
+        StringAssert.Contains("<td style='white-space:pre-wrap;'>&lt;b&gt;12.1&lt;/b&gt;</td>", html)
         StringAssert.DoesNotContain(">55<", html)
     End Sub
 
@@ -72,6 +73,7 @@ Public Class EmrLookupTests
     Public Sub MedicineCategories_MatchingTheWord()
         Dim html As String = Job("EMR_MedCategoryList&sWord=anti")
         StringAssert.Contains("InsertMedCategory('ANTIBIOTIC','MC1');"">", html)
+        StringAssert.Contains("InsertMedCategory('ANTIMALARIAL (CHILDREN\u0027S)','MC3');"">", html)
         StringAssert.DoesNotContain("MC2", html)
     End Sub
 
