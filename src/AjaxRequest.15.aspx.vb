@@ -51,7 +51,7 @@ Partial Class AjaxRequest
             End If
             If Request("ctrlId") <> "" Then
                 For Each drow As DataRow In dt.Rows
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & drow("DocName").ToString().Replace("'", "\'") & "','" & Request("ctrlId") & "','" & drow("DoCode") & "');"">" & GenFunction.HighlightWord(drow("DocName").ToString(), sWord, "") & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & drow("DocName").ToString().Replace("'", "\'") & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Request("ctrlId"))) & "','" & drow("DoCode") & "');"">" & GenFunction.HighlightWord(drow("DocName").ToString(), sWord, "") & "</a></li>")
                 Next
             Else
                 For Each drow As DataRow In dt.Rows
@@ -107,7 +107,7 @@ Partial Class AjaxRequest
             End If
             If Request("ctrlId") <> "" Then
                 For Each drow As DataRow In dt.Rows
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & drow("DocName").ToString().Replace("'", "\'") & "','" & Request("ctrlId") & "','" & drow("DoCode") & "');"">" & GenFunction.HighlightWord(drow("DocName").ToString(), sWord, "") & "<span style='color:gray;margin-left:5px;'>[" & drow("DepartmentName").ToString() & "]</span>" & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & drow("DocName").ToString().Replace("'", "\'") & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Request("ctrlId"))) & "','" & drow("DoCode") & "');"">" & GenFunction.HighlightWord(drow("DocName").ToString(), sWord, "") & "<span style='color:gray;margin-left:5px;'>[" & drow("DepartmentName").ToString() & "]</span>" & "</a></li>")
                 Next
             Else
                 Dim WeekCount As Integer
@@ -176,7 +176,7 @@ Partial Class AjaxRequest
             End If
             If Request("ctrlId") <> "" Then
                 For Each drow As DataRow In dt.Rows
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & drow("DocName").ToString().Replace("'", "\'") & "','" & Request("ctrlId") & "','" & drow("DoCode") & "');"">" & GenFunction.HighlightWord(drow("DocName").ToString(), sWord, "") & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & drow("DocName").ToString().Replace("'", "\'") & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Request("ctrlId"))) & "','" & drow("DoCode") & "');"">" & GenFunction.HighlightWord(drow("DocName").ToString(), sWord, "") & "</a></li>")
                 Next
             Else
                 For Each drow As DataRow In dt.Rows
@@ -210,7 +210,7 @@ Partial Class AjaxRequest
             End If
             If Request("ctrlId") <> "" Then
                 For Each drow As DataRow In dt.Rows
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertSession('" & drow("PSC_DESC").ToString().Replace("'", "\'") & "','" & Request("ctrlId") & "','" & drow("PSN_SLNO") & "');"">" & GenFunction.HighlightWord(drow("PSC_DESC").ToString(), sWord, "") & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertSession('" & drow("PSC_DESC").ToString().Replace("'", "\'") & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Request("ctrlId"))) & "','" & drow("PSN_SLNO") & "');"">" & GenFunction.HighlightWord(drow("PSC_DESC").ToString(), sWord, "") & "</a></li>")
                 Next
             Else
                 For Each drow As DataRow In dt.Rows
@@ -240,7 +240,7 @@ Partial Class AjaxRequest
                 sb.AppendLine("<Ul>")
             End If
             For Each drow As DataRow In dt.Rows
-                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertStatus('" & drow("CALLSTATUS").ToString().Replace("'", "\'") & "','" & Request("Status") & "');"">" & GenFunction.HighlightWord(drow("CALLSTATUS").ToString(), sWord, "") & "</a></li>")
+                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertStatus('" & drow("CALLSTATUS").ToString().Replace("'", "\'") & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Request("Status"))) & "');"">" & GenFunction.HighlightWord(drow("CALLSTATUS").ToString(), sWord, "") & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 sb.AppendLine("</Ul>")
@@ -271,11 +271,11 @@ Partial Class AjaxRequest
             End If
             If Request("ctrlId") <> "" Then
                 For Each drow As DataRow In dt.Rows
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & drow("DocName").ToString().Replace("'", "\'") & "','" & drow("DoCode") & "','" & drow("DPC_DESC") & "','" & drow("DepartmentCode") & "','" & Request("ctrlId") & "');"">" & GenFunction.HighlightWord(drow("DocName").ToString(), sWord, "") & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & drow("DocName").ToString().Replace("'", "\'") & "','" & drow("DoCode") & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(drow("DPC_DESC").ToString())) & "','" & drow("DepartmentCode") & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Request("ctrlId"))) & "');"">" & GenFunction.HighlightWord(drow("DocName").ToString(), sWord, "") & "</a></li>")
                 Next
             Else
                 For Each drow As DataRow In dt.Rows
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & drow("DocName").ToString().Replace("'", "\'") & "','" & drow("DoCode") & "','" & drow("DPC_DESC") & "','" & drow("DepartmentCode") & "');"">" & GenFunction.HighlightWord(drow("DocName").ToString(), sWord, "") & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & drow("DocName").ToString().Replace("'", "\'") & "','" & drow("DoCode") & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(drow("DPC_DESC").ToString())) & "','" & drow("DepartmentCode") & "');"">" & GenFunction.HighlightWord(drow("DocName").ToString(), sWord, "") & "</a></li>")
                 Next
             End If
 

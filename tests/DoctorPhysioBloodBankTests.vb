@@ -9,8 +9,8 @@ Public Class DoctorPhysioBloodBankTests
         Sql("TRUNCATE DOCLEAVE, REFDOCTOR, PHYSIOSESSION, DOCTORCALLSTATUS, HOSPITAL, SALUTATION, PATIENT, INPATIENT, IPCONSULT, DIAGNOSIS, PHYSIODIAGNOSIS, " &
             "IMMNREMARKS, ITEMMASTER, PATIENTMEDICATION, BLOODCOMPONENT, BCSTOCKHEADER, BCSTOCKDETAIL, PHYSIOPROCEDURE, PHYSIOTHERAPY, PROCFAVOURITE, PROCEDUREMASTER, DOCTOR, DEPARTMENT;" &
             "INSERT INTO HOSPITAL VALUES ('H1','Main Hospital');" &
-            "INSERT INTO DEPARTMENT VALUES ('CAR','Cardiology','C'),('ORT','Orthopaedics','C'),('PHY','Physiotherapy','P');" &
-            "INSERT INTO DOCTOR VALUES ('D1','DR ANNA','CAR','H1','SUN'),('D2','DR BEN ANTONY','ORT','H1',NULL),('D3','DR CARL ANAND','CAR','H1',NULL),('D4','DR DEV','PHY','H1',NULL);" &
+            "INSERT INTO DEPARTMENT VALUES ('CAR','Cardiology','C'),('ORT','Orthopaedics','C'),('PHY','Physiotherapy','P'),('WOM','Women''s Health','C');" &
+            "INSERT INTO DOCTOR VALUES ('D1','DR ANNA','CAR','H1','SUN'),('D2','DR BEN ANTONY','ORT','H1',NULL),('D3','DR CARL ANAND','CAR','H1',NULL),('D4','DR DEV','PHY','H1',NULL),('D5','DR EVA','WOM','H1',NULL);" &
             "INSERT INTO DOCLEAVE VALUES ('D3','2026-12-16');" &
             "INSERT INTO REFDOCTOR VALUES ('R1','DR EXTERNAL'),('R2','DR OUTSIDE');" &
             "INSERT INTO PHYSIOSESSION VALUES (1,'Morning session'),(2,'Evening session');" &
@@ -43,6 +43,7 @@ Public Class DoctorPhysioBloodBankTests
         StringAssert.DoesNotContain("D1", html)
         StringAssert.Contains("'D2'", html)
         StringAssert.Contains("No Data Found", Job("EMR_DeptWiseDoctorList&sWord=zzz"))
+        StringAssert.Contains("InsertDoctor('DR ANNA','input[name=\u0027doc\u0027]','D1');", Job("EMR_DeptWiseDoctorList&sWord=anna&ctrlId=input[name=%27doc%27]"))
     End Sub
 
     <Test>
@@ -52,6 +53,7 @@ Public Class DoctorPhysioBloodBankTests
         StringAssert.Contains("[Cardiology]</span><span style='color:red;'>Next Consult date : 17/12/2026</span>", html)
         StringAssert.Contains("InsertDoctor('DR BEN ANTONY','D2','');", html)
         StringAssert.DoesNotContain("D3", Job("EMR_DeptWiseDoctorListRefReq&sWord=an&MhCode=H1&reqdate=16/12/2026&ctrlId=x"))
+        StringAssert.Contains("InsertDoctor('DR ANNA','input[name=\u0027doc\u0027]','D1');", Job("EMR_DeptWiseDoctorListRefReq&sWord=anna&MhCode=H1&ctrlId=input[name=%27doc%27]"))
     End Sub
 
     <Test>
@@ -59,11 +61,13 @@ Public Class DoctorPhysioBloodBankTests
         Dim html As String = Job("EMR_ExternalDoctorList&sWord=out")
         StringAssert.Contains("'R2'", html)
         StringAssert.DoesNotContain("R1", html)
+        StringAssert.Contains("InsertDoctor('DR OUTSIDE','input[name=\u0027doc\u0027]','R2');", Job("EMR_ExternalDoctorList&sWord=out&ctrlId=input[name=%27doc%27]"))
     End Sub
 
     <Test>
     Public Sub PhysioSessions_MatchingTheWord()
         StringAssert.Contains("InsertSession('Evening session','2');", Job("EMR_Physession&sWord=even"))
+        StringAssert.Contains("InsertSession('Evening session','input[name=\u0027doc\u0027]','2');", Job("EMR_Physession&sWord=even&ctrlId=input[name=%27doc%27]"))
     End Sub
 
     <Test>
@@ -71,11 +75,14 @@ Public Class DoctorPhysioBloodBankTests
         Dim html As String = Job("NS_GetCallStatus&sWord=call&Status=S1")
         StringAssert.Contains("Called", html)
         StringAssert.DoesNotContain("Not reachable", html)
+        StringAssert.Contains("InsertStatus('Called','input[name=\u0027doc\u0027]');", Job("NS_GetCallStatus&sWord=call&Status=input[name=%27doc%27]"))
     End Sub
 
     <Test>
     Public Sub DoctorsWithDepartments_MatchingTheWord()
         StringAssert.Contains("InsertDoctor('DR BEN ANTONY','D2','Orthopaedics','ORT');", Job("EMR_GetDoctorAndDepartmentList&sWord=ant"))
+        StringAssert.Contains("InsertDoctor('DR EVA','D5','Women\u0027s Health','WOM');", Job("EMR_GetDoctorAndDepartmentList&sWord=eva"))
+        StringAssert.Contains("InsertDoctor('DR EVA','D5','Women\u0027s Health','WOM','input[name=\u0027doc\u0027]');", Job("EMR_GetDoctorAndDepartmentList&sWord=eva&ctrlId=input[name=%27doc%27]"))
     End Sub
 
     <Test>
