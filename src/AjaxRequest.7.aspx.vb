@@ -219,7 +219,7 @@ Partial Public Class AjaxRequest
             End If
             For Each r As DataRow In RecDt.Rows
                 iCount = iCount + 1
-                sBuilder.AppendLine("<li><div id='KeyId" & iCount & "' style='display:none'>" & r("TMC_DESC") & "</div><a href=""javascript:InsertWord('" & JsArgument(r("TMC_KEYWORD").ToString) _
+                sBuilder.AppendLine("<li><div id='KeyId" & iCount & "' style='display:none'>" & HtmlText(r("TMC_DESC")) & "</div><a href=""javascript:InsertWord('" & JsArgument(r("TMC_KEYWORD").ToString) _
                                     & "','" & JsArgument(sControlId) & "'," & CurPos & "," & sWord.Length & ",'" & "KeyId" & iCount & "');"">" _
                                     & "<span style='color:red'>/</span>" & GenFunction.HighlightWord(HtmlText(r("TMC_KEYWORD")), HtmlText(sWord), "") & "</a></li>")
             Next

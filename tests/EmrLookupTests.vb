@@ -31,7 +31,7 @@ Public Class EmrLookupTests
             "INSERT INTO MEDCATEGORY VALUES ('MC1','ANTIBIOTIC'),('MC2','ANALGESIC'),('MC3','ANTIMALARIAL (CHILDREN''S)');" &
             "INSERT INTO DOSAGESCHEDULE VALUES ('F1','TAB','Once daily'),('F2','TAB','Twice daily'),('F3','SYP','Twice daily 5ml');" &
             "INSERT INTO MEDDICTIONARY VALUES ('fever'),('fatigue'),('O''Brien sign');" &
-            "INSERT INTO EMRTEMPLATE VALUES ('HPI','cough','Cough & cold'),('EXAM','cornea','Clear');")
+            "INSERT INTO EMRTEMPLATE VALUES ('HPI','cough','Cough & <b>cold</b>'),('EXAM','cornea','Clear');")
     End Sub
 
     <Test>
@@ -174,7 +174,7 @@ Public Class EmrLookupTests
     <Test>
     Public Sub Templates_OfTheType_StartingWithTheWord()
         Dim html As String = Job("EMR_Templates&TemplateType=HPI&sWord=co&sControlId=txtHpi&CurPos=2")
-        StringAssert.Contains("<div id='KeyId1' style='display:none'>Cough & cold</div><a href=""javascript:InsertWord('cough','txtHpi',2,2,'KeyId1');"">", html)
+        StringAssert.Contains("<div id='KeyId1' style='display:none'>Cough &amp; &lt;b&gt;cold&lt;/b&gt;</div><a href=""javascript:InsertWord('cough','txtHpi',2,2,'KeyId1');"">", html)
         StringAssert.DoesNotContain("cornea", html)
     End Sub
 
