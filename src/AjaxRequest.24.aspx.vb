@@ -109,7 +109,7 @@ Partial Public Class AjaxRequest
             End If
 
             For Each r As DataRow In dtIncid.Rows
-                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertIncidentcategory('" & r("IM_CODE") & "','" & r("IMC_DESC") & "');"">" & GenFunction.HighlightWord(r("IMC_DESC").ToString, sWord, "") & "</a></li>")
+                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertIncidentcategory('" & r("IM_CODE") & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(r("IMC_DESC").ToString)) & "');"">" & GenFunction.HighlightWord(HttpUtility.HtmlEncode(r("IMC_DESC").ToString), HttpUtility.HtmlEncode(sWord), "") & "</a></li>")
             Next
 
             If dtIncid.Rows.Count > 0 Then
@@ -139,7 +139,7 @@ Partial Public Class AjaxRequest
             End If
 
             For Each r As DataRow In dtIncid.Rows
-                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertIncidentType('" & r("ID_CODE") & "','" & r("IDC_DESC") & "','" & r("IM_CODE") & "','" & r("IMC_DESC") & "');"">" & GenFunction.HighlightWord(r("IDC_DESC").ToString, sWord, "") & "</a></li>")
+                sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertIncidentType('" & r("ID_CODE") & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(r("IDC_DESC").ToString)) & "','" & r("IM_CODE") & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(r("IMC_DESC").ToString)) & "');"">" & GenFunction.HighlightWord(HttpUtility.HtmlEncode(r("IDC_DESC").ToString), HttpUtility.HtmlEncode(sWord), "") & "</a></li>")
             Next
 
             If dtIncid.Rows.Count > 0 Then
@@ -244,7 +244,7 @@ Partial Public Class AjaxRequest
 
             If Request("ctrlId") <> "" Then
                 For Each r As DataRow In dtIncid.Rows
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertLocation('" + r("HLC_LOCATION").ToString.Replace("'", "\'") & "','" & Request("ctrlId") & "','" & r("HL_CODE") & "');"">" & GenFunction.HighlightWord(r("HLC_LOCATION").ToString, sWord, "") & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertLocation('" + r("HLC_LOCATION").ToString.Replace("'", "\'") & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Request("ctrlId"))) & "','" & r("HL_CODE") & "');"">" & GenFunction.HighlightWord(r("HLC_LOCATION").ToString, sWord, "") & "</a></li>")
                 Next
             Else
                 For Each r As DataRow In dtIncid.Rows
@@ -274,6 +274,9 @@ Partial Public Class AjaxRequest
         Dim dt As New DataTable
 
         Try
+            If IsNothing(HttpContext.Current.Session("UserCode")) OrElse UserCode <> HttpContext.Current.Session("UserCode") Then
+                Return EntityList
+            End If
             dt = BL.LoadChatHistory(UserCode, MhCode, Val(LastChatId), 100)
 
             If dt.Rows.Count > 0 Then

@@ -10,8 +10,8 @@ Public Class QualityChatDrugDbTests
             "INSERT INTO USERS (US_CODE, USC_NAME, USC_LOGIN) VALUES ('U1','nurse','nurse'),('U2','Dr Ravi',NULL),('U3','Anna',NULL);" &
             "INSERT INTO MEDDICTIONARY (MDC_WORD) VALUES ('fever'),('fervent'),('cough');" &
             "INSERT INTO EMRTEMPLATE (TMC_TYPE, TMC_KEYWORD, TMC_DESC, DO_CODE) VALUES ('HPI','cough','Cough & cold',NULL),('HPI','cold','Cold only','D1'),('EXAM','chest','Chest clear','D2'),('EXAM','cornea','Clear cornea','D1'),('ROS','cns','Normal',NULL);" &
-            "INSERT INTO INCIDENTMASTER VALUES ('C1','Medication error'),('C2','Patient fall'),('C3','Equipment failure');" &
-            "INSERT INTO INCIDENTTYPE VALUES ('T1','Wrong dose','C1'),('T2','Wrong patient','C1'),('T3','Fall from bed','C2');" &
+            "INSERT INTO INCIDENTMASTER VALUES ('C1','Medication error'),('C2','Patient fall'),('C3','Equipment failure'),('C4','Visitor''s injury');" &
+            "INSERT INTO INCIDENTTYPE VALUES ('T1','Wrong dose','C1'),('T2','Wrong patient','C1'),('T3','Fall from bed','C2'),('T4','Visitor''s fall','C4');" &
             "INSERT INTO HOSPLOCATION VALUES ('L1','Ward A'),('L2','ICU ward'),('L3','Pharmacy');" &
             "INSERT INTO INCIDENTREPORT VALUES ('R1',current_date-1,'C1','T1','L1','U1','E'),('R2',current_date-2,'C2','T3','L2',NULL,'E'),('R3',current_date,'C1','T2','L1',NULL,'E')," &
             "('R4',current_date-9,'C1','T2','L1',NULL,'E'),('R5',current_date,'C1','T2','L1','U1','C'),('R6',current_date,'C1','T2','L1','U2','E');" &
@@ -44,6 +44,7 @@ Public Class QualityChatDrugDbTests
     Public Sub IncidentCategories_HoldingTheWord()
         Assert.AreEqual("<Ul>" & Environment.NewLine & "<li><a href='javascript:void(0)' onclick=""javascript:InsertIncidentcategory('C1','Medication error');"">Medication <span style='color:red'>er</span>ror</a></li>" &
             Environment.NewLine & "</Ul>" & Environment.NewLine, Job("Quality_IncidentCategory&sWord=er"))
+        StringAssert.Contains("InsertIncidentcategory('C4','Visitor\u0027s injury');"">Visitor&#39;s <span style='color:red'>injury</span>", Job("Quality_IncidentCategory&sWord=injury"))
     End Sub
 
     <Test>
@@ -52,6 +53,7 @@ Public Class QualityChatDrugDbTests
         StringAssert.Contains("InsertIncidentType('T1','Wrong dose','C1','Medication error');""><span style='color:red'>Wrong</span> dose</a>", html)
         StringAssert.Contains("InsertIncidentType('T2','Wrong patient','C1','Medication error');", html)
         StringAssert.DoesNotContain("T3", Job("Quality_IncidentType&Code=C1&sWord=f"))
+        StringAssert.Contains("InsertIncidentType('T4','Visitor\u0027s fall','C4','Visitor\u0027s injury');"">Visitor&#39;s <span style='color:red'>fall</span>", Job("Quality_IncidentType&Code=C4&sWord=fall"))
     End Sub
 
     <Test>
@@ -70,6 +72,7 @@ Public Class QualityChatDrugDbTests
         StringAssert.Contains("<li><a href='javascript:void(0)' onclick=""javascript:InsertLocation('ICU ward','txtLoc','L2');"">ICU <span style='color:red'>ward</span></a></li>" & Environment.NewLine &
             "<li><a href='javascript:void(0)' onclick=""javascript:InsertLocation('Ward A','txtLoc','L1');"">", Job("LoadLocation&sWord=ward&ctrlId=txtLoc"))
         StringAssert.Contains("InsertLocation('Ward A','L1');", Job("LoadLocation&sWord=ward"))
+        StringAssert.Contains("InsertLocation('Ward A','input[name=\u0027loc\u0027]','L1');", Job("LoadLocation&sWord=ward&ctrlId=input[name=%27loc%27]"))
     End Sub
 
     <Test>
@@ -79,6 +82,7 @@ Public Class QualityChatDrugDbTests
         StringAssert.DoesNotContain("Private", json)
         StringAssert.DoesNotContain("Other hospital", json)
         StringAssert.StartsWith("{""d"":[{""msg"":""Hello doctor"",""Uscode"":""U1H1"",""ToUsCode"":""U2H1""", PageMethod("LoadChatHistory", "{""UserCode"":""U1"",""MhCode"":""H1"",""LastChatId"":""3""}"))
+        Assert.AreEqual("{""d"":[]}", PageMethod("LoadChatHistory", "{""UserCode"":""U2"",""MhCode"":""H1"",""LastChatId"":""0""}"))
     End Sub
 
     <Test>
