@@ -66,8 +66,8 @@ Partial Public Class AjaxRequest
                             objPatient.monthAge = dtPatient.Rows(0)("PTN_MONTHAGE")
                             objPatient.yearAge = dtPatient.Rows(0)("PTN_YEARAGE")
                             objPatient.dayAge = dtPatient.Rows(0)("PTN_DAYAGE")
-                            ''Set patient as lactating
-                            objPatient.lactating = True
+                            ''No lactation status on record: patient is not sent as lactating
+                            objPatient.lactating = False
                         End If
                         objPatient = Nothing
                     End If

@@ -94,7 +94,7 @@ Public Class QualityChatDrugDbTests
 
     <Test>
     Public Sub DrugInteraction_AmongTheGenerics_WithTheAllergiesDiagnosesAndPatient()
-        Assert.AreEqual("{""d"":{""data"":{""html"":""<p>Patient: F, 30y 2m 5d, lactating</p><p>Diagnosis: I10 (ICD10)</p><p>Diagnosis: E11 (ICD10)</p><table><tr><th>Drugs</th><th>Severity</th><th>Effect</th></tr>" &
+        Assert.AreEqual("{""d"":{""data"":{""html"":""<p>Patient: F, 30y 2m 5d</p><p>Diagnosis: I10 (ICD10)</p><p>Diagnosis: E11 (ICD10)</p><table><tr><th>Drugs</th><th>Severity</th><th>Effect</th></tr>" &
             "<tr><td>Warfarin + Aspirin</td><td>Major</td><td>Raised risk of bleeding</td></tr><tr><td>Warfarin + Paracetamol</td><td>Minor</td><td>Regular use may raise the INR</td></tr>" &
             "<tr><td>Amoxicillin + allergy A10</td><td>Allergy</td><td>Penicillin allergy: do not give</td></tr><tr><td>Aspirin + allergy A20</td><td>Allergy</td><td>Salicylate allergy: do not give</td></tr></table>""}}}",
             PageMethod("GetDrugInteraction", "{""druginteractionRequest"":{""genericCodes"":[""G1"",""G2"",""G3"",""G4""],""patientProfile"":{""patientId"":""PT1"",""encounterType"":""OP"",""encounterID"":""11"",""doctorCode"":""D1""}}}"))
