@@ -180,6 +180,7 @@ Partial Public Class AjaxRequest
                Dim dosageval As Double = 0.0
                Dim statusval As String = ""
                ' Prescriptions are looked up only for a positive Von_Slno.
+               dtPresc = Nothing
                If (Val(vonrow("Von_Slno")) > 0) Then
                   dtPresc = _IPPrescriptionBLL.LoadPrescription(0, vonrow("ip_no"), "", "", vonrow("Von_Slno"), "N", "N")
                End If
@@ -231,6 +232,8 @@ Partial Public Class AjaxRequest
                            strstatus = "Continue"
                         ElseIf Presc("Status") = 3 Then
                            strstatus = "Stop After Course"
+                        Else
+                           strstatus = ""
                         End If
                         htmlstr = htmlstr & "<td class='TableData'>" & strstatus & "</td>"
                         htmlstr = htmlstr & "</tr>"

@@ -14,7 +14,7 @@ Public Class VerbalOrderDietTests
             "INSERT INTO NURSESTATION VALUES ('NS1','Ward A','OU1'),('NS2','Ward B','OU2');" &
             "INSERT INTO NURSEPARAM VALUES ('OU1','Y');" &
             "INSERT INTO INPATIENT VALUES ('IP1','PT1','2026-12-10 09:00','H1','NS1'),('IP2','PT2','2026-12-10 09:00','H1','NS2');" &
-            "INSERT INTO VERBALORDER VALUES (1,'IP1','D1','N1','2026-12-11 22:15','PHONE','Give paracetamol & monitor','Y','N2','Y','D2','Agreed'),(2,'IP1','D2','N1','2026-12-09 03:00','PHONE','Check sugar','N',NULL,'N',NULL,NULL),(3,'IP2','D1','N2','2026-12-11 01:00','PHONE','Start IV fluids','Y','N1','N',NULL,NULL);" &
+            "INSERT INTO VERBALORDER VALUES (1,'IP1','D1','N1','2026-12-11 22:15','PHONE','Give paracetamol & monitor','Y','N2','Y','D2','Agreed'),(2,'IP1','D2','N1','2026-12-09 03:00','PHONE','Check sugar','N',NULL,'N',NULL,NULL),(3,'IP2','D1','N2','2026-12-11 01:00','PHONE','Start IV fluids','Y','N1','N',NULL,NULL),(0,'IP1','D2','N1','2026-12-10 12:00','PHONE','Observe overnight','N',NULL,'N',NULL,NULL);" &
             "INSERT INTO ITEMMASTER VALUES ('IT1','CROCIN 500','PARACETAMOL'),('IT2','PAN 40','PANTOPRAZOLE');" &
             "INSERT INTO IPPRESCRIPTION VALUES (1,'IP1',1,'IT1','1','TDS','ORAL',3,'after food',2,'2026-12-11 22:20','N'),(2,'IP1',1,'IT2','1','OD','ORAL',5,NULL,1,'2026-12-11 22:20','Y');" &
             "INSERT INTO PROCEDUREMASTER (PD_CODE, PDC_DESC, PD_TYPE) VALUES ('CBC','COMPLETE BLOOD COUNT','LAB'),('XR','CHEST X RAY','PROCEDURE');" &
@@ -59,6 +59,7 @@ Public Class VerbalOrderDietTests
         StringAssert.Contains("<td class='TableData' style='text-align:left;'>10:40:00 PM</td><td class='TableData' style='text-align:left;'>Chest X Ray</td>", html)
         StringAssert.Contains("Dr. DR JOHN DOE </td></tr><tr><td style='width: 4%;'>Remarks </td><td>:</td><td style='word-break:break-word;'>Agreed", html)
         StringAssert.DoesNotContain("Check sugar", html)
+        StringAssert.DoesNotContain("Crocin", html.Substring(html.IndexOf("Observe overnight")))
         Assert.AreEqual("", Job("LoadVerbalOrder&ptno=PT1&IP_No=IP9&docode=&IPdDate=10/12/2026"))
     End Sub
 
