@@ -51,19 +51,19 @@ Partial Class AjaxRequest
             For Each dr As DataRow In dtHeadofDepartment.Rows
                 Dim sFilterArr As String() = sFilter.Split(" "c)
 
-                sName = dr("DOC_NAME").ToString()
+                sName = System.Web.HttpUtility.HtmlEncode(dr("DOC_NAME").ToString())
                 For strLoop1 As Integer = 0 To sFilterArr.Count - 1
                     If sFilterArr(strLoop1).Length > 0 Then
-                        sName = GenFunction.HighlightWord(sName, sFilterArr(strLoop1), "<<{0}>>")
+                        sName = GenFunction.HighlightWord(sName, System.Web.HttpUtility.HtmlEncode(sFilterArr(strLoop1)), "<<{0}>>")
                     End If
                 Next
                 sName = sName.Replace("<<", "<span style='color:red'>")
                 sName = sName.Replace(">>", "</span>")
 
                 If Not String.IsNullOrEmpty(strHod) Then
-                    builder.AppendLine("<li><a href=""javascript:InsertHeadOfDepartment('" & dr("DO_CODE").ToString.Trim & "','" & dr("DOC_NAME").ToString.Trim & "','" & dr("DOC_MOBILE").ToString.Trim & "','" & dr("DOC_EMAIL").ToString.Trim & "','" & dr("DOC_QUAL").ToString.Trim & "','" & dr("DOC_REGNO").ToString.Trim & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(strHod).Replace("%", "%25")) & "');"">" + sName + "</a></li>")
+                    builder.AppendLine("<li><a href=""javascript:InsertHeadOfDepartment('" & JsArgForHref(dr("DO_CODE").ToString.Trim) & "','" & JsArgForHref(dr("DOC_NAME").ToString.Trim) & "','" & JsArgForHref(dr("DOC_MOBILE").ToString.Trim) & "','" & JsArgForHref(dr("DOC_EMAIL").ToString.Trim) & "','" & JsArgForHref(dr("DOC_QUAL").ToString.Trim) & "','" & JsArgForHref(dr("DOC_REGNO").ToString.Trim) & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(strHod).Replace("%", "%25")) & "');"">" + sName + "</a></li>")
                 Else
-                    builder.AppendLine("<li><a href=""javascript:InsertHeadOfDepartment('" & dr("DO_CODE").ToString.Trim & "','" & dr("DOC_NAME").ToString.Trim & "','" & dr("DOC_MOBILE").ToString.Trim & "','" & dr("DOC_EMAIL").ToString.Trim & "','" & dr("DOC_QUAL").ToString.Trim & "','" & dr("DOC_REGNO").ToString.Trim & "');"">" + sName + "</a></li>")
+                    builder.AppendLine("<li><a href=""javascript:InsertHeadOfDepartment('" & JsArgForHref(dr("DO_CODE").ToString.Trim) & "','" & JsArgForHref(dr("DOC_NAME").ToString.Trim) & "','" & JsArgForHref(dr("DOC_MOBILE").ToString.Trim) & "','" & JsArgForHref(dr("DOC_EMAIL").ToString.Trim) & "','" & JsArgForHref(dr("DOC_QUAL").ToString.Trim) & "','" & JsArgForHref(dr("DOC_REGNO").ToString.Trim) & "');"">" + sName + "</a></li>")
                 End If
 
             Next
@@ -75,6 +75,7 @@ Partial Class AjaxRequest
             Response.Write(builder.ToString())
 
         Catch ex As Exception
+            oGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         Finally
             dtHeadofDepartment.Dispose()
         End Try
@@ -95,7 +96,7 @@ Partial Class AjaxRequest
                 builder.AppendLine("<Ul>")
             End If
             For Each dr As DataRow In dt.Rows
-                builder.AppendLine("<li><a href=""javascript:InsertDiscardReason('" & dr("RSC_DESC") & "','" & dr("RS_CODE") & "');"">" & GenFunction.HighlightWord(dr("RSC_DESC").ToString(), sWord, "") & "</a></li>")
+                builder.AppendLine("<li><a href=""javascript:InsertDiscardReason('" & JsArgForHref(dr("RSC_DESC").ToString()) & "','" & JsArgForHref(dr("RS_CODE").ToString()) & "');"">" & GenFunction.HighlightWord(System.Web.HttpUtility.HtmlEncode(dr("RSC_DESC").ToString()), System.Web.HttpUtility.HtmlEncode(sWord), "") & "</a></li>")
             Next
             If dt.Rows.Count > 0 Then
                 builder.AppendLine("</Ul>")
@@ -223,14 +224,14 @@ Partial Class AjaxRequest
                                         Dim strFromdate As Date
                                         oGen.ConvertToDate(sFromdate, strFromdate, "dd/MM/yyyy")
                                         If strFromdate = strLoopDate Then
-                                            If (dr("DBC_CANCEL") = "C" AndAlso (dra("SDC_NPO") = "Y" Or dra("SDC_NPO") = "F")) Then
+                                            If (dr("DBC_CANCEL") = "C" AndAlso Not IsDBNull(dra("SDC_NPO")) AndAlso (dra("SDC_NPO") = "Y" Or dra("SDC_NPO") = "F")) Then
                                                 If dra("SDC_NPO") = "Y" Then
                                                     tblhtml.AppendLine("<td colspan='6' >&nbsp; <span style=color:red;font-weight:bold;>NPO  STARTED</span></td>")
                                                 ElseIf dra("SDC_NPO") = "F" Then
                                                     tblhtml.AppendLine("<td colspan='6' >&nbsp; <span style=color:red;font-weight:bold;>NO FOOD STARTED</span></td>")
                                                 End If
                                                 Exit For
-                                            ElseIf dr("DBC_CANCEL") = "N" AndAlso dra("SDC_RESTART") = "Y" Then
+                                            ElseIf dr("DBC_CANCEL") = "N" AndAlso Not IsDBNull(dra("SDC_RESTART")) AndAlso dra("SDC_RESTART") = "Y" Then
                                                 tblhtml.AppendLine("<td colspan='6' >&nbsp; <span style=color:red;font-weight:bold;>STOPPED</span></td>")
                                                 Exit For
                                             End If

@@ -9,7 +9,7 @@ Public Class VerbalOrderDietTests
         Sql("TRUNCATE USERS, NURSESTATION, NURSEPARAM, INPATIENT, VERBALORDER, ITEMMASTER, IPPRESCRIPTION, IPINVESTIGATION, BILLCOUNTER, CSSDREMARKS, DISCARDREASON, OUTLET, " &
             "DIETGROUP, DIETSUPPLYTIME, DIETTYPE, FOODITEM, DIETBOOKING, DIETBOOKINGDTL, STOPDIET, DIETGROUPCOMB, ROOM, PHYSIOPROCEDURE, PROCFAVOURITE, PROCEDUREMASTER, DOCTOR, DEPARTMENT;" &
             "INSERT INTO DEPARTMENT VALUES ('CAR','Cardiology','C'),('ORT','Orthopaedics','C');" &
-            "INSERT INTO DOCTOR (DO_CODE, DOC_NAME, DP_CODE, DOC_MOBILE, DOC_EMAIL, DOC_QUAL, DOC_REGNO, DOC_HOD) VALUES ('D1','DR JOHN SMITH','CAR','999','js@h.org','MD','R1','Y'),('D2','DR JOHN DOE','CAR',NULL,NULL,NULL,NULL,'Y'),('D3','DR ANNA SMITH','ORT',NULL,NULL,NULL,NULL,'Y'),('D4','DR JOHN PLAIN','CAR',NULL,NULL,NULL,NULL,'N');" &
+            "INSERT INTO DOCTOR (DO_CODE, DOC_NAME, DP_CODE, DOC_MOBILE, DOC_EMAIL, DOC_QUAL, DOC_REGNO, DOC_HOD) VALUES ('D1','DR JOHN SMITH','CAR','999','js@h.org','MD','R1','Y'),('D2','DR JOHN DOE','CAR',NULL,NULL,NULL,NULL,'Y'),('D3','DR ANNA SMITH','ORT',NULL,NULL,NULL,NULL,'Y'),('D4','DR JOHN PLAIN','CAR',NULL,NULL,NULL,NULL,'N'),('D5','DR SEAN O''BRIEN','CAR',NULL,NULL,NULL,NULL,'Y');" &
             "INSERT INTO USERS VALUES ('N1','Nurse Mary'),('N2','Nurse Jane');" &
             "INSERT INTO NURSESTATION VALUES ('NS1','Ward A','OU1'),('NS2','Ward B','OU2');" &
             "INSERT INTO NURSEPARAM VALUES ('OU1','Y');" &
@@ -21,7 +21,7 @@ Public Class VerbalOrderDietTests
             "INSERT INTO IPINVESTIGATION VALUES ('IP1',1,'CBC','2026-12-11 22:30','urgent'),('IP1',1,'XR','2026-12-11 22:40',NULL);" &
             "INSERT INTO BILLCOUNTER VALUES ('BC1','Radiology Counter','OU9');" &
             "INSERT INTO CSSDREMARKS VALUES ('R1','Instrument damaged'),('R2','Pack incomplete');" &
-            "INSERT INTO DISCARDREASON VALUES ('DR1','Expired bag'),('DR2','Clotted');" &
+            "INSERT INTO DISCARDREASON VALUES ('DR1','Expired bag'),('DR2','Clotted'),('DR3','Donor''s bag torn');" &
             "INSERT INTO OUTLET VALUES ('L1','Laundry North','U','H1'),('L2','Laundry South','U','H2'),('L3','Pharmacy','P','H1');" &
             "INSERT INTO DIETGROUP VALUES ('G1','Diabetic'),('G2','Renal');" &
             "INSERT INTO DIETSUPPLYTIME VALUES ('BF','Breakfast',1),('LN','Lunch',2);" &
@@ -84,6 +84,7 @@ Public Class VerbalOrderDietTests
         html = Job("EMR_GetHeadofDepartment&Spcode=CAR&sFilter=john")
         StringAssert.Contains("'D2'", html)
         StringAssert.DoesNotContain("D4", html)
+        StringAssert.Contains("InsertHeadOfDepartment('D5','DR SEAN O\u0027BRIEN','','','','');"">DR SEAN <span style='color:red'>O&#39;B</span>RIEN</a>", Job("EMR_GetHeadofDepartment&Spcode=CAR&sFilter=o'b"))
     End Sub
 
     <Test>
@@ -91,6 +92,7 @@ Public Class VerbalOrderDietTests
         Dim html As String = Job("GetDiscardReason&sWord=bag")
         StringAssert.Contains("InsertDiscardReason('Expired bag','DR1');"">Expired <span style='color:red'>bag</span>", html)
         StringAssert.DoesNotContain("DR2", html)
+        StringAssert.Contains("InsertDiscardReason('Donor\u0027s bag torn','DR3');"">Donor&#39;s <span style='color:red'>bag</span> torn", html)
     End Sub
 
     <Test>
