@@ -85,10 +85,10 @@ Partial Public Class AjaxRequest
                     ST1 = ST1 & ","
                 Next
                 sbPhyInfo.AppendLine(" $('#txtDiagnosis').text('');")
-                ' Everything except letters, digits and - / # ( ) is removed, including spaces and
-                ' commas. "Low back pain(acute)," becomes "Lowbackpain(acute)". This also keeps
-                ' quotes and backslashes out of the script literal.
-                Dim _str = System.Text.RegularExpressions.Regex.Replace(ST1, "[^A-Za-z0-9\-/#()]", "")
+                ' Everything except letters, digits, spaces, commas and - / # ( ) is removed, and the
+                ' trailing comma is trimmed. "Low back pain(acute),Sciatica," becomes "Low back
+                ' pain(acute),Sciatica". This also keeps quotes and backslashes out of the script literal.
+                Dim _str = System.Text.RegularExpressions.Regex.Replace(ST1, "[^A-Za-z0-9\-/#(), ]", "").TrimEnd(","c)
 
                 sbPhyInfo.AppendLine(" $('#txtDiagnosis').text('" & _str & "');")
             Else
@@ -110,12 +110,11 @@ Partial Public Class AjaxRequest
                     End If
                     ST1 = ST1 & ","
                 Next
-                ' Unlike the diagnosis filter, commas are kept here so the next script line can
-                ' split on them.
-                Dim _str = System.Text.RegularExpressions.Regex.Replace(ST1, "[^A-Za-z0-9\-/#(),]", "")
+                ' Commas and spaces are kept here too; the next script line splits on the commas.
+                Dim _str = System.Text.RegularExpressions.Regex.Replace(ST1, "[^A-Za-z0-9\-/#(), ]", "")
 
                 sbPhyInfo.AppendLine(" $('#txtProcedures').html('" & _str & "');")
-                ' Each comma becomes a line break. "Ultrasound(10min),TENS," shows as two lines
+                ' Each comma becomes a line break. "Ultrasound(10 min),TENS," shows as two lines
                 ' followed by a trailing newline.
                 sbPhyInfo.AppendLine("$('#txtProcedures').html( $('#txtProcedures').html().split(',').join('\n'));")
 

@@ -20,8 +20,8 @@ Public Class DoctorPhysioBloodBankTests
             "INSERT INTO PROCEDUREMASTER VALUES ('P1','Ultrasound','PHY','B','N',NULL),('P2','TENS','PHY','O','N',NULL);" &
             "INSERT INTO PHYSIOTHERAPY VALUES ('PH1','PT1','O','2026-12-01','2026-12-20','D4','V1','Rest & ice');" &
             "INSERT INTO PHYSIOPROCEDURE VALUES ('PH1',1,'P1','10 min'),('PH1',2,'P2',NULL);" &
-            "INSERT INTO DIAGNOSIS VALUES ('G1','Low back pain');" &
-            "INSERT INTO PHYSIODIAGNOSIS VALUES ('PH1','G1','acute');" &
+            "INSERT INTO DIAGNOSIS VALUES ('G1','Low back pain'),('G2','Sciatica');" &
+            "INSERT INTO PHYSIODIAGNOSIS VALUES ('PH1','G1','acute'),('PH1','G2',NULL);" &
             "INSERT INTO INPATIENT VALUES ('IP1','PT1','2026-12-10 09:00','H1');" &
             "INSERT INTO IPCONSULT VALUES (1,'IP1','D1','2026-12-10 10:00'),(2,'IP1','D2','2026-12-11 11:00');" &
             "INSERT INTO IMMNREMARKS VALUES ('I1','Mild fever'),('I1','Swelling & redness'),('I2','Rash & itch');" &
@@ -91,8 +91,8 @@ Public Class DoctorPhysioBloodBankTests
         StringAssert.Contains("<b>Mr. John Smith</b>", html)
         StringAssert.Contains("<b>Male</b>", html)
         StringAssert.Contains("$('#txtTreatment').html('Rest &amp; ice');", html)
-        StringAssert.Contains("$('#txtDiagnosis').text('Lowbackpain(acute)');", html)
-        StringAssert.Contains("$('#txtProcedures').html('Ultrasound(10min),');", html)
+        StringAssert.Contains("$('#txtDiagnosis').text('Low back pain(acute),Sciatica');", html)
+        StringAssert.Contains("$('#txtProcedures').html('Ultrasound(10 min),');", html)
         html = Job("EMR_PhysioTherapyDet&PhysioCode=NONE&Resultdate=05/12/2026&SessionNo=1&Pt_No=PT1&OPIP=O")
         StringAssert.DoesNotContain("tblpatient", html)
         StringAssert.Contains("$('#txtProcedures').html('');", html)
