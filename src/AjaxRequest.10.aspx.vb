@@ -148,14 +148,14 @@ Partial Public Class AjaxRequest
                         ' clauses. NewPnt marks any first-visit code other than R, the same rule
                         ' the New Patients count uses.
                         If rw("VSC_STATUS") = "S" Or rw("VSC_STATUS") = "C" Or rw("VSC_STATUS") = "O" Then
-                            If rw("VSC_FIRST") <> "R" Then
+                            If Not IsDBNull(rw("VSC_FIRST")) AndAlso rw("VSC_FIRST") <> "R" Then
                                 sb.AppendLine("<td class='VistPnt NewPnt'>" & HtmlText(rw("PT_NO")) & "</td>")
                             Else
                                 sb.AppendLine("<td class='VistPnt'>" & HtmlText(rw("PT_NO")) & "</td>")
                             End If
 
                         ElseIf rw("VSC_STATUS") = "V" Or rw("VSC_STATUS") = "A" Or rw("VSC_STATUS") = "P" Or rw("VSC_STATUS") = "B" Then
-                            If rw("VSC_FIRST") <> "R" Then
+                            If Not IsDBNull(rw("VSC_FIRST")) AndAlso rw("VSC_FIRST") <> "R" Then
                                 sb.AppendLine("<td class='PendingPnt NewPnt'>" & HtmlText(rw("PT_NO")) & "</td>")
                             Else
                                 sb.AppendLine("<td class='PendingPnt'>" & HtmlText(rw("PT_NO")) & "</td>")
@@ -298,9 +298,9 @@ Partial Public Class AjaxRequest
 
                         ' On OBLIST the Info cell is classed by observation state, Y or D.
                         If PageCode = "OBLIST" Then
-                            If (rw("VSC_OBSERVATION")) = "Y" Then
+                            If rw("VSC_OBSERVATION").ToString() = "Y" Then
                                 sb.AppendLine("<td class='ObservPnts'>" & strLocalInfo & "</td>")
-                            ElseIf (rw("VSC_OBSERVATION")) = "D" Then
+                            ElseIf rw("VSC_OBSERVATION").ToString() = "D" Then
                                 sb.AppendLine("<td class='DischPnts'>" & strLocalInfo & "</td>")
                             Else
                                 sb.AppendLine("<td>" & strLocalInfo & "</td>")

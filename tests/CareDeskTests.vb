@@ -9,7 +9,7 @@ Public Class CareDeskTests
     <OneTimeSetUp>
     Public Sub Seed()
         Sql("TRUNCATE DEPARTMENT, DOCTOR, DOCTORSETTINGS, HOSPITALSETTINGS, SALUTATION, NATIONALITY, PATIENT, INFDISEASE, PATINFDISEASE, SCHEME, TRIAGEMASTER, VISIT;" &
-            "INSERT INTO DOCTOR (DO_CODE, DOC_NAME, DOC_CASUALTY) VALUES ('D1','DR ANNA KING','N'),('D2','DR BEN CASE','Y');" &
+            "INSERT INTO DOCTOR (DO_CODE, DOC_NAME, DOC_CASUALTY) VALUES ('D1','DR ANNA KING','N'),('D2','DR BEN CASE','Y'),('D3','DR CARL WEST','N');" &
             "INSERT INTO DOCTORSETTINGS (DO_CODE, DSC_CONSULTTYPE) VALUES ('D2','Y');" &
             "INSERT INTO HOSPITALSETTINGS (HSC_WEBIMAGEPATH, HSC_APPOINTMENTMODE) VALUES ('/img', 1);" &
             "INSERT INTO SALUTATION (SA_CODE, SAC_ALIAS) VALUES ('MR','Mr.'),('MS','Ms');" &
@@ -28,7 +28,8 @@ Public Class CareDeskTests
             "('V3','PT3','D1','2026-12-02 10:00','O','R',NULL,'U1',5,NULL,'2026-12-02 10:30','N','R',NULL,NULL,NULL,NULL,NULL,NULL)," &
             "('V4','PT1','D2','2026-12-01 11:00','S','F','N','U1',1,NULL,NULL,'N','N','Y','R1','B1','I',NULL,NULL)," &
             "('V5','PT2','D2','2026-12-01 11:30','A','R','N','U1',2,NULL,NULL,'Y','N','D','R1','B2','W',NULL,NULL)," &
-            "('V6','PT3','D2','2026-12-01 12:00','O',NULL,'N','U1',6,NULL,'2026-12-01 12:30','N','N',NULL,NULL,NULL,'E',NULL,NULL);")
+            "('V6','PT3','D2','2026-12-01 12:00','O',NULL,'N','U1',6,NULL,'2026-12-01 12:30','N','N',NULL,NULL,NULL,'E',NULL,NULL)," &
+            "('V7','PT3','D3','2026-12-01 13:00','P',NULL,'N','U1',7,NULL,NULL,'N','N',NULL,'R2','B3',NULL,NULL,NULL);")
     End Sub
 
     <Test>
@@ -76,6 +77,10 @@ Public Class CareDeskTests
         StringAssert.Contains("OBPnts'>1</div>", html)
         StringAssert.Contains("DisPnts'>1</div>", html)
         StringAssert.Contains("<div class='SummaryCount'>2</div>", html)
+        ' A bed visit with neither a first-visit code nor an observation state is a plain waiting row.
+        html = Job("CD_GetCareDeskpatients&Screen=Op&FromDate=01/12/2026&DoCode=D3&PageCode=OBLIST")
+        StringAssert.Contains("<td class='PendingPnt'>PT3</td>", html)
+        StringAssert.Contains("<td></td>" & Environment.NewLine & "<td><div class='Arrived RowLegend'>Arrived</div></td>", html)
     End Sub
 
     <Test>
