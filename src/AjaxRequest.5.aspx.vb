@@ -243,7 +243,7 @@ Partial Public Class AjaxRequest
                             If dr("VSC_RESULTREADY") = "Y" Then
                                 MicroRes = "<div class='RowLegend' style='background-color: #990099; color:#FFFFFF'>Result Ready</div>"
                             ElseIf dr("VSC_RECONSULT") = "Y" Then
-                                strBuilder.AppendLine("<td><div class='RowLegend' style='background-color: #F97777; color:#000000'>Re-Consult</div></td>")
+                                MicroRes = "<div class='RowLegend' style='background-color: #F97777; color:#000000'>Re-Consult</div>"
                             Else
                                 Select Case dr("VSC_STATUS")
                                     Case "P"
@@ -702,7 +702,7 @@ Partial Public Class AjaxRequest
                         ' The notes icon appears only when an appointment matches both this
                         ' patient and this visit's booking serial and that appointment has
                         ' remarks.
-                        If dsApp.Select("ApBk_PtNo = '" & dr("PT_NO") & "' and ApbK_SLNO=" & dr("BookingNo") & "").Length > 0 Then
+                        If Not IsDBNull(dr("BookingNo")) AndAlso dsApp.Select("ApBk_PtNo = '" & dr("PT_NO") & "' and ApbK_SLNO=" & dr("BookingNo") & "").Length > 0 Then
                             Dim dtNot As New DataTable
                             dtNot = dsApp.Select("ApBk_PtNo = '" & dr("PT_NO") & "' and ApbK_SLNO=" & dr("BookingNo") & "").CopyToDataTable
                             If Not IsDBNull(dtNot.Rows(0)("ApBk_PtNo")) AndAlso Not IsDBNull(dtNot.Rows(0)("ApBk_AppRemarks")) Then
@@ -911,7 +911,7 @@ Partial Public Class AjaxRequest
 
                         ' Only visits whose vsc_first is "R[IP]" carry their own visit number in
                         ' data-cvslno. Every other visit gets an empty value.
-                        If dr("vsc_first") = "R[IP]" Then
+                        If dr("vsc_first").ToString() = "R[IP]" Then
                             AppPtno = AppPtno & "data-cvslno='" & dr("vsc_slno") & "' "
                         Else
                             AppPtno = AppPtno + "data-cvslno='' "
@@ -1372,7 +1372,7 @@ Partial Public Class AjaxRequest
 
                         End If
 
-                        If dr("vsc_first") = "R[IP]" Then
+                        If dr("vsc_first").ToString() = "R[IP]" Then
                             AppPtno = AppPtno & "data-cvslno='" & dr("vsc_slno") & "' "
                         Else
                             AppPtno = AppPtno + "data-cvslno='' "

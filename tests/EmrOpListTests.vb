@@ -35,8 +35,8 @@ Public Class EmrOpListTests
             "INSERT INTO VISIT (VSC_SLNO, PT_NO, DO_CODE, VSD_DATE, VSC_STATUS, VSC_FIRST, VSC_ENT, VSN_TOKEN, VSN_SERIALNO, CS_CODE, APBK_SLNO, VSD_APPTIME, VSD_CONSULTSTART, " &
             "VSC_RESULTREADY, VSC_RECONSULT, VSC_REOPENSTATUS, VSC_OBSERVATION, VSC_TRIAGE, CR_CODE) VALUES " &
             "('V1','PT1','D1',current_date + time '09:05','P','N','N',1,1,'MOR',101,current_date + time '09:00',NULL,'N','N','N',NULL,NULL,NULL)," &
-            "('V2','PT2','D1',current_date + time '09:30','C','R','R',2,2,'MOR',NULL,NULL,current_date + time '14:05:09','N','N','N',NULL,NULL,NULL)," &
-            "('V3','PT3','D1',current_date + time '09:31','S','R','R',3,3,'MOR',NULL,NULL,NULL,'N','N','N',NULL,NULL,NULL)," &
+            "('V2','PT2','D1',current_date + time '09:30','C',NULL,'R',2,2,'MOR',NULL,NULL,current_date + time '14:05:09','N','N','N',NULL,NULL,NULL)," &
+            "('V3','PT3','D1',current_date + time '09:31','S',NULL,'R',3,3,'MOR',NULL,NULL,NULL,'N','N','N',NULL,NULL,NULL)," &
             "('V4','PT3','D1',current_date + time '09:32','Q','R','R',4,4,'MOR',NULL,NULL,NULL,'N','N','N',NULL,NULL,NULL)," &
             "('V5','PT2','D1',current_date + time '09:33','O','R','R',5,5,'MOR',NULL,NULL,NULL,'N','N','R',NULL,NULL,NULL)," &
             "('V6','PT1','D1',current_date + time '09:34','A','R','R',6,6,'MOR',NULL,NULL,NULL,'Y','N','N',NULL,NULL,NULL)," &
@@ -63,6 +63,13 @@ Public Class EmrOpListTests
         StringAssert.Contains("<div class='SummaryCount'>2</div>" & Environment.NewLine & "         <div class='SummaryNote'>Today's Appointments</div>", html)
         StringAssert.Contains("<div class='SummaryCount'>1</div>" & Environment.NewLine & "         <div class='SummaryNote'>Confirmed Appointments</div>", html)
         StringAssert.Contains("<div class='SummaryCount'>1</div> " & Environment.NewLine & "         <div class='SummaryNote'>Cancelled Appointments</div>", html)
+        ' An arrived booking whose visit is a re-consult gets one status cell, so Mobile stays under its header.
+        Sql("UPDATE VISIT SET VSC_RECONSULT = 'Y' WHERE VSC_SLNO = 'V9'")
+        Try
+            StringAssert.Contains("<td><div class='RowLegend' style='background-color: #F97777; color:#000000'>Re-Consult</div></td>" & Environment.NewLine & "<td></td>" & Environment.NewLine & "<td>999</td>", OpList("D2", "App"))
+        Finally
+            Sql("UPDATE VISIT SET VSC_RECONSULT = 'N' WHERE VSC_SLNO = 'V9'")
+        End Try
     End Sub
 
     <Test>
@@ -77,6 +84,9 @@ Public Class EmrOpListTests
         StringAssert.Contains("<div class='Completed RowLegend'>Completed</div><div class='VisitReopen' style='width: 86px;'>(C)</div>", html)
         StringAssert.Contains("<div class='Completed RowLegend'>Completed</div><div style='width: 86px;' class='VisitReopen'>(R)</div>", html)
         StringAssert.Contains("<td><div class='BeingSeen RowLegend'>BeingSeen</div></td>", html)
+        ' V3 (waiting) and V2 (consulted) have no first-visit code.
+        StringAssert.Contains("data-status='S' data-visitdate='" & Today & "' data-beingseen = N data-cvslno='' ", html)
+        StringAssert.Contains("data-visitno='V2' data-ptno='PT2' data-docode='D1' data-visitdate='" & Today & "' data-cvslno='' ", html)
         StringAssert.Contains("<td>09:30:00 AM</td>" & Environment.NewLine & "<td>02:05:09 PM</td>" & Environment.NewLine & "<td></td>" & Environment.NewLine & "<td><div class='Consulted RowLegend'>Consulted</div></td>", html)
         ' 40Y 2M 5D gets the gender span; 2M 5D, with year 0, the plain gender.
         StringAssert.Contains("<span style='color:orangered;'>5</span>D / <span style='width: auto;", html)
