@@ -166,7 +166,7 @@ Partial Class AjaxRequest
                 HtmlContent.AppendLine("<td>" + Age + " / " + GetGender(oItem("PTC_SEX")) + "</td>")
 
                 If ohosdto.ShowNSIplist = "Y" Then
-                    HtmlContent.AppendLine("<td>" + HtmlText(StrConv(oItem("Nurstation"), VbStrConv.ProperCase)) + "</td>")
+                    HtmlContent.AppendLine("<td>" + HtmlText(StrConv(oItem("Nurstation").ToString(), VbStrConv.ProperCase)) + "</td>")
                 End If
                 HtmlContent.AppendLine("<td>" & HtmlText(oItem("BDC_NO")) & "</td>")
                 PT_Alert = ""
