@@ -87,8 +87,6 @@ Partial Public Class AjaxRequest
             Html.AppendLine("        <th style='display:none;'>&nbsp;</th>")
             Html.AppendLine("      </tr>")
             Html.AppendLine("     </thead>")
-            Html.AppendLine("    </div>")
-            Html.AppendLine(" </div>")
 
             Html.AppendLine("     <tbody>")
             nIndex = 0
@@ -208,7 +206,7 @@ Partial Public Class AjaxRequest
                 End If
                 Html.AppendLine("<td>" & PtYearage & " / " & GetGender(dr("PTC_SEX")) & "</td>")
                 If HosSettings.ShowNSIplist = "Y" Then
-                    Html.AppendLine("<td>" & EncodeHtml(StrConv(dr("Nurstation"), vbProperCase)) & "</td>")
+                    Html.AppendLine("<td>" & EncodeHtml(StrConv(dr("Nurstation").ToString(), vbProperCase)) & "</td>")
                 End If
                 Html.AppendLine("<td>" & EncodeHtml(dr("BDC_NO")) & "</td>")
 
@@ -343,6 +341,8 @@ Partial Public Class AjaxRequest
                 Html.AppendLine("</tr>")
             End If
             Html.AppendLine("</table>")
+            Html.AppendLine("    </div>")
+            Html.AppendLine(" </div>")
 
             Dim ReplaceStat As String
             ReplaceStat = ""
