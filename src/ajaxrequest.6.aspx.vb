@@ -182,6 +182,9 @@ Partial Class AjaxRequest
                         ElseIf Not IsDBNull(sdrowPaddVisit("SchemeCode")) Then
                             insuranceflag = "<img src='../Img/scheme.png' title='Scheme'>"
                         End If
+                        If sdrowPaddVisit("EMERGENCY").ToString = "Y" Then
+                            insuranceflag = insuranceflag + "<img src='../Img/Emergency.png' title='Emergency'>"
+                        End If
                         sbHTML.AppendLine("<td>" & insuranceflag & "</td>")
                         ' The admit date is prefilled from the requested admission time in 12-hour
                         ' form with AM/PM. It is left empty when there is none, and the Mandatory
@@ -203,10 +206,6 @@ Partial Class AjaxRequest
                             insuranceflag = "<img src='../Img/umbrella.png' title='Insured'/>"
                         ElseIf Not IsDBNull(sdrowPaddVisit("SchemeCode")) Then
                             insuranceflag = "<img src='../Img/scheme.png' title='Scheme'>"
-                        End If
-
-                        If sdrowPaddVisit("EMERGENCY").ToString = "Y" Then
-                            insuranceflag = insuranceflag + "<img src='../Img/Emergency.png' title='Emergency'>"
                         End If
 
 
@@ -359,7 +358,7 @@ Partial Class AjaxRequest
                         sbHTML.AppendLine("<td>Admitted</td>")
                         ' Cancel is offered only when EAD_DISC is null and ED_SLNO reads as 0. Val
                         ' reads non-numeric text as 0. And, not AndAlso, evaluates both sides.
-                        If (IsDBNull(sdrow1("EAD_DISC")) And Val(sdrow1("ED_SLNO")) = 0) Then
+                        If (IsDBNull(sdrow1("EAD_DISC")) And Val(sdrow1("ED_SLNO").ToString()) = 0) Then
                             sbHTML.AppendLine("<td><img id='btnAdmitCancelled' src='../Img/Clear.png' class='AdmitCancelled NewButton'  title='Cancel Admission' style='padding: 2px;cursor: pointer;margin-top: 0px;padding: 1px;'></td>")
                         Else
                             sbHTML.AppendLine("<td></td>")
