@@ -78,7 +78,7 @@ Partial Class AjaxRequest
                 For i As Integer = 0 To dtAlrg.Rows.Count - 1
                     sb_Td = sb_Td & "<tr><td class='TableData' >" & (i + 1) & "." & StrConv(dtAlrg.Rows(i)("GenericName") & IIf(IsDBNull(dtAlrg.Rows(i)("MedicineItem")), "", " (" & dtAlrg.Rows(i)("MedicineItem") & ") "), VbStrConv.ProperCase) & ""
                     If Not IsDBNull(dtAlrg.Rows(i)("REMARKS")) Then
-                        sb_Td = sb_Td & "<br /><label style='color:Black;word-break: break-word;'> Remarks :" & dtAlrg.Rows(i)("REMARKS") & "</label>"
+                        sb_Td = sb_Td & "<br /><label style='color:Black;word-break: break-word;'> Remarks :" & HttpUtility.HtmlEncode(Convert.ToString(dtAlrg.Rows(i)("REMARKS"))) & "</label>"
                     End If
                     sb_Td = sb_Td & "</td></tr>"
                 Next
@@ -183,7 +183,7 @@ Partial Class AjaxRequest
                 sbData.AppendLine("<table style='width:100%;border:none;' cellspacing='0' cellpadding='5' class='TableData'>")
                 If Not IsDBNull(dt_N_O_K.Rows(0)("ContactPerson")) Then
                     sbData.AppendLine("<tr><td  class='PrintSubTitle'>Next of Kin</td></tr>")
-                    sbData.AppendLine("<tr><td >" & dt_N_O_K.Rows(0)("ContactPerson") & "</td></tr>")
+                    sbData.AppendLine("<tr><td >" & HttpUtility.HtmlEncode(Convert.ToString(dt_N_O_K.Rows(0)("ContactPerson"))) & "</td></tr>")
                 End If
 
                 If Not IsDBNull(dt_N_O_K.Rows(0)("ContactNo")) Then
@@ -309,7 +309,7 @@ Partial Class AjaxRequest
 
                         sb_Td = String.Empty
 
-                        sb_Td = IIf(IsDBNull(dtTempForm(tempFormCount)("NURSE_NOTES")) = True, "", "<tr><td style='white-space: pre-wrap;word-wrap: break-word;' >" & dtTempForm(tempFormCount)("NURSE_NOTES") & "</td></tr>")
+                        sb_Td = IIf(IsDBNull(dtTempForm(tempFormCount)("NURSE_NOTES")) = True, "", "<tr><td style='white-space: pre-wrap;word-wrap: break-word;' >" & HttpUtility.HtmlEncode(Convert.ToString(dtTempForm(tempFormCount)("NURSE_NOTES"))) & "</td></tr>")
 
                         If sb_Td <> String.Empty Then
                             sbDataAss.AppendLine("<tr><td  class='PrintSubTitle'>Nursing Notes</td></tr>")
@@ -1153,9 +1153,9 @@ Partial Class AjaxRequest
                     ElseIf dtTempForm.Rows(tempFormCount)("NAN_VerbalResponse").ToString.Trim = "3" Then
                         triageName = "Inappropriate Words"
                     ElseIf dtTempForm.Rows(tempFormCount)("NAN_VerbalResponse").ToString.Trim = "4" Then
-                        triageName = "Withdrawal To Pain"
+                        triageName = "Confused"
                     ElseIf dtTempForm.Rows(tempFormCount)("NAN_VerbalResponse").ToString.Trim = "5" Then
-                        triageName = "Localising Pain"
+                        triageName = "Oriented"
                     End If
                     If triageName <> "" Then
                         nac_eye_open = nac_eye_open & If(IsDBNull(dtTempForm.Rows(tempFormCount)("NAN_VerbalResponse")), "", "<tr><td>Verbal Response</td><td>:<b>" & triageName & "</b></td><td><b>-</b></td><td><b>" & dtTempForm.Rows(tempFormCount)("NAN_VerbalResponse").ToString.Trim & "</b></td></tr>")
@@ -1194,9 +1194,9 @@ Partial Class AjaxRequest
 
                         If Not IsDBNull(dtTempForm.Rows(tempFormCount)("NAC_AttendDocode")) Then
                             dtdo = objCANBLL.GetDoctors("", "CD")
-                            dtdo = dtdo.Select("DO_CODE='" & dtTempForm(tempFormCount)("NAC_AttendDocode") & "'").CopyToDataTable
+                            dtdo = New DataView(dtdo, "DO_CODE='" & dtTempForm(tempFormCount)("NAC_AttendDocode") & "'", "", DataViewRowState.CurrentRows).ToTable
 
-                            If dtdo.Rows(0)("DOC_NAME") <> "" Then
+                            If dtdo.Rows.Count > 0 AndAlso dtdo.Rows(0)("DOC_NAME") <> "" Then
 
                             End If
                             If dtdo.Rows.Count > 0 Then
@@ -1211,9 +1211,9 @@ Partial Class AjaxRequest
 
                         If Not IsDBNull(dtTempForm.Rows(tempFormCount)("NAC_TRIAGENURSE")) Then
                             dtnur = objNurseStationBLL.GetNurses("")
-                            dtnur = dtnur.Select("NR_SLNO='" & dtTempForm(tempFormCount)("NAC_TRIAGENURSE") & "'").CopyToDataTable
+                            dtnur = New DataView(dtnur, "NR_SLNO='" & dtTempForm(tempFormCount)("NAC_TRIAGENURSE") & "'", "", DataViewRowState.CurrentRows).ToTable
 
-                            If dtnur.Rows(0)("NR_NAME") <> "" Then
+                            If dtnur.Rows.Count > 0 AndAlso dtnur.Rows(0)("NR_NAME") <> "" Then
 
                             End If
                             If dtnur.Rows.Count > 0 Then
@@ -1230,9 +1230,9 @@ Partial Class AjaxRequest
 
                         If Not IsDBNull(dtTempForm.Rows(tempFormCount)("NAC_ERNURSERECEIVED")) Then
                             dtnur2 = objNurseStationBLL.GetNurses("")
-                            dtnur2 = dtnur2.Select("NR_SLNO='" & dtTempForm(tempFormCount)("NAC_ERNURSERECEIVED") & "'").CopyToDataTable
+                            dtnur2 = New DataView(dtnur2, "NR_SLNO='" & dtTempForm(tempFormCount)("NAC_ERNURSERECEIVED") & "'", "", DataViewRowState.CurrentRows).ToTable
 
-                            If dtnur2.Rows(0)("NR_NAME") <> "" Then
+                            If dtnur2.Rows.Count > 0 AndAlso dtnur2.Rows(0)("NR_NAME") <> "" Then
 
                             End If
                             If dtnur2.Rows.Count > 0 Then

@@ -17,13 +17,14 @@ Public Class NursesAssessmentTests
             "INSERT INTO DYNFORMENTRY VALUES ('PT1','C1','O','2026-12-12 09:00'),('PT1','C1','O','2026-12-12 10:00'),('PT1','C2','I','2026-12-12 10:00');" &
             "INSERT INTO ALLERGYTYPE VALUES ('E','Environmental'),('F','Food');" &
             "INSERT INTO ITEMMASTER (IT_CODE, ITC_DESC, ITC_GENERICNAME) VALUES ('IT1','CROCIN 500','PARACETAMOL'),('IT2','NS 500ML','SODIUM CHLORIDE');" &
-            "INSERT INTO PATIENTALLERGY VALUES (1,'PT1','D','IT1',NULL,NULL,'rash'),(2,'PT1','X',NULL,'F','peanuts',NULL),(3,'PT1','X',NULL,'E','house dust',NULL),(4,'PT1','',NULL,NULL,'nka',NULL);" &
-            "INSERT INTO PATIENTKIN VALUES ('PT1','V1','JOHN DOE','555-1234');" &
+            "INSERT INTO PATIENTALLERGY VALUES (1,'PT1','D','IT1',NULL,NULL,'rash'),(2,'PT1','X',NULL,'F','peanuts',NULL),(3,'PT1','X',NULL,'E','house dust',NULL),(4,'PT1','',NULL,NULL,'nka',NULL),(5,'PT3','D','IT1',NULL,NULL,'rash on <b>arms</b>');" &
+            "INSERT INTO PATIENTKIN VALUES ('PT1','V1','JOHN DOE','555-1234'),('PT3','V1','<b>ANN</b> ROE','555-9876');" &
             "INSERT INTO VACCINE VALUES ('BCG','BCG'),('OPV','Polio');" &
             "INSERT INTO PATIMMUNIZATION VALUES ('PT1','BCG','D1','2026-01-01','2026-01-31','2026-01-10','left arm'),('PT1','OPV','D1','2026-02-01',NULL,NULL,NULL),('PT1','OPV','D2','2026-03-01',NULL,'2026-03-02','by D2');" &
             "INSERT INTO DOCTOR (DO_CODE, DOC_NAME, DOC_MODULES) VALUES ('D1','DR ANNA','CD,OP'),('D2','DR BEN','OP');" &
             "INSERT INTO NURSE VALUES (1,'Sister Rose'),(2,'Brother Tom');" &
             "INSERT INTO NURSEASSESSMENT (NA_SLNO, NA_CODE, PT_NO, VSC_SLNO, DO_CODE, MH_CODE, US_CODE, ENT_DATE, NURSE_NOTES, NAC_COMPLAINT, MODE_ARRIVAL, ACCOMPANIED, OPC_ACCOMPANIED, TEMPERATURE, OPN_PULSE, OPN_SBP, OPN_DBP, ANGRY, CRYING, SMOKING, NO_SIG, JOB, PAIN, PAIN_SCORE, NORMAL_DIET, SELF_CARE, FEEDING, ASSIST_USE, NUTRI_SCREEN, NUTRI_SPECIFY, MEDICATION, NAC_PASTMEDICATION, TETANUS, TETANUS_DATE, SOCIAL_SMILE, TRIAGE_DATE, TRIAGE, RESP_TYPE, NEURO_ALERT, NAN_EYEOPENING, NEURO_GCS, NAD_ATTENDDATETIME, NAC_ATTENDDOCODE, NAC_TRIAGENURSE, NAC_ERNURSERECEIVED, FILE_REQUEST, NAC_LOCATION, NAN_GRAVIDA, NAN_PARA, NAC_LAB, NAC_DISCHARGETO, NAC_ERDISCHARGEBY, NAC_SICKLEAVE, NAC_INSTRUCTIONGIVEN, NAC_INSTRUCTIONS) VALUES (1,'ERASSESSMENT','PT1','V1','D1','H1','N1','2026-12-12 09:30:15','Calm, oriented','Chest pain','W','O','Neighbour', 98.6, 72, 120, 80, 'Y', 'Y', 'Y', 10, 'N', 'Y', '4', 'Y', 'Y', 'Y', 'Y', 'Y', 'weight loss', 'Aspirin', 'Metformin', 'Y', '2025-06-01', '2', '2026-12-12 09:10', 'U', 'L', 'Y', 4, 15, '2026-12-12 09:40', 'D1', 1, 2, 'Y', 'Bay 3', 2, 1, 'CBC', 'H', 'R', 'Y', 'Y', 'W'), (2,'NURSENOTE','PT1','V1','D1','H1','N2','2026-12-12 11:00:00',NULL,NULL,NULL,NULL,NULL, NULL, 80, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL);" &
+            "INSERT INTO NURSEASSESSMENT (NA_SLNO, NA_CODE, PT_NO, VSC_SLNO, DO_CODE, MH_CODE, US_CODE, ENT_DATE, NURSE_NOTES, NAN_VERBALRESPONSE, NAC_ATTENDDOCODE, NAC_TRIAGENURSE, NAC_ERNURSERECEIVED) VALUES (3,'ERASSESSMENT','PT3','V1','D1','H1','N1','2026-12-12 09:30:15','Calm, <b>oriented</b>',4,'D2',7,8);" &
             "INSERT INTO PAINCHARACTER VALUES ('SH','Sharp'),('DU','Dull'),('BU','Burning');" &
             "INSERT INTO NURSEPAIN VALUES ('ERASSESSMENT',1,1,'Chest','Severe','SH,DU','Constant','2 hours','Left arm');" &
             "INSERT INTO NURSECATEGORY VALUES ('MOB','Mobility');" &
@@ -64,6 +65,12 @@ Public Class NursesAssessmentTests
         StringAssert.Contains("<h3 class='SubText'>12/12/2026 09:50:00 AM<label> By:Dr Anna </label></h3>", html)
         StringAssert.Contains("<td class='TableData'>NS 500ML</td><td class='TableData'>1</td><td class='TableData'>BOTTLE</td><td class='TableData'>IV</td><td class='TableData'></td>", html)
         StringAssert.Contains("<td class='TableData'>4 hrs</td><td class='TableData'>KCl 10mEq</td><td class='TableData'>DR ANNA</td><td class='TableData'>10:10</td>", html)
+        html = Job(Visit & "sPatientNo=PT3&pt_no=PT3&EntryDate=12/12/2026")
+        StringAssert.Contains("> Remarks :rash on &lt;b&gt;arms&lt;/b&gt;</label>", html)
+        StringAssert.Contains("<tr><td >&lt;b&gt;ANN&lt;/b&gt; ROE</td></tr>", html)
+        StringAssert.Contains("break-word;' >Calm, &lt;b&gt;oriented&lt;/b&gt;</td></tr>", html)
+        StringAssert.Contains("<tr><td>Verbal Response</td><td>:<b>Confused</b></td><td><b>-</b></td><td><b>4</b></td></tr>", html)
+        StringAssert.DoesNotContain("Triage Nurse", html)
     End Sub
 
     <Test>
