@@ -82,14 +82,14 @@ Partial Class AjaxRequest
                 ' table and dashboard box.
                 For i = 0 To dtexom.Rows.Count - 1
 
-                    strFinal5.AppendLine("<table style='width:100%;margin-top:2%;'>")
+                    If i = 0 Then strFinal5.AppendLine("<table style='width:100%;margin-top:2%;'>")
                     ' A date header is added only in the multi-visit modes. In single-visit mode
                     ' the visit is already fixed by VisitNo and opnkey.
                     If Request("EntryFrom") = "DSEARCH" Or Request("EntryFrom") = "VIEWALL" Then
                         ' The invariant culture keeps the separators and digits the same whatever
                         ' the server culture. The result is always two-digit day and month with a
                         ' four-digit year, such as 05/03/yyyy.
-                        strFinal5.AppendLine("<tr><td><div class='SubText'>" & IIf(IsDBNull(dtexom.Rows(i).Item("VSD_DATE")), "", CDate(dtexom.Rows(i).Item("VSD_DATE")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)) & "</div></td></tr>")
+                        strFinal5.AppendLine("<tr><td><div class='SubText'>" & If(IsDBNull(dtexom.Rows(i).Item("VSD_DATE")), "", CDate(dtexom.Rows(i).Item("VSD_DATE")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)) & "</div></td></tr>")
                     End If
                     ' Gynec History
                     strFinal5.AppendLine("<tr><td><div class='TSDashBoard ThirtyPerW LGBorder LGShadow W98'>")
