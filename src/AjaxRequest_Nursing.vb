@@ -100,7 +100,7 @@ Partial Class AjaxRequest
 
                         strHTML = strHTML & "    <span class='TLabel'>Doctor Viewed Remarks</span> "
 
-                        strHTML = strHTML & "    <span class='TValue'>" & Trim(dtLabResult.Rows(0).Item("DoctorViewRemarks")) & "</span> "
+                        strHTML = strHTML & "    <span class='TValue'>" & HttpUtility.HtmlEncode(Trim(dtLabResult.Rows(0).Item("DoctorViewRemarks"))) & "</span> "
 
                     End If
 
@@ -113,7 +113,7 @@ Partial Class AjaxRequest
 
                         strHTML = strHTML & "    <span class='TLabel'>Patient Informed Remarks</span> "
 
-                        strHTML = strHTML & "    <span class='TValue'>" & Trim(dtLabResult.Rows(0).Item("PatientInformRemarks")) & "</span> "
+                        strHTML = strHTML & "    <span class='TValue'>" & HttpUtility.HtmlEncode(Trim(dtLabResult.Rows(0).Item("PatientInformRemarks"))) & "</span> "
 
                     End If
 
@@ -203,7 +203,7 @@ Partial Class AjaxRequest
                                         If rowResult(i_PdNormal).Item("TSC_RESULTHIDE") = "N" Or Request.Item("Module") = "WE" Then
                                             If Not IsDBNull(rowResult(i_PdNormal).Item("TSC_RESULT")) And rowResult(i_PdNormal).Item("TSC_RESULT").ToString.Trim <> "" Then
 
-                                                strHTML = strHTML & "<td  class='TableData FB'>" & ProvisionalResultTitle & "" & rowResult(i_PdNormal).Item("TSC_RESULT") & " " & IIf(IsDBNull(rowResult(i_PdNormal).Item("tsc_resultsymbol")), "", rowResult(i_PdNormal).Item("tsc_resultsymbol")) & "</td>"
+                                                strHTML = strHTML & "<td  class='TableData FB'>" & ProvisionalResultTitle & "" & HttpUtility.HtmlEncode(rowResult(i_PdNormal).Item("TSC_RESULT").ToString) & " " & IIf(IsDBNull(rowResult(i_PdNormal).Item("tsc_resultsymbol")), "", rowResult(i_PdNormal).Item("tsc_resultsymbol")) & "</td>"
 
                                             ElseIf Not IsDBNull(rowResult(i_PdNormal).Item("TSN_RESULT")) And rowResult(i_PdNormal).Item("TSN_RESULT").ToString.Trim <> "" Then
 
@@ -235,6 +235,7 @@ Partial Class AjaxRequest
 
                                             dtNormalValue = BllLabResult.GetNormalValue(rowResult(i_PdNormal).Item("BMC_SLNO"), "")
                                             strHTML = strHTML & "<td class='TableData'  >"
+                                            iResult = 1
                                             rowNormal = dtNormalValue.Select("BMC_CNT=" & rowResult(i_PdNormal).Item("BMC_CNT").ToString, "", DataViewRowState.CurrentRows)
 
 
@@ -294,7 +295,7 @@ Partial Class AjaxRequest
 
                                         End If
 
-                                        strHTML = strHTML & "<td class='TableData'>" & rowResult(i_PdNormal).Item("TSC_UNITS") & "      </td>" & "<td class='TableData TValue '>" & rowResult(i_PdNormal).Item("TESTREMARKS") & "</td>" & "<td class='TableData TValue '>" & rowResult(i_PdNormal).Item("tsc_advice") & "</td></tr>"
+                                        strHTML = strHTML & "<td class='TableData'>" & rowResult(i_PdNormal).Item("TSC_UNITS") & "      </td>" & "<td class='TableData TValue '>" & HttpUtility.HtmlEncode(rowResult(i_PdNormal).Item("TESTREMARKS").ToString) & "</td>" & "<td class='TableData TValue '>" & HttpUtility.HtmlEncode(rowResult(i_PdNormal).Item("tsc_advice").ToString) & "</td></tr>"
                                     End If
 
 
@@ -310,6 +311,8 @@ Partial Class AjaxRequest
 
                                     If rowHistopath.Count > 0 Then
                                         dtChemistry = rowHistopath.CopyToDataTable
+                                    Else
+                                        dtChemistry = New DataTable
                                     End If
                                     For iCNT = 0 To dtChemistry.Rows.Count - 1
 
@@ -572,7 +575,7 @@ Partial Class AjaxRequest
 
                                         DescriptiveResult = If(IsDBNull(dtFormat.Rows(0).Item("FREEFORMRESULT")), "", dtFormat.Rows(0).Item("FREEFORMRESULT"))
                                         DescriptiveResult = ConvertRtfToText(DescriptiveResult, False, False)
-                                        DescriptiveResult = NL2BR(DescriptiveResult)
+                                        DescriptiveResult = NL2BR(HttpUtility.HtmlEncode(DescriptiveResult))
 
                                         newconstr.Append(DescriptiveResult)
 
@@ -581,7 +584,6 @@ Partial Class AjaxRequest
 
                                 Case "R"
                                     strHTML = strHTML & NIXString(iRow)
-                                    Dim ScanFileResult As String = String.Empty
                                     dtFormat = BllLabResult.GetFormatedFormResult(rowResult(i_PdNormal).Item("BMC_SLNO"), rowResult(i_PdNormal).Item("BMC_CNT").ToString, rowResult(i_PdNormal).Item("pd_code").ToString, rowResult(i_PdNormal).Item("tsc_pdcodesub").ToString)
 
                                     newconstr.Clear()
@@ -591,6 +593,7 @@ Partial Class AjaxRequest
                                         newconstr.Append(Categorize(strPdHEADER, PdCode, rowResult(i_PdNormal).Item("PGC_DESC"), rowResult(i_PdNormal).Item("BMD_DATE"), rowResult(i_PdNormal).Item("PDC_PRINT")))
 
                                         For iCNT = 0 To dtFormat.Rows.Count - 1
+                                            Dim ScanFileResult As String = String.Empty
                                             If dtFormat.Rows(iCNT).Item("tsc_resultinfile") = "Y" Then
                                                 If Not IsDBNull(dtFormat.Rows(iCNT).Item("tsc_resultfilename")) Then
 
@@ -608,11 +611,10 @@ Partial Class AjaxRequest
                                             Else
                                                 ScanFileResult = If(IsDBNull(dtFormat.Rows(iCNT).Item("Scandata")), "", dtFormat.Rows(iCNT).Item("Scandata"))
                                                 ScanFileResult = ConvertRtfToText(ScanFileResult, False, False)
-                                                ScanFileResult = NL2BR(ScanFileResult)
+                                                ScanFileResult = NL2BR(HttpUtility.HtmlEncode(ScanFileResult))
                                             End If
+                                            newconstr.Append(ScanFileResult)
                                         Next
-
-                                        newconstr.Append(ScanFileResult)
 
                                     End If
                                     strHTML = strHTML & newconstr.ToString
