@@ -50,8 +50,8 @@ Partial Public Class AjaxRequest
                     strhtml.AppendLine("<br />")
                     strhtml.AppendLine("<script type='text/javascript'>  $(document).ready(function () { ")
                     Dim strPhycontent As String = IIf(IsDBNull(dtPhysio.Rows(0)("TREATMENT")) = False, dtPhysio.Rows(0)("TREATMENT").ToString, "")
-                    strPhycontent = strPhycontent.Replace("'", "")
-                    strPhycontent = strPhycontent.Replace(vbCrLf, "\n")
+                    strPhycontent = HttpUtility.HtmlEncode(strPhycontent)
+                    strPhycontent = HttpUtility.JavaScriptStringEncode(strPhycontent.Replace(vbCrLf, vbLf))
                     strhtml.AppendLine(" $('#txtTreatment').html('" & strPhycontent & "');")
                     If dtPhysio.Rows.Count = 0 Then
                         strhtml.AppendLine(" $('#txtTreatment').text('');")
@@ -71,7 +71,7 @@ Partial Public Class AjaxRequest
                             End If
                             strDiag = strDiag & " " & vbCrLf
                         Next
-                        strDiag = Regex.Replace(strDiag, "[^A-Za-z0-9\-/#()]", "")
+                        strDiag = HttpUtility.JavaScriptStringEncode(strDiag)
                         strhtml.AppendLine(" $('#txtDiagnosis').text('" & strDiag & "');")
                     Else
                         strhtml.AppendLine(" $('#txtDiagnosis').text('');")
@@ -89,7 +89,7 @@ Partial Public Class AjaxRequest
                             End If
                             strProcedure = strProcedure & ","
                         Next
-                        strProcedure = Regex.Replace(strProcedure, "[^A-Za-z0-9\-/#(),]", "")
+                        strProcedure = HttpUtility.JavaScriptStringEncode(HttpUtility.HtmlEncode(strProcedure))
                         strhtml.AppendLine(" $('#txtProcedures').html('" & strProcedure & "');")
                         strhtml.AppendLine("$('#txtProcedures').html( $('#txtProcedures').html().split(',').join('\n'));")
                     Else
@@ -120,7 +120,7 @@ Partial Public Class AjaxRequest
             If dt.Rows.Count > 0 Then
                 strHTML.AppendLine("<Ul>")
                 For Each dr As DataRow In dt.Rows
-                    strHTML.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertMedication('" & dr("medicine") & "','" & dr("itcode") & "');"">" + GenFunction.HighlightWord(dr("medicine").ToString, sWord, "") & "<span style='color:gray;margin-left: 7px;'>(" + GenFunction.HighlightWord(dr("medicine").ToString, sWord, "") + ")</span></a></li>")
+                    strHTML.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertMedication('" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(dr("medicine").ToString)) & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(dr("itcode").ToString)) & "');"">" + GenFunction.HighlightWord(HttpUtility.HtmlEncode(dr("medicine").ToString), HttpUtility.HtmlEncode(sWord), "") & "<span style='color:gray;margin-left: 7px;'>(" + GenFunction.HighlightWord(HttpUtility.HtmlEncode(dr("itcode").ToString), HttpUtility.HtmlEncode(sWord), "") + ")</span></a></li>")
                 Next
                 strHTML.AppendLine("</Ul>")
             End If

@@ -25,8 +25,8 @@ Public Class DoctorPhysioBloodBankTests
             "INSERT INTO INPATIENT VALUES ('IP1','PT1','2026-12-10 09:00','H1');" &
             "INSERT INTO IPCONSULT VALUES (1,'IP1','D1','2026-12-10 10:00'),(2,'IP1','D2','2026-12-11 11:00');" &
             "INSERT INTO IMMNREMARKS VALUES ('I1','Mild fever'),('I1','Swelling & redness'),('I2','Rash & itch');" &
-            "INSERT INTO ITEMMASTER VALUES ('IT1','Paracetamol'),('IT2','Pantoprazole'),('IT3','Papaverine');" &
-            "INSERT INTO PATIENTMEDICATION VALUES ('PT1','IT1',now()),('PT1','IT2',now());" &
+            "INSERT INTO ITEMMASTER VALUES ('IT1','Paracetamol'),('IT2','Pantoprazole'),('IT3','Papaverine'),('IT4','Children''s Panadol');" &
+            "INSERT INTO PATIENTMEDICATION VALUES ('PT1','IT1',now()),('PT1','IT2',now()),('PT1','IT4',now());" &
             "INSERT INTO BLOODCOMPONENT VALUES ('B1','Packed Red Cells'),('B2','Fresh Frozen Plasma'),('B3','Platelet Rich Plasma');" &
             "INSERT INTO BCSTOCKHEADER VALUES (1,'B1','2026-12-01','2027-01-10','O+','H1'),(2,'B2','2026-12-02','2027-01-11','A+','H2');" &
             "INSERT INTO BCSTOCKDETAIL VALUES (1,'BAG-1001','PT1','IP1'),(1,'BAG-1002',NULL,NULL),(2,'BAG-2001','PT1','IP1'),(1,'BAG-1003','PT1','IP9'),(1,'BAG-1004','PT1','IP1');")
@@ -118,7 +118,9 @@ Public Class DoctorPhysioBloodBankTests
     Public Sub PhysioResultOfPatient_OnTheVisitDate_OrNothingForABadDate()
         Dim html As String = Job("LoadPhysioresultofPatient&PT_NO=PT1&VisitDate=05/12/2026&DoCode=D4")
         StringAssert.Contains("Dr.DR DEV", html)
-        StringAssert.Contains("$('#txtProcedures').html('Ultrasound(10min),TENS,');", html)
+        StringAssert.Contains("$('#txtTreatment').html('Rest &amp; ice');", html)
+        StringAssert.Contains("$('#txtDiagnosis').text('Low back pain(acute) \r\n');", html)
+        StringAssert.Contains("$('#txtProcedures').html('Ultrasound(10 min),TENS,');", html)
         StringAssert.Contains("$('#hidPhysioCode').val('PH1');", html)
         StringAssert.Contains("$('#hidphysiocnt').val('2');", html)
         Assert.AreEqual("", Job("LoadPhysioresultofPatient&PT_NO=PT1&VisitDate=2026-12-05&DoCode=D4"))
@@ -128,6 +130,7 @@ Public Class DoctorPhysioBloodBankTests
     Public Sub Medication_OfThePatient_OrAllWithoutOne()
         Dim html As String = Job("LoadMedication&ptno=PT1&sWord=pa")
         StringAssert.Contains("InsertMedication('Paracetamol','IT1');", html)
+        StringAssert.Contains("InsertMedication('Children\u0027s Panadol','IT4');"">Children&#39;s <span style='color:red'>Pa</span>nadol", html)
         StringAssert.DoesNotContain("IT3", html)
         StringAssert.Contains("IT3", Job("LoadMedication&ptno=&sWord=pa"))
     End Sub
