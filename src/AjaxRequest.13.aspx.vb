@@ -75,14 +75,14 @@ Partial Public Class AjaxRequest
             AppDetailsDTO.startTime = sStartTimeStr
             AppDetailsDTO.endTime = sEndTimeStr
 
-            ' The old booking is cancelled before the new one is saved. If the save throws, the
-            ' cancel has already run and the client gets the "Cannot Move" message.
+            ' The new booking is saved before the old one is cancelled. If the save throws, the
+            ' old booking stays as it was and the client gets the "Cannot Move" message.
             If sMode = "X" Then
                 OldApp.Slno = nAppBlockSlno
                 OldApp.Remarks = "Cancelled Against Move"
-                EmpBLL.CancelCSSDAppoinment(OldApp)
-
                 EmpBLL.SaveCSSDbooking(AppDetailsDTO, "")
+
+                EmpBLL.CancelCSSDAppoinment(OldApp)
             Else
                 EmpBLL.SaveCSSDbooking(AppDetailsDTO, "")
             End If
@@ -166,6 +166,10 @@ Partial Public Class AjaxRequest
             ' are corrected below.
             PatAge = DateDiff(DateInterval.Year, PatientDateBirth, DateTime.Today)
             PatAgeMonth = DateDiff(DateInterval.Month, PatientDateBirth.AddYears(PatAge), DateTime.Today)
+            ' A month whose day of the month has not come yet is not full, so it is not counted.
+            If PatientDateBirth.AddYears(PatAge).AddMonths(PatAgeMonth) > DateTime.Today Then
+                PatAgeMonth = PatAgeMonth - 1
+            End If
             ' A negative month count means the birthday has not come yet this year. Example: born
             ' 5 Nov, today 20 Mar, year count 30 gives -8 months, corrected to 29 years and 4
             ' months. Days from 5 Mar to 20 Mar give 15.
@@ -245,11 +249,11 @@ Partial Public Class AjaxRequest
         End If
         Content += "                <hr/><br/> "
         If Not IsDBNull(AppDTO.DBD_ENTDATE) Then
-            Content += "                <h3 class='tAddress'>Created On:" & AppDTO.DBD_ENTDATE.ToString("dd/MM/yyyy hh:mm", CultureInfo.InvariantCulture) & "</h3><br/> "
+            Content += "                <h3 class='tAddress'>Created On:" & AppDTO.DBD_ENTDATE.ToString("dd/MM/yyyy hh:mm tt", CultureInfo.InvariantCulture) & "</h3><br/> "
         End If
 
         If Not IsDBNull(AppDTO.DBD_EDITDATE) Then
-            Content += "                <h3 class='tAddress'>Last Edited On:" & AppDTO.DBD_EDITDATE.ToString("dd/MM/yyyy hh:mm", CultureInfo.InvariantCulture) & "  By " & HtmlText(User) & "</h3><br/> "
+            Content += "                <h3 class='tAddress'>Last Edited On:" & AppDTO.DBD_EDITDATE.ToString("dd/MM/yyyy hh:mm tt", CultureInfo.InvariantCulture) & "  By " & HtmlText(User) & "</h3><br/> "
         End If
         Content += "            </div> "
         Content += "        </div> "
@@ -305,6 +309,9 @@ Partial Public Class AjaxRequest
         If Not DateDiff(DateInterval.Day, PatientDateBirth, DateTime.Today) = 0 Then
             PatAge = DateDiff(DateInterval.Year, PatientDateBirth, DateTime.Today)
             PatAgeMonth = DateDiff(DateInterval.Month, PatientDateBirth.AddYears(PatAge), DateTime.Today)
+            If PatientDateBirth.AddYears(PatAge).AddMonths(PatAgeMonth) > DateTime.Today Then
+                PatAgeMonth = PatAgeMonth - 1
+            End If
             If PatAgeMonth < 0 Then
                 PatAge = PatAge - 1
                 PatAgeMonth = 12 + PatAgeMonth
@@ -373,7 +380,7 @@ Partial Public Class AjaxRequest
         End If
         Content += "                <hr/><br/> "
         If Not IsDBNull(AppDTO.EntryDate) Then
-            Content += "                <h3 class='tAddress'>Created On:" & AppDTO.EntryDate.ToString("dd/MM/yyyy hh:mm", CultureInfo.InvariantCulture) & "</h3><br/> "
+            Content += "                <h3 class='tAddress'>Created On:" & AppDTO.EntryDate.ToString("dd/MM/yyyy hh:mm tt", CultureInfo.InvariantCulture) & "</h3><br/> "
         End If
 
         If Not IsDBNull(AppDTO.EditDate) Then
@@ -381,7 +388,7 @@ Partial Public Class AjaxRequest
             If AppDTO.EditDate = Nothing Then
                 Content += "                <h3 class='tAddress'>Last Edited By " & HtmlText(User) & "</h3><br/> "
             Else
-                Content += "                <h3 class='tAddress'>Last Edited On:" & AppDTO.EditDate.ToString("dd/MM/yyyy hh:mm", CultureInfo.InvariantCulture) & "  By " & HtmlText(User) & "</h3><br/> "
+                Content += "                <h3 class='tAddress'>Last Edited On:" & AppDTO.EditDate.ToString("dd/MM/yyyy hh:mm tt", CultureInfo.InvariantCulture) & "  By " & HtmlText(User) & "</h3><br/> "
             End If
         End If
         Content += "            </div> "
