@@ -119,7 +119,7 @@ Public Class DoctorPhysioBloodBankTests
         Dim html As String = Job("LoadPhysioresultofPatient&PT_NO=PT1&VisitDate=05/12/2026&DoCode=D4")
         StringAssert.Contains("Dr.DR DEV", html)
         StringAssert.Contains("$('#txtTreatment').html('Rest &amp; ice');", html)
-        StringAssert.Contains("$('#txtDiagnosis').text('Low back pain(acute) \r\n');", html)
+        StringAssert.Contains("$('#txtDiagnosis').text('Low back pain(acute) \r\nSciatica \r\n');", html)
         StringAssert.Contains("$('#txtProcedures').html('Ultrasound(10 min),TENS,');", html)
         StringAssert.Contains("$('#hidPhysioCode').val('PH1');", html)
         StringAssert.Contains("$('#hidphysiocnt').val('2');", html)
