@@ -150,7 +150,7 @@ Partial Public Class AjaxRequest
             If bIsHospHoliday Then
                 sbHTML.AppendLine("    <div class='DocDiv' style='text-align: center;background-color: rgba(235, 235, 235, 0.62); width:98%' id='Doc01Div'>")
                 sbHTML.AppendLine(" <div style='background-color: #CA0505;color: #FFF;padding: 12px;border-radius: 6px;margin-top: 10px;margin-left: 10px;font-size: 2em;'> Hospital Holiday </div>")
-                sbHTML.AppendLine(" <div style='background-color: #F8AC00; color:white;padding: 3px;border-radius: 6px;margin-top: 10px;margin-left: 10px;font-size: 3em;'> " & sHolidayDesc & " </div>")
+                sbHTML.AppendLine(" <div style='background-color: #F8AC00; color:white;padding: 3px;border-radius: 6px;margin-top: 10px;margin-left: 10px;font-size: 3em;'> " & HttpUtility.HtmlEncode(sHolidayDesc) & " </div>")
                 sbHTML.AppendLine("    </div>")
                 sbHTML.AppendLine("    </div>")
             ElseIf nDoccnt = 0 Then
@@ -184,7 +184,7 @@ Partial Public Class AjaxRequest
                     If nSlotshead >= nCurrentPage * iAssignRoomCount + 1 And nSlotshead < nCurrentPage * iAssignRoomCount + 1 + iAssignRoomCount Then
                         cWidth = IIf(nDoccnt < iAssignRoomCount, nDoccnt, iAssignRoomCount)
                         sbHTML.Append("<div class='divDocOuter' style='width:" & IIf(nDoccnt < iAssignRoomCount, Int(100 / nDoccnt), Int(100 / iAssignRoomCount)) & "%'>")
-                        sbHTML.AppendLine("<div title='Dr. " & StrConv(objDoc.DocName.Trim & " (" & objDoc.Speciality.Trim, VbStrConv.ProperCase) & ")' class='DoctorHead' data-doc='" & objDoc.DoCode & "' >" & "Dr. " & StrConv(objDoc.DocName.Trim & " (" & objDoc.Speciality.Trim, VbStrConv.ProperCase) & ")" & "</div>")
+                        sbHTML.AppendLine("<div title='" & HttpUtility.HtmlAttributeEncode("Dr. " & StrConv(objDoc.DocName.Trim & " (" & objDoc.Speciality.Trim, VbStrConv.ProperCase) & ")") & "' class='DoctorHead' data-doc='" & objDoc.DoCode & "' >" & HttpUtility.HtmlEncode("Dr. " & StrConv(objDoc.DocName.Trim & " (" & objDoc.Speciality.Trim, VbStrConv.ProperCase) & ")") & "</div>")
                         sbHTML.AppendLine("    <div class='DocDiv' id='DocDiv" & nSlotshead & "'>")
 
                         nAppCount = 1
@@ -197,7 +197,7 @@ Partial Public Class AjaxRequest
 
                             '-- CHECK IF SCHEDULE TITLE AVAILABLE
                             If IsDBNull(drSch("ScheduleTitle")) = False Then
-                                sbHTML.AppendLine("<div style='clear:both;'/><div class='SchTitleDiv'>" & Trim(drSch("ScheduleTitle")) & "</div>")
+                                sbHTML.AppendLine("<div style='clear:both;'/><div class='SchTitleDiv'>" & HttpUtility.HtmlEncode(Trim(drSch("ScheduleTitle"))) & "</div>")
                             End If
 
                             While dtHoli <= drSch("ToTime")
@@ -265,10 +265,10 @@ Partial Public Class AjaxRequest
 
                                         If TimeFormatCAS.Equals("24") Then
                                             sbHTML.AppendLine("<div " & sAppTitle & " class='" & sSlotClass & "'>" &
-                                                              "<span class='AppTime'>" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "</span> - " & drnotes(0)("AB_BlockRemarks"))
+                                                              "<span class='AppTime'>" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "</span> - " & HttpUtility.HtmlEncode(drnotes(0)("AB_BlockRemarks").ToString()))
                                         Else
                                             sbHTML.AppendLine("<div " & sAppTitle & " class='" & sSlotClass & "'>" &
-                                                              "<span class='AppTime'>" & dtHoli.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & "</span> - " & drnotes(0)("AB_BlockRemarks"))
+                                                              "<span class='AppTime'>" & dtHoli.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & "</span> - " & HttpUtility.HtmlEncode(drnotes(0)("AB_BlockRemarks").ToString()))
                                         End If
 
                                         sbHTML.AppendLine("</div>")
@@ -353,7 +353,7 @@ Partial Public Class AjaxRequest
                                                                     sDescription = drSch("OPDescription")
                                                                 End If
 
-                                                                sbHTML.AppendLine("<span class='spnShortcode' title='" & sDescription & "'>" & sShortCode.Trim.Substring(0, 1) & "</span>")
+                                                                sbHTML.AppendLine("<span class='spnShortcode' title='" & HttpUtility.HtmlAttributeEncode(sDescription) & "'>" & sShortCode.Trim.Substring(0, 1) & "</span>")
                                                             End If
 
                                                             sbHTML.AppendLine("</div>")
@@ -384,7 +384,7 @@ Partial Public Class AjaxRequest
                                                         sAppTitle = sAppTitle & " data-serialno='" & nPositionCount & "'"
                                                         If IsDBNull(drConAppoint("ApBk_AppRemarks")) = False Then
                                                             If Len(Trim(drConAppoint("ApBk_AppRemarks"))) > 0 Then
-                                                                sAppTitle = sAppTitle & " data-Remarks='" & drConAppoint("ApBk_AppRemarks") & "'"
+                                                                sAppTitle = sAppTitle & " data-Remarks='" & HttpUtility.HtmlAttributeEncode(drConAppoint("ApBk_AppRemarks").ToString()) & "'"
                                                             Else
                                                                 sAppTitle = sAppTitle & " data-Remarks=''"
                                                             End If
@@ -398,15 +398,15 @@ Partial Public Class AjaxRequest
                                                             End If
 
                                                         End If
-                                                        sAppTitle = sAppTitle & " title='" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & " - " & drConAppoint("ApBk_PtNo") & " - " & StrConv(drConAppoint("ApBk_PtName") & "", VbStrConv.ProperCase)
-                                                        sAppTitle = sAppTitle & " " & StrConv(drnote(0)("APBK_PTADDRESS").ToString(), VbStrConv.ProperCase) & ""
+                                                        sAppTitle = sAppTitle & " title='" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & " - " & drConAppoint("ApBk_PtNo") & " - " & HttpUtility.HtmlAttributeEncode(StrConv(drConAppoint("ApBk_PtName") & "", VbStrConv.ProperCase))
+                                                        sAppTitle = sAppTitle & " " & HttpUtility.HtmlAttributeEncode(StrConv(drConAppoint("APBK_PTADDRESS").ToString(), VbStrConv.ProperCase)) & ""
 
                                                         If IsDBNull(drConAppoint("NSC_Alias")) = False Then
                                                             sStatusVis = sStatusVis & " |[NS- " & drConAppoint("NSC_Alias") & "]"
                                                         End If
 
                                                         If IsDBNull(drConAppoint("ApBk_AppRemarks")) = False AndAlso Len(Trim(drConAppoint("ApBk_AppRemarks"))) > 0 Then
-                                                            sAppTitle = sAppTitle & " [ " & drConAppoint("ApBk_AppRemarks") & " ]"
+                                                            sAppTitle = sAppTitle & " [ " & HttpUtility.HtmlAttributeEncode(drConAppoint("ApBk_AppRemarks").ToString()) & " ]"
                                                         End If
 
                                                         sAppTitle = sAppTitle & "' "
@@ -437,16 +437,16 @@ Partial Public Class AjaxRequest
                                                             sStatusVis = "<img src='img/confirm.png' border='0'  class='Confirmed' />"
                                                         End If
 
-                                                        If drnote(0)("VSC_FOLLOWUP") = "Y" Then
+                                                        If drConAppoint("VSC_FOLLOWUP") = "Y" Then
                                                             sStatusVis = sStatusVis & "<img src='Img/followup.png' border='0'   class='FollowUP' />"
                                                         End If
 
-                                                        If (drnote(0)("ADC_TELECONSULT") = "Y") Then
+                                                        If (drConAppoint("ADC_TELECONSULT") = "Y") Then
                                                             sStatusVis = sStatusVis & "<img src='Img/Tele-medicine.png' border='0'   class='Teleconsult' />"
                                                         End If
 
                                                         '-- Fee collected image
-                                                        If (drnote(0)("ADC_CONSULTFEE") = "Y") Then
+                                                        If (drConAppoint("ADC_CONSULTFEE") = "Y") Then
                                                             sStatusVis = sStatusVis & "<img src='Img/FullRefund.png' border='0'  style='margin-top: 5px;float:left;' class='FeeCollected' />"
                                                         End If
 
@@ -454,10 +454,10 @@ Partial Public Class AjaxRequest
                                                             sStatusVis = sStatusVis & "<img src='img/add_fd.png' border='0'    class='NewPatient' />"
                                                         End If
 
-                                                        If IsDBNull(drnote(0)("pttype")) = False Then
-                                                            If drnote(0)("pttype") = "VI" Then
+                                                        If IsDBNull(drConAppoint("pttype")) = False Then
+                                                            If drConAppoint("pttype") = "VI" Then
                                                                 sStatusVis = sStatusVis & "<img src='img/vip.png' border='0' style='margin-top: 0%;float:left;' class='ImgVIP' />"
-                                                            ElseIf drnote(0)("pttype") = "VV" Then
+                                                            ElseIf drConAppoint("pttype") = "VV" Then
                                                                 sStatusVis = sStatusVis & "<img src='img/vvip.png' border='0'  style='margin-top: 0%;float:left;' class='ImgVVIP'   />"
                                                             End If
                                                         End If
@@ -481,20 +481,20 @@ Partial Public Class AjaxRequest
                                                             sStatusVis = sStatusVis & "<span class='Apptno' style='font-weight:bold;'>" & drConAppoint("ApBk_PtNo").ToString & "</span> - "
                                                         End If
 
-                                                        sStatusVis = sStatusVis & StrConv(drConAppoint("ApBk_PtName"), VbStrConv.ProperCase)
+                                                        sStatusVis = sStatusVis & HttpUtility.HtmlEncode(StrConv(drConAppoint("ApBk_PtName"), VbStrConv.ProperCase))
                                                         If nDisplayCount < 4 Then
-                                                            sStatusVis = sStatusVis & "<span class='ApAddress'>, " & StrConv(drnote(0)("APBK_PTADDRESS").ToString(), VbStrConv.ProperCase) & "</span>"
+                                                            sStatusVis = sStatusVis & "<span class='ApAddress'>, " & HttpUtility.HtmlEncode(StrConv(drConAppoint("APBK_PTADDRESS").ToString(), VbStrConv.ProperCase)) & "</span>"
                                                         End If
 
                                                         If IsDBNull(drConAppoint("NSC_Alias")) = False Then
-                                                            sStatusVis = sStatusVis & " |[NS- " & drConAppoint("NSC_Alias") & "]"
+                                                            sStatusVis = sStatusVis & " |[NS- " & HttpUtility.HtmlEncode(drConAppoint("NSC_Alias").ToString()) & "]"
                                                         End If
 
                                                         If IsDBNull(drConAppoint("ApBk_AppRemarks")) = False AndAlso Len(Trim(drConAppoint("ApBk_AppRemarks"))) > 0 Then
                                                             If Len(drConAppoint("ApBk_AppRemarks")) > 27 Then
-                                                                sStatusVis = sStatusVis & " [ " & Left(drConAppoint("ApBk_AppRemarks"), 27) & "... ]"
+                                                                sStatusVis = sStatusVis & " [ " & HttpUtility.HtmlEncode(Left(drConAppoint("ApBk_AppRemarks"), 27)) & "... ]"
                                                             Else
-                                                                sStatusVis = sStatusVis & " [ " & drConAppoint("ApBk_AppRemarks") & " ]"
+                                                                sStatusVis = sStatusVis & " [ " & HttpUtility.HtmlEncode(drConAppoint("ApBk_AppRemarks").ToString()) & " ]"
                                                             End If
                                                             If drConAppoint("AppType") = "D" Then
                                                                 sSlotClass = sSlotClass & " NoButtons"
@@ -582,7 +582,7 @@ Partial Public Class AjaxRequest
                                                                 sDescription = drSch("OPDescription")
                                                             End If
 
-                                                            sbHTML.AppendLine("<span class='spnShortcode' title='" & sDescription & "'>" & sShortCode.Trim.Substring(0, 1) & "</span>")
+                                                            sbHTML.AppendLine("<span class='spnShortcode' title='" & HttpUtility.HtmlAttributeEncode(sDescription) & "'>" & sShortCode.Trim.Substring(0, 1) & "</span>")
                                                         End If
 
                                                         sbHTML.AppendLine("</div>")
@@ -612,7 +612,7 @@ Partial Public Class AjaxRequest
                                                         sAppTitle = sAppTitle & " data-serialno='" & nPositionCount & "'"
                                                         If IsDBNull(drConAppoint("ApBk_AppRemarks")) = False Then
                                                             If Len(Trim(drConAppoint("ApBk_AppRemarks"))) > 0 Then
-                                                                sAppTitle = sAppTitle & " data-Remarks='" & drConAppoint("ApBk_AppRemarks") & "'"
+                                                                sAppTitle = sAppTitle & " data-Remarks='" & HttpUtility.HtmlAttributeEncode(drConAppoint("ApBk_AppRemarks").ToString()) & "'"
                                                             Else
                                                                 sAppTitle = sAppTitle & " data-Remarks=''"
                                                             End If
@@ -625,12 +625,12 @@ Partial Public Class AjaxRequest
                                                             End If
 
                                                         End If
-                                                        sAppTitle = sAppTitle & " title='" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & " - " & StrConv(drConAppoint("ApBk_PtName") & "", VbStrConv.ProperCase)
+                                                        sAppTitle = sAppTitle & " title='" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & " - " & HttpUtility.HtmlAttributeEncode(StrConv(drConAppoint("ApBk_PtName") & "", VbStrConv.ProperCase))
                                                         If IsDBNull(drConAppoint("NSC_Alias")) = False Then
-                                                            sAppTitle = sAppTitle & " |[NS- " & drConAppoint("NSC_Alias") & "]"
+                                                            sAppTitle = sAppTitle & " |[NS- " & HttpUtility.HtmlAttributeEncode(drConAppoint("NSC_Alias").ToString()) & "]"
                                                         End If
                                                         If IsDBNull(drConAppoint("ApBk_AppRemarks")) = False AndAlso Len(Trim(drConAppoint("ApBk_AppRemarks"))) > 0 Then
-                                                            sAppTitle = sAppTitle & " [ " & drConAppoint("ApBk_AppRemarks") & " ]"
+                                                            sAppTitle = sAppTitle & " [ " & HttpUtility.HtmlAttributeEncode(drConAppoint("ApBk_AppRemarks").ToString()) & " ]"
                                                         End If
 
                                                         sAppTitle = sAppTitle & "' "
@@ -655,15 +655,15 @@ Partial Public Class AjaxRequest
                                                                 sStatusVis = "<img src='img/confirm.png' border='0'  class='Confirmed' />"
                                                             End If
 
-                                                            If drnote(0)("VSC_FOLLOWUP") = "Y" Then
+                                                            If drConAppoint("VSC_FOLLOWUP") = "Y" Then
                                                                 sStatusVis = sStatusVis & "<img src='Img/followup.png' border='0'   class='FollowUP'  />"
                                                             End If
                                                             '-- Teleconsult image
-                                                            If (drnote(0)("ADC_TELECONSULT") = "Y") Then
+                                                            If (drConAppoint("ADC_TELECONSULT") = "Y") Then
                                                                 sStatusVis = sStatusVis & "<img src='Img/Tele-medicine.png' border='0'   class='Teleconsult' />"
                                                             End If
                                                             '-- Fee collected image
-                                                            If (drnote(0)("ADC_CONSULTFEE") = "Y") Then
+                                                            If (drConAppoint("ADC_CONSULTFEE") = "Y") Then
                                                                 sStatusVis = sStatusVis & "<img src='Img/FullRefund.png' border='0'   style='margin-top: 5px;float:left;' class='FeeCollected' />"
                                                             End If
 
@@ -671,10 +671,10 @@ Partial Public Class AjaxRequest
                                                                 sStatusVis = sStatusVis & "<img src='img/add_fd.png' border='0'    class='Confirmed NewPatient' />"
                                                             End If
 
-                                                            If IsDBNull(drnote(0)("pttype")) = False Then
-                                                                If drnote(0)("pttype") = "VI" Then
+                                                            If IsDBNull(drConAppoint("pttype")) = False Then
+                                                                If drConAppoint("pttype") = "VI" Then
                                                                     sStatusVis = sStatusVis & "<img src='img/vip.png' border='0' style='margin-top: 0%;float:left;' class='ImgVip' />"
-                                                                ElseIf drnote(0)("pttype") = "VV" Then
+                                                                ElseIf drConAppoint("pttype") = "VV" Then
                                                                     sStatusVis = sStatusVis & "<img src='img/vvip.png' border='0'  style='margin-top: 0%;float:left;' class='ImgVVIP'   />"
                                                                 End If
                                                             End If
@@ -693,15 +693,15 @@ Partial Public Class AjaxRequest
                                                                 sStatusVis = sStatusVis & "<span class='AppTime'>" & dtHoli.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & "</span> - "
                                                             End If
 
-                                                            sStatusVis = sStatusVis & StrConv(drConAppoint("ApBk_PtName"), VbStrConv.ProperCase)
+                                                            sStatusVis = sStatusVis & HttpUtility.HtmlEncode(StrConv(drConAppoint("ApBk_PtName"), VbStrConv.ProperCase))
                                                             If IsDBNull(drConAppoint("NSC_Alias")) = False Then
-                                                                sStatusVis = sStatusVis & " |[NS- " & drConAppoint("NSC_Alias") & "]"
+                                                                sStatusVis = sStatusVis & " |[NS- " & HttpUtility.HtmlEncode(drConAppoint("NSC_Alias").ToString()) & "]"
                                                             End If
                                                             If IsDBNull(drConAppoint("ApBk_AppRemarks")) = False AndAlso Len(Trim(drConAppoint("ApBk_AppRemarks"))) > 0 Then
                                                                 If Len(drConAppoint("ApBk_AppRemarks")) > 27 Then
-                                                                    sStatusVis = sStatusVis & " [ " & Left(drConAppoint("ApBk_AppRemarks"), 27) & "... ]"
+                                                                    sStatusVis = sStatusVis & " [ " & HttpUtility.HtmlEncode(Left(drConAppoint("ApBk_AppRemarks"), 27)) & "... ]"
                                                                 Else
-                                                                    sStatusVis = sStatusVis & " [ " & drConAppoint("ApBk_AppRemarks") & " ]"
+                                                                    sStatusVis = sStatusVis & " [ " & HttpUtility.HtmlEncode(drConAppoint("ApBk_AppRemarks").ToString()) & " ]"
                                                                 End If
                                                                 If drConAppoint("AppType") = "D" Then
                                                                     sSlotClass = sSlotClass & " NoButtons"
@@ -786,7 +786,7 @@ Partial Public Class AjaxRequest
                                                     sDescription = drSch("OPDescription")
                                                 End If
 
-                                                sbHTML.AppendLine("<span class='spnShortcode' title='" & sDescription & "'>" & sShortCode.Trim.Substring(0, 1) & "</span>")
+                                                sbHTML.AppendLine("<span class='spnShortcode' title='" & HttpUtility.HtmlAttributeEncode(sDescription) & "'>" & sShortCode.Trim.Substring(0, 1) & "</span>")
                                             End If
 
                                             sbHTML.AppendLine("</div>")

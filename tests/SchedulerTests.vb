@@ -12,14 +12,19 @@ Public Class SchedulerTests
             "INSERT INTO HOSPITALSETTINGS (HSC_TIMEFORMAT, HSC_TIMEFORMATTYPE, HSC_STANDBYCAS) VALUES ('12','H','Y');" &
             "INSERT INTO CONSULTSESSION VALUES ('S1','Morning','2000-01-01 09:00','2000-01-01 10:00');" &
             "INSERT INTO OPDCONSULTTYPE VALUES ('GEN','G','General');" &
-            "INSERT INTO DOCSCHEDULE VALUES ('SC1','D1','H1','S1','" & BookingDay(0, "yyyy-MM-dd") & "','" & BookingDay(30, "yyyy-MM-dd") & "',15,'OPD','09:30','09:45',NULL),('SC2','D2','H1','S1','" & BookingDay(0, "yyyy-MM-dd") & "','" & BookingDay(30, "yyyy-MM-dd") & "',20,NULL,NULL,NULL,'GEN');" &
+            "INSERT INTO DOCSCHEDULE VALUES ('SC1','D1','H1','S1','" & BookingDay(0, "yyyy-MM-dd") & "','" & BookingDay(30, "yyyy-MM-dd") & "',15,'OPD','09:30','09:45',NULL),('SC2','D2','H1','S1','" & BookingDay(0, "yyyy-MM-dd") & "','" & BookingDay(30, "yyyy-MM-dd") & "',20,'Fracture <b>clinic</b>',NULL,NULL,'GEN');" &
             "INSERT INTO APPBOOKING (APBK_SLNO, APBK_PTNO, APBK_PTNAME, APBK_APPDATE, APBK_DOCTORCODE, MH_CODE, APBK_APPFROM, APBK_APPTO, APBK_APPARRIVALMARK, APBK_APPREMARKS, APBK_PTADDRESS, APBK_APPFROMMODULE, APBK_APPCANCEL) VALUES " &
             "(1,'PT1','JOHN SMITH','" & BookingDay(0, "yyyy-MM-dd") & "','D1','H1','" & BookingDay(0, "yyyy-MM-dd") & " 09:15','" & BookingDay(0, "yyyy-MM-dd") & " 09:15','N','Review','Kochi','PP','N'),(2,'PT2','MARY JONES','" & BookingDay(0, "yyyy-MM-dd") & "','D2','H1','" & BookingDay(0, "yyyy-MM-dd") & " 09:00','" & BookingDay(0, "yyyy-MM-dd") & " 09:00','Y',NULL,'Delhi','WP','N')," &
             "(3,'PT3','OLD CANCEL','" & BookingDay(0, "yyyy-MM-dd") & "','D1','H1','" & BookingDay(0, "yyyy-MM-dd") & " 09:45','" & BookingDay(0, "yyyy-MM-dd") & " 09:45','N',NULL,NULL,NULL,'Y');" &
+            "INSERT INTO APPBOOKING (APBK_SLNO, APBK_PTNO, APBK_PTNAME, APBK_APPDATE, APBK_DOCTORCODE, MH_CODE, APBK_APPFROM, APBK_APPTO, APBK_APPREMARKS, APBK_PTADDRESS, APBK_APPSTANDBY, VSC_FOLLOWUP, ADC_TELECONSULT, ADC_CONSULTFEE) VALUES " &
+            "(4,'PT4','PAT O''BRIEN','" & BookingDay(0, "yyyy-MM-dd") & "','D1','H1','" & BookingDay(0, "yyyy-MM-dd") & " 09:00','" & BookingDay(0, "yyyy-MM-dd") & " 09:00','Bring <b>scan</b>','Mg Road','N','N','N','N')," &
+            "(5,'PT5','RAVI NAIR','" & BookingDay(0, "yyyy-MM-dd") & "','D1','H1','" & BookingDay(0, "yyyy-MM-dd") & " 09:00','" & BookingDay(0, "yyyy-MM-dd") & " 09:00',NULL,'Fort','Y','Y','Y','Y')," &
+            "(6,'PT6','LEELA MENON','" & BookingDay(0, "yyyy-MM-dd") & "','D1','H1','" & BookingDay(0, "yyyy-MM-dd") & " 09:00','" & BookingDay(0, "yyyy-MM-dd") & " 09:00',NULL,'Kaloor','N','Y','Y','Y');" &
+            "INSERT INTO PATIENT (PT_NO, PTC_PTNAME, PTC_PTTYPE) VALUES ('PT5','RAVI NAIR','VI'),('PT6','LEELA MENON','VV');" &
             "INSERT INTO APPBLOCK VALUES (7,'H1','D2',NULL,'" & BookingDay(0, "yyyy-MM-dd") & " 09:20','" & BookingDay(0, "yyyy-MM-dd") & " 09:40',NULL,NULL,'Doctor meeting');" &
             "INSERT INTO USERRIGHTS VALUES ('U1','WP','APPOINTMENT ENTRY','H1','Y','Y','Y'),('U1','WP','APPOINTMENT SLOT BLOCKING','H1','Y','Y','Y');" &
             "INSERT INTO USERSPECIALRIGHTS VALUES ('H1','nurse','OP','S','ALLOW_CANCEL_VISIT');" &
-            "INSERT INTO HOSPHOLIDAY VALUES ('H1','" & BookingDay(1, "yyyy-MM-dd") & "','Founders Day');" &
+            "INSERT INTO HOSPHOLIDAY VALUES ('H1','" & BookingDay(1, "yyyy-MM-dd") & "','Founders <b>Day</b>');" &
             "INSERT INTO DOCLEAVE (DO_CODE, DO_DATE, CS_CODE, DOC_REMARKS) VALUES ('D1','" & BookingDay(2, "yyyy-MM-dd") & "','S1','Conference');")
     End Sub
 
@@ -33,13 +38,17 @@ Public Class SchedulerTests
         StringAssert.Contains("data-mode='B' data-app='7' id='divSlot" & BookingDay(0, "yyyyMMdd") & "092032' data-token='3' style='height:48px;' class='appblock WCPer  UnBlockEvent'><span class='AppTime'>09:20 AM</span> - Doctor meeting", html)
         StringAssert.Contains("<div class='blue WCPer' >09:30 AM - Break</div>", html)
         StringAssert.Contains("<div class='AppNewSlot gray WCPer  NewEvent'  data-date='" & BookingDay(0, "dd/MM/yyyy") & "' data-doc='D2' data-slot='10:00' data-Sch='SC2' data-mode='F' id='divSlot" & BookingDay(0, "yyyyMMdd") & "100052' data-token='5' data-serialno='4' data-OPDCode='GEN'>", html)
-        StringAssert.Contains("Booked: <span id='spnAppBooked'>2</span> Arrived: <span id='spnAppArrived'>1</span>", html)
+        StringAssert.Contains("<div class='SchTitleDiv'>Fracture &lt;b&gt;clinic&lt;/b&gt;</div>", html)
+        StringAssert.Contains("data-Remarks='Bring &lt;b>scan&lt;/b>' data-ptno='PT4' title='09:00 - PT4 - Pat O&#39;brien Mg Road [ Bring &lt;b>scan&lt;/b> ]' ><span class='AppTime'>09:00 AM</span> - <span class='Apptno' style='font-weight:bold;'>PT4</span> - Pat O&#39;brien [ Bring &lt;b&gt;scan&lt;/b&gt; ]</div>", html)
+        StringAssert.Contains("title='09:00 - Ravi Nair' ><img src='Img/followup.png' border='0'   class='FollowUP'  /><img src='Img/Tele-medicine.png' border='0'   class='Teleconsult' /><img src='Img/FullRefund.png' border='0'   style='margin-top: 5px;float:left;' class='FeeCollected' /><img src='img/vip.png' border='0' style='margin-top: 0%;float:left;' class='ImgVip' /><span class='AppTime'>", html)
+        StringAssert.Contains("title='09:00 - PT6 - Leela Menon Kaloor' ><img src='Img/followup.png' border='0'   class='FollowUP' /><img src='Img/Tele-medicine.png' border='0'   class='Teleconsult' /><img src='Img/FullRefund.png' border='0'  style='margin-top: 5px;float:left;' class='FeeCollected' /><img src='img/vvip.png' border='0'  style='margin-top: 0%;float:left;' class='ImgVVIP'   /><span class='AppTime'>", html)
+        StringAssert.Contains("Booked: <span id='spnAppBooked'>5</span> Arrived: <span id='spnAppArrived'>1</span>", html)
         StringAssert.DoesNotContain("Old Cancel", html)
     End Sub
 
     <Test>
     Public Sub DayView_HolidayLeaveAndUnreadableDate()
-        StringAssert.Contains("> Founders Day </div>", Job("AppDayView&Hospital=H1&sDate=" & BookingDay(1, "dd/MM/yyyy") & "&sDoctors=D1,D2"))
+        StringAssert.Contains("> Founders &lt;b&gt;Day&lt;/b&gt; </div>", Job("AppDayView&Hospital=H1&sDate=" & BookingDay(1, "dd/MM/yyyy") & "&sDoctors=D1,D2"))
         StringAssert.Contains("<div class='leavediv WCPer'  style='height:123px;width: 100%;color:black;font-weight:bold;' >Doctor on Leave</div>", Job("AppDayView&Hospital=H1&sDate=" & BookingDay(2, "dd/MM/yyyy") & "&sDoctors=D1"))
         StringAssert.Contains("No Schedule", Job("AppDayView&Hospital=H1&sDate=31/02/2027&sDoctors=D1"))
     End Sub
