@@ -115,7 +115,7 @@ Partial Public Class AjaxRequest
                     If blnHoliday = True Then
                         sbHtml.AppendLine("    <div class='DocDiv' style='text-align: center;background-color: rgba(235, 235, 235, 0.62); width:87%;' id='Doc01Div'>")
                         sbHtml.AppendLine(" <div style='background-color: #CA0505;color: #FFF;padding: 12px;border-radius: 6px;margin-top: 10px;margin-left: 10px;font-size: 1.4em;padding-left: 7px;'> Hospital Holiday </div>")
-                        sbHtml.AppendLine(" <div style='background-color: #F8AC00; color:white;padding: 3px;border-radius: 6px;margin-top: 10px;margin-left: 10px;font-size: 1.4em;'> " + hoc_desc + " </div>")
+                        sbHtml.AppendLine(" <div style='background-color: #F8AC00; color:white;padding: 3px;border-radius: 6px;margin-top: 10px;margin-left: 10px;font-size: 1.4em;'> " + HttpUtility.HtmlEncode(hoc_desc) + " </div>")
                         sbHtml.AppendLine("    </div>")
                         sbHtml.AppendLine("    </div>")
 
@@ -150,7 +150,7 @@ Partial Public Class AjaxRequest
                             bln_Hoc_found = True
                             sDtfrom = CDate(row("fromTime"))
                             If IsDBNull(row("ScheduleTitle")) = False Then
-                                sbHtml.AppendLine("<div class='SchTitleDiv'>" & Trim(row("ScheduleTitle")) & "</div>")
+                                sbHtml.AppendLine("<div class='SchTitleDiv'>" & HttpUtility.HtmlEncode(Trim(row("ScheduleTitle"))) & "</div>")
                             End If
                             Dim dtLeave As DataTable = New AppointmentBLL().GetDoctorsLeaveFortheDay(sDoctors, DateTime_Start.AddDays(vn_days), Session("HoCode"))
 
@@ -297,7 +297,7 @@ Partial Public Class AjaxRequest
                                                                 If IsDBNull(row("OPDescription")) = False Then
                                                                     opDsc = row("OPDescription")
                                                                 End If
-                                                                sbHtml.AppendLine("<span class='spnShortcode' title='" & opDsc & "'>" & shCode.Trim.Substring(0, 1) & "</span>")
+                                                                sbHtml.AppendLine("<span class='spnShortcode' title='" & HttpUtility.HtmlAttributeEncode(opDsc) & "'>" & shCode.Trim.Substring(0, 1) & "</span>")
                                                             End If
                                                             sbHtml.AppendLine("</div>")
                                                             nSlot = 1
@@ -375,10 +375,10 @@ Partial Public Class AjaxRequest
                                                             AppCome = "<img src='img/confirm.png' border='0'  class='Confirmed' />"
                                                         End If
 
-                                                        If rowAppointment(0).Item("VSC_FOLLOWUP") = "Y" Then
+                                                        If rowApp("VSC_FOLLOWUP") = "Y" Then
                                                             AppCome = AppCome + "<img src='Img/followup.png' border='0'  class='FollowUP'  />"
                                                         End If
-                                                        If rowAppointment(0).Item("ADC_TELECONSULT") = "Y" Then
+                                                        If rowApp("ADC_TELECONSULT") = "Y" Then
                                                             AppCome = AppCome + "<img src='Img/Tele-medicine.png' border='0'   class='Teleconsult' />"
                                                         End If
                                                         If IsDBNull(rowApp("ApBk_PtNo")) = True Or rowApp("ApBk_PtNo").ToString.Trim = "" Then
@@ -499,7 +499,7 @@ Partial Public Class AjaxRequest
                                                                 If IsDBNull(row("OPDescription")) = False Then
                                                                     opDsc = row("OPDescription")
                                                                 End If
-                                                                sbHtml.AppendLine("<span class='spnShortcode' title='" & opDsc & "'>" & shCode.Trim.Substring(0, 1) & "</span>")
+                                                                sbHtml.AppendLine("<span class='spnShortcode' title='" & HttpUtility.HtmlAttributeEncode(opDsc) & "'>" & shCode.Trim.Substring(0, 1) & "</span>")
                                                             End If
                                                             sbHtml.AppendLine("</div>")
                                                             nSlot = 1
@@ -567,11 +567,11 @@ Partial Public Class AjaxRequest
                                                             ElseIf rowApp("ApBk_AppConfirm") = "Y" Then
                                                                 AppCome = "<img src='img/confirm.png' border='0'  class='Confirmed' />"
                                                             End If
-                                                            If rowAppointment(0).Item("VSC_FOLLOWUP") = "Y" Then
+                                                            If rowApp("VSC_FOLLOWUP") = "Y" Then
                                                                 AppCome = AppCome + "<img src='Img/followup.png' border='0'   class='FollowUP' />"
                                                             End If
 
-                                                            If rowAppointment(0).Item("ADC_TELECONSULT") = "Y" Then
+                                                            If rowApp("ADC_TELECONSULT") = "Y" Then
                                                                 AppCome = AppCome + "<img src='Img/Tele-medicine.png' border='0'   class='Teleconsult' />"
                                                             End If
                                                             If IsDBNull(rowApp("ApBk_PtNo")) = True Or rowApp("ApBk_PtNo").ToString.Trim = "" Then
@@ -679,7 +679,7 @@ Partial Public Class AjaxRequest
                                                 If IsDBNull(row("OPDescription")) = False Then
                                                     opDsc = row("OPDescription")
                                                 End If
-                                                sbHtml.AppendLine("<span class='spnShortcode' title='" & opDsc & "'>" & shCode.Trim.Substring(0, 1) & "</span>")
+                                                sbHtml.AppendLine("<span class='spnShortcode' title='" & HttpUtility.HtmlAttributeEncode(opDsc) & "'>" & shCode.Trim.Substring(0, 1) & "</span>")
                                             End If
                                             sbHtml.AppendLine("</div>")
                                             SlotNo = SlotNo + 1
