@@ -58,11 +58,11 @@ Partial Public Class AjaxRequest
 
                         StrBuild.AppendLine("<td class='TableData'>" & drpp("PP_GESTAGE") & "</td>")
                         StrBuild.AppendLine("<td class='TableData'>" & IIf(Val(drpp("PP_BIRTHWT")) > 0, drpp("PP_BIRTHWT"), "") & "</td>")
-                        StrBuild.AppendLine("<td class='TableData'>" & drpp("PP_DELTYPE") & "</td>")
-                        StrBuild.AppendLine("<td class='TableData'>" & drpp("PP_BIRTHPLACE") & "</td>")
-                        StrBuild.AppendLine("<td class='TableData'>" & drpp("PP_DURATION") & "</td>")
-                        StrBuild.AppendLine("<td class='TableData'>" & drpp("PPC_CURRSTATUS") & "</td>")
-                        StrBuild.AppendLine("<td class='TableData' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>" & drpp("PP_COMMENTS") & "</td>")
+                        StrBuild.AppendLine("<td class='TableData'>" & HttpUtility.HtmlEncode(drpp("PP_DELTYPE").ToString()) & "</td>")
+                        StrBuild.AppendLine("<td class='TableData'>" & HttpUtility.HtmlEncode(drpp("PP_BIRTHPLACE").ToString()) & "</td>")
+                        StrBuild.AppendLine("<td class='TableData'>" & HttpUtility.HtmlEncode(drpp("PP_DURATION").ToString()) & "</td>")
+                        StrBuild.AppendLine("<td class='TableData'>" & HttpUtility.HtmlEncode(drpp("PPC_CURRSTATUS").ToString()) & "</td>")
+                        StrBuild.AppendLine("<td class='TableData' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>" & HttpUtility.HtmlEncode(drpp("PP_COMMENTS").ToString()) & "</td>")
                         StrBuild.AppendLine("</tr>")
                         intpp = intpp + 1
                     Next
@@ -118,32 +118,32 @@ Partial Public Class AjaxRequest
                         StrBuild.AppendLine("<tr>")
                         StrBuild.AppendLine("<td class='TableData'>" & drpp("AC_SLNO") & "</td>")
                         StrBuild.AppendLine("<td class='TableData'>" & drpp("AC_DATE") & "</td>")
-                        StrBuild.AppendLine("<td class='TableData' style='text-align:center;'>" & drpp("AC_GESTAGEU") & "</td>")
+                        StrBuild.AppendLine("<td class='TableData' style='text-align:center;'>" & HttpUtility.HtmlEncode(drpp("AC_GESTAGEU").ToString()) & "</td>")
                         If Not Request("Type") = Nothing AndAlso Request("Type") = "HIDECOLUMNS" Then
                         Else
-                            StrBuild.AppendLine("<td class='TableData' style='text-align:center;'>" & drpp("AC_GESTAGE") & "</td>")
+                            StrBuild.AppendLine("<td class='TableData' style='text-align:center;'>" & HttpUtility.HtmlEncode(drpp("AC_GESTAGE").ToString()) & "</td>")
                         End If
                         StrBuild.AppendLine("<td class='TableData'>" & IIf(IsDBNull(drpp("AC_FUNDALHT")) = True, "", drpp("AC_FUNDALHT")) & "</td>")
-                        StrBuild.AppendLine("<td class='TableData'>" & IIf(IsDBNull(drpp("AC_BP")) = True, "", drpp("AC_BP")) & "</td>")
-                        StrBuild.AppendLine("<td class='TableData'>" & IIf(IsDBNull(drpp("AC_URINESUG")) = True, "", drpp("AC_URINESUG")) & "</td>")
+                        StrBuild.AppendLine("<td class='TableData'>" & IIf(IsDBNull(drpp("AC_BP")) = True, "", HttpUtility.HtmlEncode(drpp("AC_BP").ToString())) & "</td>")
+                        StrBuild.AppendLine("<td class='TableData'>" & IIf(IsDBNull(drpp("AC_URINESUG")) = True, "", HttpUtility.HtmlEncode(drpp("AC_URINESUG").ToString())) & "</td>")
                         StrBuild.AppendLine("<td class='TableData'>" & IIf(IsDBNull(drpp("AC_HB")) = True, "", drpp("AC_HB")) & "</td>")
-                        StrBuild.AppendLine("<td class='TableData'>" & IIf(IsDBNull(drpp("AC_PRESENTN")) = True, "", drpp("AC_PRESENTN")) & "</td>")
-                        StrBuild.AppendLine("<td class='TableData'>" & IIf(IsDBNull(drpp("AC_FH")) = True, "", drpp("AC_FH")) & "</td>")
+                        StrBuild.AppendLine("<td class='TableData'>" & IIf(IsDBNull(drpp("AC_PRESENTN")) = True, "", HttpUtility.HtmlEncode(drpp("AC_PRESENTN").ToString())) & "</td>")
+                        StrBuild.AppendLine("<td class='TableData'>" & IIf(IsDBNull(drpp("AC_FH")) = True, "", HttpUtility.HtmlEncode(drpp("AC_FH").ToString())) & "</td>")
                         If Not Request("Type") = Nothing AndAlso Request("Type") = "HIDECOLUMNS" Then
                         Else
-                            StrBuild.AppendLine("<td class='TableData'>" & drpp("ACC_LIQUORSTATE") & "</td>")
-                            StrBuild.AppendLine("<td class='TableData'>" & drpp("AC_ODEMAFT") & "</td>")
+                            StrBuild.AppendLine("<td class='TableData'>" & HttpUtility.HtmlEncode(drpp("ACC_LIQUORSTATE").ToString()) & "</td>")
+                            StrBuild.AppendLine("<td class='TableData'>" & HttpUtility.HtmlEncode(drpp("AC_ODEMAFT").ToString()) & "</td>")
                         End If
 
                         StrBuild.AppendLine("<td class='TableData'>" & drpp("AND_RETVISIT") & "</td>")
                         If Not Request("Type") = Nothing AndAlso Request("Type") = "HIDECOLUMNS" Then
                         Else
-                            StrBuild.AppendLine("<td class='TableData' style='text-align:center;'>" & drpp("AC_SIGN") & "</td>")
-                            StrBuild.AppendLine("<td class='TableData'>" & drpp("AC_HRISK") & "</td>")
+                            StrBuild.AppendLine("<td class='TableData' style='text-align:center;'>" & HttpUtility.HtmlEncode(drpp("AC_SIGN").ToString()) & "</td>")
+                            StrBuild.AppendLine("<td class='TableData'>" & HttpUtility.HtmlEncode(drpp("AC_HRISK").ToString()) & "</td>")
                         End If
 
                         StrBuild.AppendLine("<td class='TableData'>" & drpp("AC_WEIGHT") & "</td>")
-                        StrBuild.AppendLine("<td class='TableData' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>" & drpp("AC_COMM") & "</td>")
+                        StrBuild.AppendLine("<td class='TableData' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>" & HttpUtility.HtmlEncode(drpp("AC_COMM").ToString()) & "</td>")
                         StrBuild.AppendLine("</tr>")
                     Next
                     StrBuild.AppendLine("</table>")
@@ -189,7 +189,7 @@ Partial Public Class AjaxRequest
                     End If
                     If IsDBNull(drLong("US")) = False Then
                         StrBuild.AppendLine("<td>Revised EDD</td>")
-                        StrBuild.AppendLine("<td>: " & If(Not IsNothing(drLong("EDD_REVISED")), objGenFun.GetDateString(CDate(drLong("EDD_REVISED")), "dd/MM/yyyy"), drLong("EDD_REVISED")) & "</td>")
+                        StrBuild.AppendLine("<td>: " & If(Not IsDBNull(drLong("EDD_REVISED")), objGenFun.GetDateString(CDate(drLong("EDD_REVISED")), "dd/MM/yyyy"), drLong("EDD_REVISED")) & "</td>")
                     Else
                         StrBuild.AppendLine("<td>Revised EDD</td>")
                         StrBuild.AppendLine("<td>:</td>")
@@ -204,7 +204,7 @@ Partial Public Class AjaxRequest
                     If Not IsDBNull(drLong("LMP_CYCLE")) Then
                         StrBuild.AppendLine("<tr>")
                         StrBuild.AppendLine("<td>Previous cycles</td>")
-                        StrBuild.AppendLine("<td colspan='3'>: " & drLong("LMP_CYCLE") & "</td>")
+                        StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("LMP_CYCLE").ToString()) & "</td>")
                         StrBuild.AppendLine("</tr>")
                     End If
 
@@ -266,56 +266,56 @@ Partial Public Class AjaxRequest
                     If IsDBNull(drLong("ANC_MEDICALHIST")) = False Then
                         StrBuild.AppendLine("<tr>")
                         StrBuild.AppendLine("<td>Medical History</td>")
-                        StrBuild.AppendLine("<td colspan='3'>: " & drLong("ANC_MEDICALHIST") & "</td>")
+                        StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("ANC_MEDICALHIST").ToString()) & "</td>")
                         StrBuild.AppendLine("</tr>")
                     End If
                     If IsDBNull(drLong("ANC_AANEMIA")) = False Then
                         StrBuild.AppendLine("<tr>")
                         StrBuild.AppendLine("<td>Anaemia</td>")
-                        StrBuild.AppendLine("<td colspan='3'>: " & drLong("ANC_AANEMIA") & "</td>")
+                        StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("ANC_AANEMIA").ToString()) & "</td>")
                         StrBuild.AppendLine("</tr>")
                     End If
                     If IsDBNull(drLong("ANC_UTI")) = False Then
                         StrBuild.AppendLine("<tr>")
                         StrBuild.AppendLine("<td>UTI</td>")
-                        StrBuild.AppendLine("<td colspan='3'>: " & drLong("ANC_UTI") & "</td>")
+                        StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("ANC_UTI").ToString()) & "</td>")
                         StrBuild.AppendLine("</tr>")
                     End If
 
                     If IsDBNull(drLong("ANC_TORCHINFEC")) = False Then
                         StrBuild.AppendLine("<tr>")
                         StrBuild.AppendLine("<td>TORCH Infections</td>")
-                        StrBuild.AppendLine("<td colspan='3'>: " & drLong("ANC_TORCHINFEC") & "</td>")
+                        StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("ANC_TORCHINFEC").ToString()) & "</td>")
                         StrBuild.AppendLine("</tr>")
                     End If
                     If IsDBNull(drLong("ANC_OTHERS")) = False Then
                         StrBuild.AppendLine("<tr>")
                         StrBuild.AppendLine("<td>Others</td>")
-                        StrBuild.AppendLine("<td colspan='3'>: " & drLong("ANC_OTHERS") & "</td>")
+                        StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("ANC_OTHERS").ToString()) & "</td>")
                         StrBuild.AppendLine("</tr>")
                     End If
                     If IsDBNull(drLong("MICTURITION")) = False Then
                         StrBuild.AppendLine("<tr>")
                         StrBuild.AppendLine("<td>Micturition</td>")
-                        StrBuild.AppendLine("<td colspan='3'>: " & drLong("MICTURITION") & "</td>")
+                        StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("MICTURITION").ToString()) & "</td>")
                         StrBuild.AppendLine("</tr>")
                     End If
                     If IsDBNull(drLong("bowels")) = False Then
                         StrBuild.AppendLine("<tr>")
                         StrBuild.AppendLine("<td>Bowels</td>")
-                        StrBuild.AppendLine("<td colspan='3'>: " & drLong("bowels") & "</td>")
+                        StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("bowels").ToString()) & "</td>")
                         StrBuild.AppendLine("</tr>")
                     End If
                     If IsDBNull(drLong("FLOW")) = False Then
                         StrBuild.AppendLine("<tr>")
                         StrBuild.AppendLine("<td>Flow</td>")
-                        StrBuild.AppendLine("<td colspan='3'>: " & drLong("FLOW") & "</td>")
+                        StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("FLOW").ToString()) & "</td>")
                         StrBuild.AppendLine("</tr>")
                     End If
                     If IsDBNull(drLong("DYMENO")) = False Then
                         StrBuild.AppendLine("<tr>")
                         StrBuild.AppendLine("<td>Dysmenorrhoea</td>")
-                        StrBuild.AppendLine("<td colspan='3'>: " & drLong("DYMENO") & "</td>")
+                        StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("DYMENO").ToString()) & "</td>")
                         StrBuild.AppendLine("</tr>")
                     End If
                     If IsDBNull(drLong("IMB")) = False Then
@@ -362,7 +362,7 @@ Partial Public Class AjaxRequest
                     StrBuild.AppendLine("<tr>")
                     StrBuild.AppendLine("<td>Head/Neck/Thyroid</td>")
                     If IsDBNull(drLong("PE_HEAD")) = False AndAlso drLong("PE_HEAD") = "Y" Then
-                        StrBuild.AppendLine("<td colspan='3'>:" & drLong("PE_HEAD_REM") & "</td>")
+                        StrBuild.AppendLine("<td colspan='3'>:" & HttpUtility.HtmlEncode(drLong("PE_HEAD_REM").ToString()) & "</td>")
                         StrBuild.AppendLine("</tr>")
                     Else
                         StrBuild.AppendLine("<td colspan='3'>:Normal</td>")
@@ -372,7 +372,7 @@ Partial Public Class AjaxRequest
                     StrBuild.AppendLine("<tr>")
                     StrBuild.AppendLine("<td>ENT</td>")
                     If IsDBNull(drLong("PE_ENT")) = False AndAlso drLong("PE_ENT") = "Y" Then
-                        StrBuild.AppendLine("<td colspan='3'> :" & drLong("PE_ENT_REM") & "</td>")
+                        StrBuild.AppendLine("<td colspan='3'> :" & HttpUtility.HtmlEncode(drLong("PE_ENT_REM").ToString()) & "</td>")
                         StrBuild.AppendLine("</tr>")
                     Else
                         StrBuild.AppendLine("<td colspan='3'>:Normal</td>")
@@ -382,7 +382,7 @@ Partial Public Class AjaxRequest
                     StrBuild.AppendLine("<tr>")
                     StrBuild.AppendLine("<td>Teeth</td>")
                     If IsDBNull(drLong("PE_TEETH")) = False AndAlso drLong("PE_TEETH") = "Y" Then
-                        StrBuild.AppendLine("<td colspan='3'>:" & drLong("PE_TEETH_REM") & "</td>")
+                        StrBuild.AppendLine("<td colspan='3'>:" & HttpUtility.HtmlEncode(drLong("PE_TEETH_REM").ToString()) & "</td>")
                         StrBuild.AppendLine("</tr>")
                     Else
                         StrBuild.AppendLine("<td colspan='3'>:Normal</td>")
@@ -392,7 +392,7 @@ Partial Public Class AjaxRequest
                     StrBuild.AppendLine("<tr>")
                     StrBuild.AppendLine("<td>Breast/Nipple</td>")
                     If IsDBNull(drLong("PE_BREAST")) = False AndAlso drLong("PE_BREAST") = "Y" Then
-                        StrBuild.AppendLine("<td colspan='3'>: " & drLong("PE_BREAST_REM") & "</td>")
+                        StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("PE_BREAST_REM").ToString()) & "</td>")
                         StrBuild.AppendLine("</tr>")
                     Else
                         StrBuild.AppendLine("<td colspan='3'>:Normal</td>")
@@ -402,7 +402,7 @@ Partial Public Class AjaxRequest
                     StrBuild.AppendLine("<tr>")
                     StrBuild.AppendLine("<td>Respiratory System</td>")
                     If IsDBNull(drLong("PE_RESP")) = False AndAlso drLong("PE_RESP") = "Y" Then
-                        StrBuild.AppendLine("<td colspan='3'>:" & drLong("PE_RESP_REM") & "</td>")
+                        StrBuild.AppendLine("<td colspan='3'>:" & HttpUtility.HtmlEncode(drLong("PE_RESP_REM").ToString()) & "</td>")
                         StrBuild.AppendLine("</tr>")
                     Else
                         StrBuild.AppendLine("<td colspan='3'>:Normal</td>")
@@ -412,7 +412,7 @@ Partial Public Class AjaxRequest
                     StrBuild.AppendLine("<tr>")
                     StrBuild.AppendLine("<td>Abdomen</td>")
                     If IsDBNull(drLong("PE_ABDOMEN")) = False AndAlso drLong("PE_ABDOMEN") = "Y" Then
-                        StrBuild.AppendLine("<td colspan='3'>: " & drLong("PE_ABDOMEN_REM") & "</td>")
+                        StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("PE_ABDOMEN_REM").ToString()) & "</td>")
                         StrBuild.AppendLine("</tr>")
                     Else
                         StrBuild.AppendLine("<td colspan='3'>:Normal</td>")
@@ -423,7 +423,7 @@ Partial Public Class AjaxRequest
 
                     StrBuild.AppendLine("<td>Cytology</td>")
                     If IsDBNull(drLong("PE_CYTOLOGY")) = False AndAlso drLong("PE_CYTOLOGY") = "Y" Then
-                        StrBuild.AppendLine("<td colspan='3'> :" & drLong("PE_CYTOLOGY_REM") & "</td>")
+                        StrBuild.AppendLine("<td colspan='3'> :" & HttpUtility.HtmlEncode(drLong("PE_CYTOLOGY_REM").ToString()) & "</td>")
                         StrBuild.AppendLine("</tr>")
                     Else
                         StrBuild.AppendLine("<td colspan='3'>:Normal</td>")
@@ -433,7 +433,7 @@ Partial Public Class AjaxRequest
                     StrBuild.AppendLine("<tr>")
                     StrBuild.AppendLine("<td>Neurology</td>")
                     If IsDBNull(drLong("PE_NEURO")) = False AndAlso drLong("PE_NEURO") = "Y" Then
-                        StrBuild.AppendLine("<td colspan='3'>: " & drLong("PE_NEURO_REM") & "</td>")
+                        StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("PE_NEURO_REM").ToString()) & "</td>")
                         StrBuild.AppendLine("</tr>")
                     Else
                         StrBuild.AppendLine("<td colspan='3'>:Normal</td>")
@@ -442,7 +442,7 @@ Partial Public Class AjaxRequest
                     StrBuild.AppendLine("<tr>")
                     StrBuild.AppendLine("<td>Heart/Vascular</td>")
                     If IsDBNull(drLong("PE_HEART")) = False AndAlso drLong("PE_HEART") = "Y" Then
-                        StrBuild.AppendLine("<td colspan='3'> :" & drLong("PE_HEART_REM") & "</td>")
+                        StrBuild.AppendLine("<td colspan='3'> :" & HttpUtility.HtmlEncode(drLong("PE_HEART_REM").ToString()) & "</td>")
                         StrBuild.AppendLine("</tr>")
                     Else
                         StrBuild.AppendLine("<td colspan='3'>:Normal</td>")
@@ -454,7 +454,7 @@ Partial Public Class AjaxRequest
                     StrBuild.AppendLine("<tr>")
                     StrBuild.AppendLine("<td>Vulva</td>")
                     If IsDBNull(drLong("PE_PELVIS")) = False AndAlso drLong("PE_PELVIS") = "Y" Then
-                        StrBuild.AppendLine("<td colspan='3'>: " & drLong("PE_PELVIS_REM") & "</td>")
+                        StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("PE_PELVIS_REM").ToString()) & "</td>")
                         StrBuild.AppendLine("</tr>")
                     Else
                         StrBuild.AppendLine("<td colspan='3'>:Normal</td>")
@@ -464,7 +464,7 @@ Partial Public Class AjaxRequest
                     StrBuild.AppendLine("<tr>")
                     StrBuild.AppendLine("<td>Vagina</td>")
                     If IsDBNull(drLong("PE_VAGINA")) = False AndAlso drLong("PE_VAGINA") = "Y" Then
-                        StrBuild.AppendLine("<td colspan='3'> :" & drLong("PE_VAGINA_REM") & "</td>")
+                        StrBuild.AppendLine("<td colspan='3'> :" & HttpUtility.HtmlEncode(drLong("PE_VAGINA_REM").ToString()) & "</td>")
                         StrBuild.AppendLine("</tr>")
                     Else
                         StrBuild.AppendLine("<td colspan='3'>:Normal</td>")
@@ -474,7 +474,7 @@ Partial Public Class AjaxRequest
                     StrBuild.AppendLine("<tr>")
                     StrBuild.AppendLine("<td>Fornices</td>")
                     If IsDBNull(drLong("PE_FORNICES")) = False AndAlso drLong("PE_FORNICES") = "Y" Then
-                        StrBuild.AppendLine("<td colspan='3'>: " & drLong("PE_FORNICES_REM") & "</td>")
+                        StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("PE_FORNICES_REM").ToString()) & "</td>")
                         StrBuild.AppendLine("</tr>")
                     Else
                         StrBuild.AppendLine("<td colspan='3'>:Normal</td>")
@@ -484,7 +484,7 @@ Partial Public Class AjaxRequest
                     StrBuild.AppendLine("<tr>")
                     StrBuild.AppendLine("<td>Uterus</td>")
                     If IsDBNull(drLong("PE_UTERUS")) = False AndAlso drLong("PE_UTERUS") = "Y" Then
-                        StrBuild.AppendLine("<td colspan='3'> :" & drLong("PE_UTERUS_REM") & "</td>")
+                        StrBuild.AppendLine("<td colspan='3'> :" & HttpUtility.HtmlEncode(drLong("PE_UTERUS_REM").ToString()) & "</td>")
                         StrBuild.AppendLine("</tr>")
                     Else
                         StrBuild.AppendLine("<td colspan='3'>:Normal</td>")
@@ -493,7 +493,7 @@ Partial Public Class AjaxRequest
                     StrBuild.AppendLine("<tr>")
                     StrBuild.AppendLine("<td>Cervix</td>")
                     If IsDBNull(drLong("PE_CERVIX")) = False AndAlso drLong("PE_CERVIX") = "Y" Then
-                        StrBuild.AppendLine("<td colspan='3'>:" & drLong("PE_CERVIX_REM") & "</td>")
+                        StrBuild.AppendLine("<td colspan='3'>:" & HttpUtility.HtmlEncode(drLong("PE_CERVIX_REM").ToString()) & "</td>")
                         StrBuild.AppendLine("</tr>")
                     Else
                         StrBuild.AppendLine("<td colspan='3'>:Normal</td>")
@@ -502,7 +502,7 @@ Partial Public Class AjaxRequest
                     StrBuild.AppendLine("<tr>")
                     StrBuild.AppendLine("<td>Adnexa</td>")
                     If IsDBNull(drLong("PE_ADNEXA")) = False AndAlso drLong("PE_ADNEXA") = "Y" Then
-                        StrBuild.AppendLine("<td colspan='3'>:" & drLong("PE_ADNEXA_REM") & "</td>")
+                        StrBuild.AppendLine("<td colspan='3'>:" & HttpUtility.HtmlEncode(drLong("PE_ADNEXA_REM").ToString()) & "</td>")
                         StrBuild.AppendLine("</tr>")
                     Else
                         StrBuild.AppendLine("<td colspan='3'>:Normal</td>")
@@ -594,147 +594,147 @@ Partial Public Class AjaxRequest
                         If IsDBNull(drLong("US_GESTAGE")) = False Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Gest age</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("US_GESTAGE") & " " & drLong("US_AGEDURATION") & " " & drLong("US_GESTAGEDAYS") & " Days</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("US_GESTAGE") & " " & HttpUtility.HtmlEncode(drLong("US_AGEDURATION").ToString()) & " " & drLong("US_GESTAGEDAYS") & " Days</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("US_AMNOFLUID")) = False Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Amnotic fluid</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("US_AMNOFLUID") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("US_AMNOFLUID").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("US_PRESENTATION")) = False Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Presentations</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("US_PRESENTATION") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("US_PRESENTATION").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("ANC_MATURITY")) = False Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Maturity</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("ANC_MATURITY") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("ANC_MATURITY").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("US_PLASANTA")) = False Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Placenta</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("US_PLASANTA") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("US_PLASANTA").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("US_BPD")) = False Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>BPD</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("US_BPD") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("US_BPD").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("US_FL")) = False Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>FL</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("US_FL") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("US_FL").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("US_AC")) = False Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>AC</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("US_AC") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("US_AC").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("US_EFW")) = False Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>EFW</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("US_EFW") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("US_EFW").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("US_CRL")) = False Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>CRL</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("US_CRL") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("US_CRL").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("US_PL")) = False Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>PL</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("US_PL") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("US_PL").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("US_GS")) = False Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>GS</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("US_GS") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("US_GS").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("US_YS")) = False Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>YS</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("US_YS") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("US_YS").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("US_NT")) = False Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>NT</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("US_NT") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("US_NT").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("US_HC")) = False Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>HC</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("US_HC") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("US_HC").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("US_AFI")) = False Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>AFI</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("US_AFI") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("US_AFI").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("US_FH")) = False Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>FH</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("US_FH") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("US_FH").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("ANC_DOPPLER")) = False Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Doppler</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("ANC_DOPPLER") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("ANC_DOPPLER").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("ANC_RATIO")) = False Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Ratio's</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("ANC_RATIO") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("ANC_RATIO").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("ANC_ECTOPIC")) = False Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Ectopic</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("ANC_ECTOPIC") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("ANC_ECTOPIC").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("US_COMMENTS")) = False Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Comments</td>")
-                            StrBuild.AppendLine("<td colspan='3' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>: " & drLong("US_COMMENTS") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>: " & HttpUtility.HtmlEncode(drLong("US_COMMENTS").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
@@ -742,7 +742,7 @@ Partial Public Class AjaxRequest
                         If IsDBNull(drLong("US_GENDER")) = False Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Gender Description</td>")
-                            StrBuild.AppendLine("<td colspan='3' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>: " & drLong("US_GENDER") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>: " & HttpUtility.HtmlEncode(drLong("US_GENDER").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
@@ -792,14 +792,14 @@ Partial Public Class AjaxRequest
                         If IsDBNull(drLong("DA_ANTENOTES")) = False Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Antenatal Notes</td>")
-                            StrBuild.AppendLine("<td colspan='3' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>: " & drLong("DA_ANTENOTES") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>: " & HttpUtility.HtmlEncode(drLong("DA_ANTENOTES").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("DA_GENETIC")) = False Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Genetic Counselling</td>")
-                            StrBuild.AppendLine("<td colspan='3' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>: " & drLong("DA_GENETIC") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>: " & HttpUtility.HtmlEncode(drLong("DA_GENETIC").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
                     End If
@@ -872,7 +872,7 @@ Partial Public Class AjaxRequest
                     If IsDBNull(drLong("DT_EARLYDISCHARGE")) = False AndAlso drLong("DT_EARLYDISCHARGE") = "Y" Then
                         blnPhy = True
                     End If
-                    If IsDBNull(drLong("DT_CIRCUMREM")) = False AndAlso drLong("DT_CIRCUMREM") = "Y" Then
+                    If IsDBNull(drLong("DT_CIRCUMREM")) = False Then
                         blnPhy = True
                     End If
                     If IsDBNull(drLong("DT_ROOM")) = False AndAlso drLong("DT_ROOM") = "Y" Then
@@ -890,171 +890,171 @@ Partial Public Class AjaxRequest
                         If IsDBNull(drLong("DT_SMOKE")) = False AndAlso drLong("DT_SMOKE") = "Y" Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Smoking</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("DT_SMOKEREM") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("DT_SMOKEREM").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
                         If IsDBNull(drLong("DT_ALCOHOL")) = False AndAlso drLong("DT_ALCOHOL") = "Y" Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Alcohol</td>")
-                            StrBuild.AppendLine("<td colspan='3'>:" & drLong("DT_ALCOHOLREM") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>:" & HttpUtility.HtmlEncode(drLong("DT_ALCOHOLREM").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("DT_DRUG")) = False AndAlso drLong("DT_DRUG") = "Y" Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Drug use</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("DT_DRUGREM") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("DT_DRUGREM").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
                         If IsDBNull(drLong("DT_WORKPLAN")) = False AndAlso drLong("DT_WORKPLAN") = "Y" Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Work plan</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("DT_WORKPLANREM") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("DT_WORKPLANREM").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("DT_EXERCISE")) = False AndAlso drLong("DT_EXERCISE") = "Y" Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Exercise</td>")
-                            StrBuild.AppendLine("<td colspan='3'> :" & drLong("DT_EXERCISEREM") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'> :" & HttpUtility.HtmlEncode(drLong("DT_EXERCISEREM").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("DT_COITUS")) = False AndAlso drLong("DT_COITUS") = "Y" Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Coitus</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("DT_COITUSREM") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("DT_COITUSREM").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("DT_REST")) = False AndAlso drLong("DT_REST") = "Y" Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Rest</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("DT_RESTREM") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("DT_RESTREM").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
                         If IsDBNull(drLong("DT_TRAVEL")) = False AndAlso drLong("DT_TRAVEL") = "Y" Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Travel</td>")
-                            StrBuild.AppendLine("<td colspan='3'> :" & drLong("DT_TRAVELREM") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'> :" & HttpUtility.HtmlEncode(drLong("DT_TRAVELREM").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("DT_PREMATURE")) = False AndAlso drLong("DT_PREMATURE") = "Y" Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Premature labour</td>")
-                            StrBuild.AppendLine("<td colspan='3'> :" & drLong("DT_PREMATUREREM") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'> :" & HttpUtility.HtmlEncode(drLong("DT_PREMATUREREM").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("DT_PREGNANCY")) = False AndAlso drLong("DT_PREGNANCY") = "Y" Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Pregnancy Complications</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("DT_PREGNANCYREM") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("DT_PREGNANCYREM").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("DT_PRENATAL")) = False AndAlso drLong("DT_PRENATAL") = "Y" Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Prenatal classes</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("DT_PRENATALREM") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("DT_PRENATALREM").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("DT_DENTAL")) = False AndAlso drLong("DT_DENTAL") = "Y" Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Dental care</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("DT_DENTALREM") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("DT_DENTALREM").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("ANC_RSKJVD")) = False AndAlso drLong("ANC_RSKJVD") = "Y" Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Risk of IVD</td>")
-                            StrBuild.AppendLine("<td colspan='3'> :" & drLong("ANC_RSKJVDREM") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'> :" & HttpUtility.HtmlEncode(drLong("ANC_RSKJVDREM").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("DT_BREASTFEED")) = False AndAlso drLong("DT_BREASTFEED") = "Y" Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Breast feeding</td>")
-                            StrBuild.AppendLine("<td colspan='3'>:" & drLong("DT_BREASTFEEDREM") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>:" & HttpUtility.HtmlEncode(drLong("DT_BREASTFEEDREM").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("DT_NUTRITION")) = False AndAlso drLong("DT_NUTRITION") = "Y" Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Nutrition</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("DT_NUTRITIONREM") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("DT_NUTRITIONREM").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("DT_DIET")) = False AndAlso drLong("DT_DIET") = "Y" Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Diet</td>")
-                            StrBuild.AppendLine("<td colspan='3'> :" & drLong("DT_DIETREM") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'> :" & HttpUtility.HtmlEncode(drLong("DT_DIETREM").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("DT_BREASTCARE")) = False AndAlso drLong("DT_BREASTCARE") = "Y" Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Breast care</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("DT_BREASTCAREREM") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("DT_BREASTCAREREM").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("DT_FMCOUNTS")) = False AndAlso drLong("DT_FMCOUNTS") = "Y" Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>FM Counts</td>")
-                            StrBuild.AppendLine("<td colspan='3'> :" & drLong("DT_FMCOUNTSREM") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'> :" & HttpUtility.HtmlEncode(drLong("DT_FMCOUNTSREM").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("DT_PAINRELIEF")) = False AndAlso drLong("DT_PAINRELIEF") = "Y" Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Pain relief</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("DT_PAINRELIEFREM") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("DT_PAINRELIEFREM").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("DT_DELIVERYTYPE")) = False AndAlso drLong("DT_DELIVERYTYPE") = "Y" Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Delivery type</td>")
-                            StrBuild.AppendLine("<td colspan='3'> :" & drLong("DT_DELIVERYTYPEREM") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'> :" & HttpUtility.HtmlEncode(drLong("DT_DELIVERYTYPEREM").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("DT_LABOURSUPP")) = False AndAlso drLong("DT_LABOURSUPP") = "Y" Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Labour support</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("DT_LABOURSUPPREM") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("DT_LABOURSUPPREM").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("DT_EARLYDISCHARGE")) = False AndAlso drLong("DT_EARLYDISCHARGE") = "Y" Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Early discharge</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("DT_EARLYDISCHARGEREM") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("DT_EARLYDISCHARGEREM").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
-                        If IsDBNull(drLong("DT_CIRCUMREM")) = False AndAlso drLong("DT_CIRCUMREM") = "Y" Then
+                        If IsDBNull(drLong("DT_CIRCUMREM")) = False Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Circumcision</td>")
-                            StrBuild.AppendLine("<td colspan='3'>:" & drLong("DT_CIRCUMREM") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>:" & HttpUtility.HtmlEncode(drLong("DT_CIRCUMREM").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
 
                         If IsDBNull(drLong("DT_ROOM")) = False AndAlso drLong("DT_ROOM") = "Y" Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Room -in</td>")
-                            StrBuild.AppendLine("<td colspan='3'>: " & drLong("DT_ROOMREM") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>: " & HttpUtility.HtmlEncode(drLong("DT_ROOMREM").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
                         If IsDBNull(drLong("ANC_DTOTHER")) = False AndAlso drLong("ANC_DTOTHER") = "Y" Then
                             StrBuild.AppendLine("<tr>")
                             StrBuild.AppendLine("<td>Others</td>")
-                            StrBuild.AppendLine("<td colspan='3'>:" & drLong("ANC_DTOTHERSREM") & "</td>")
+                            StrBuild.AppendLine("<td colspan='3'>:" & HttpUtility.HtmlEncode(drLong("ANC_DTOTHERSREM").ToString()) & "</td>")
                             StrBuild.AppendLine("</tr>")
                         End If
                     End If

@@ -10,14 +10,14 @@ Public Class AntenatalSummaryTests
     Public Sub Seed()
         Sql("TRUNCATE DELIVERYTYPE, ANTPREVPREGNANCY, ANTENATALCOURSE, ANTENATALNOTES;" &
             "INSERT INTO DELIVERYTYPE (DT_CODE, DTC_DESC) VALUES ('LS','LSCS'),('NV','Normal vaginal');" &
-            "INSERT INTO ANTPREVPREGNANCY VALUES ('PA1',7,'2026-12-01',2019,'F',39,3.2,'LS','City Hospital','10 h','Healthy','Elective'),('PA1',5,'2025-01-01',2022,'M',38,0,'NV','Home',NULL,'Healthy',NULL)," &
+            "INSERT INTO ANTPREVPREGNANCY VALUES ('PA1',7,'2026-12-01',2019,'F',39,3.2,'LS','City Hospital','10 h','Healthy','Elective <b>CS</b>'),('PA1',5,'2025-01-01',2022,'M',38,0,'NV','Home',NULL,'Healthy',NULL)," &
             "('PA2',9,'2026-12-01',2020,NULL,40,3,'XX',NULL,NULL,NULL,NULL);" &
             "INSERT INTO ANTENATALCOURSE VALUES ('PA1',7,1,'2026-11-01','20w','21w',20,'110/70','Nil/Nil',11.5,'Cephalic','140','Adequate','Nil','2026-11-29','Dr A','No',60,'Fine','N')," &
             "('PA1',7,2,'2026-11-29','24w','25w',24,'120/80',NULL,NULL,NULL,NULL,'Reduced','+','2026-12-20','Dr B','Yes',62,NULL,'N'),('PA1',7,3,'2026-11-30','x','x',1,'cancelled',NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,1,NULL,'Y');" &
-            "INSERT INTO ANTENATALNOTES (PT_NO,OPN_KEY,AND_DATE,LMP,EDD,US,EDD_REVISED,ANN_MENARCH,ANN_MARITAL,GRAVIDA,TOT_NEONATAL_DEATH,HEAVY_BIRTH_WEIGHT,IMB,PCB,PE_HEAD,PE_HEAD_REM,PE_ENT,US_GESTAGE,US_AGEDURATION,US_GESTAGEDAYS,DA_ASSESS,DT_SMOKE,DT_SMOKEREM,DT_ALCOHOL,DT_ALCOHOLREM) " &
-            "VALUES ('PA1',7,'2026-11-01','2026-06-01','2027-03-08','2027-03-10','2027-03-09',13,2015,3,0,3.2,'Y','N','Y','Goitre','N',21,'Weeks',3,'T','Y','Quit 2020','N','never')," &
-            "('PA1',8,'2026-11-02','2026-06-01',NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,'X',NULL,NULL,NULL,NULL)," &
-            "('PA2',9,'2026-11-02',NULL,NULL,NULL,NULL,14,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL);")
+            "INSERT INTO ANTENATALNOTES (PT_NO,OPN_KEY,AND_DATE,LMP,EDD,US,EDD_REVISED,ANN_MENARCH,ANN_MARITAL,GRAVIDA,TOT_NEONATAL_DEATH,HEAVY_BIRTH_WEIGHT,IMB,PCB,PE_HEAD,PE_HEAD_REM,PE_ENT,US_GESTAGE,US_AGEDURATION,US_GESTAGEDAYS,DA_ASSESS,DT_SMOKE,DT_SMOKEREM,DT_ALCOHOL,DT_ALCOHOLREM,DT_CIRCUMREM) " &
+            "VALUES ('PA1',7,'2026-11-01','2026-06-01','2027-03-08','2027-03-10','2027-03-09',13,2015,3,0,3.2,'Y','N','Y','Goitre','N',21,'Weeks',3,'T','Y','Quit 2020','N','never','Father agrees')," &
+            "('PA1',8,'2026-11-02','2026-06-01',NULL,'2027-03-10',NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,'X',NULL,NULL,NULL,NULL,NULL)," &
+            "('PA2',9,'2026-11-02',NULL,NULL,NULL,NULL,14,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL);")
     End Sub
 
     <Test>
@@ -30,6 +30,8 @@ Public Class AntenatalSummaryTests
         StringAssert.Contains("<td>Gest age</td>" & NL & "<td colspan='3'>: 21 Weeks 3 Days</td>", html)
         StringAssert.Contains("<td>Smoking</td>" & NL & "<td colspan='3'>: Quit 2020</td>", html)
         StringAssert.DoesNotContain("never", html)
+        StringAssert.Contains("<td>Circumcision</td>" & NL & "<td colspan='3'>:Father agrees</td>", html)
+        StringAssert.Contains(">Elective &lt;b&gt;CS&lt;/b&gt;</td>", html)
         StringAssert.Contains("<td class='TableData'>2019</td>" & NL & "<td class='TableData'>Female</td>" & NL & "<td class='TableData'>39</td>" & NL & "<td class='TableData'>3.2</td>" & NL & "<td class='TableData'>LSCS</td>", html)
         StringAssert.Contains("<td class='TableData'>Male</td>" & NL & "<td class='TableData'>38</td>" & NL & "<td class='TableData'></td>" & NL & "<td class='TableData'>Normal vaginal</td>", html)
         StringAssert.Contains("<td>Inter Menstrual Bleeding</td>" & NL & "<td colspan='3'>: Yes</td>", html)
@@ -60,6 +62,7 @@ Public Class AntenatalSummaryTests
         html = Job("LoadAntenatalSummary&PatientNo=PA1&OPNKey=8")
         StringAssert.Contains(": Repeat-CS</td>", html)
         StringAssert.Contains("<td  style='width:16%;'>EDD by date</td>" & NL & "<td>:</td>", html)
+        StringAssert.Contains("<td>US EDD</td>" & NL & "<td>: 10/03/2027</td>" & NL & "<td>Revised EDD</td>" & NL & "<td>: </td>", html)
         For Each s As String In {"Antenatal Courses", "Previous cycles", "Ultra Sound", "Discussion Topics", "Gravida"}
             StringAssert.DoesNotContain(s, html)
         Next
