@@ -153,8 +153,8 @@ Partial Public Class AjaxRequest
                             strpain = "Congestive"
                         End If
                         ' This opens a dashboard div and its content div. They are closed by the
-                        ' clot branch below, not here, so the pain and clot blocks must be changed
-                        ' together.
+                        ' clot branch below (which opens them itself when pain is null), not here,
+                        ' so the pain and clot blocks must be changed together.
                         strClinical.AppendLine("<tr><td><div class='TSDashBoard ThirtyPerW LGBorder LGShadow W98'>")
                         strClinical.AppendLine("<h4><img src='../img/maximize16.png' border='0' class='DocMaximize FLR' title='Maximize View'></h4>")
                         strClinical.AppendLine("<div class='DashContent' style='margin-bottom: 0px;'>")
@@ -175,7 +175,14 @@ Partial Public Class AjaxRequest
                         ElseIf maindata.Rows(j).Item("IN_CLOT").ToString = "S" Then
                             strclot = "+++"
                         End If
+                        If IsDBNull(maindata.Rows(j).Item("IN_PAIN")) Then
+                            strClinical.AppendLine("<tr><td><div class='TSDashBoard ThirtyPerW LGBorder LGShadow W98'>")
+                            strClinical.AppendLine("<h4><img src='../img/maximize16.png' border='0' class='DocMaximize FLR' title='Maximize View'></h4>")
+                            strClinical.AppendLine("<div class='DashContent' style='margin-bottom: 0px;'>")
+                        End If
                         strClinical.AppendLine("<br/><div class='PrintSubTitle'>Clot</div>" & strclot & "")
+                        strClinical.AppendLine("</div></div></td></tr>")
+                    ElseIf Not IsDBNull(maindata.Rows(j).Item("IN_PAIN")) Then
                         strClinical.AppendLine("</div></div></td></tr>")
                     End If
 
@@ -390,7 +397,7 @@ Partial Public Class AjaxRequest
                             strClinical.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(row1("ISN_SLNO")), "", HttpUtility.HtmlEncode(row1("ISN_SLNO").ToString())) & " </td>")
                             ' Semen dates use the same dd/MM/yyyy invariant format as the other
                             ' dates on the page.
-                            strClinical.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(row1("ISD_DATE")), "", CDate(row1("ISD_DATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)) & " </td>")
+                            strClinical.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & If(IsDBNull(row1("ISD_DATE")), "", CDate(row1("ISD_DATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)) & " </td>")
                             strClinical.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(row1("ISC_VOLUME")), "", HttpUtility.HtmlEncode(row1("ISC_VOLUME").ToString())) & " </td>")
                             strClinical.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(row1("ISC_VISCOSITY")), "", HttpUtility.HtmlEncode(row1("ISC_VISCOSITY").ToString())) & " </td>")
                             strClinical.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(row1("ISC_TOTSPERMCNT")), "", HttpUtility.HtmlEncode(row1("ISC_TOTSPERMCNT").ToString())) & " </td>")
@@ -402,10 +409,10 @@ Partial Public Class AjaxRequest
                             ' Normal and Abnormal go through Val rather than HtmlEncode, so only a
                             ' number reaches the markup. Val keeps a leading number and stops at
                             ' the first non-numeric character, so "45%" shows 45. Text with no
-                            ' leading digits, or an empty value, shows 0.
-                            strClinical.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(row1("ISN_NORMAL").ToString), "", Val(row1("ISN_NORMAL").ToString)) & " </td>")
+                            ' leading digits, or an empty value, shows 0; a null value shows blank.
+                            strClinical.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(row1("ISN_NORMAL")), "", Val(row1("ISN_NORMAL").ToString)) & " </td>")
 
-                            strClinical.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(row1("ISN_ABNORMAL").ToString), "", Val(row1("ISN_ABNORMAL").ToString)) & " </td>")
+                            strClinical.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(row1("ISN_ABNORMAL")), "", Val(row1("ISN_ABNORMAL").ToString)) & " </td>")
                             strClinical.AppendLine("</tr>")
 
                         Next
@@ -428,7 +435,7 @@ Partial Public Class AjaxRequest
                             ' Morphology detail text follows after " - " when present.
                             strClinical.AppendLine("<div class='PrintSubTitle'>Morphology</div>" & IIf(IsDBNull(maindata.Rows(j).Item("IN_MORPHOLOGY")), "", HttpUtility.HtmlEncode(maindata.Rows(j).Item("IN_MORPHOLOGY").ToString())) & IIf(IsDBNull(maindata.Rows(j).Item("IN_MORPHOLOGYDATA")), "", " - " & HttpUtility.HtmlEncode(maindata.Rows(j).Item("IN_MORPHOLOGYDATA").ToString())) & "")
                         End If
-                        strClinical.AppendLine("</div></div></tr></td>")
+                        strClinical.AppendLine("</div></div></td></tr>")
                     End If
 
 

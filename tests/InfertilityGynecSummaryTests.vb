@@ -10,9 +10,10 @@ Public Class InfertilityGynecSummaryTests
             "INSERT INTO INFERTILITY (PT_NO,VSC_SLNO,OPN_KEY,DO_CODE,VSD_DATE,IN_PAIN,IN_CLOT,INFERTILITY,IN_MYEAR,IN_TYEAR,IN_TMONTH,IN_PRESS,IN_PRESSDATA,IN_DB,IN_ILLNESS,IN_LAP_DATE,IN_LAP_UTRUS,IN_LAP_UTRUSDATA,IN_LAP_LOD,IN_HYS_CAVITY,IN_MORPHOLOGY,IN_MORPHOLOGYDATA,IFD_FSDATE,IFN_FSENDOM,IFC_FSUNIT) " &
             "VALUES ('PI1','V1',11,'D1','2026-11-01 10:00','N','N','P',3,2,6,'Y','on meds <b>','N','Y','2026-09-01','Bulky','fibroid','N','Normal','Normal','4%','2026-11-05',8,'mm')," &
             "('PI1','V2',12,'D1','2026-12-01 10:00','S','H','S',NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL)," &
-            "('PI1','V3',13,'D2','2026-12-05 10:00','C',NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL);" &
+            "('PI1','V3',13,'D2','2026-12-05 10:00','C',NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL)," &
+            "('PI1','V4',14,'D2','2026-12-06 10:00',NULL,'L',NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL);" &
             "INSERT INTO INFOBSTETRIC VALUES ('PI1','V1',11,'D1',1,'Yes','No','+','Yes','No','Yes','M','3y'),('PI1','V1',11,'D1',2,'No','Yes','-','No','Yes','No',NULL,NULL);" &
-            "INSERT INTO INFSEMEN VALUES ('PI1','V1',11,'D1',1,'2026-10-30','2 ml','Normal','40 mill',50,10,5,'1-2','Nil','45%','abc');" &
+            "INSERT INTO INFSEMEN VALUES ('PI1','V1',11,'D1',1,'2026-10-30','2 ml','Normal','40 mill',50,10,5,'1-2','Nil','45%','abc'),('PI1','V1',11,'D1',2,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL,NULL);" &
             "INSERT INTO MARITALSTATUS VALUES ('M','Married'),('S','Single');" &
             "INSERT INTO GYNECOLOGY (PT_NO,VSC_SLNO,OPN_KEY,DO_CODE,VSD_DATE,OPC_COMPLAINT,OPC_OUTSIDEINV,G_VALUE,P_VALUE,MS_CODE,LMP,DM,BLOOD_GROUP) " &
             "VALUES ('PG1','G1',21,'D1','2026-11-02 09:00','Pain <abdomen>','2 weeks','2','1','M','2026-10-25','Mother','B')," &
@@ -30,7 +31,9 @@ Public Class InfertilityGynecSummaryTests
         StringAssert.Contains("<tr><td colspan='3'>Normal - </td></tr>", html)
         StringAssert.Contains(">30/10/2026 </td>", html)
         StringAssert.Contains(">45 </td>" & Environment.NewLine & "<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>0 </td>", html)
-        StringAssert.Contains("<div class='PrintSubTitle'>Morphology</div>Normal - 4%", html)
+        Dim semenCell As String = "<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>"
+        StringAssert.Contains(semenCell & " </td>" & Environment.NewLine & semenCell & " </td>" & Environment.NewLine & "</tr>", html)
+        StringAssert.Contains("<div class='PrintSubTitle'>Morphology</div>Normal - 4%" & Environment.NewLine & "</div></div></td></tr>", html)
         StringAssert.Contains("<tr><td>Endometrium</td><td>:</td><td>8 mm</td></tr>", html)
         StringAssert.DoesNotContain("SubText", html)
         StringAssert.Contains("<div class='PrintSubTitle'>Pain</div>++" & Environment.NewLine & "<br/><div class='PrintSubTitle'>Clot</div>+" & Environment.NewLine, html)
@@ -76,7 +79,8 @@ Public Class InfertilityGynecSummaryTests
 
     <Test>
     Public Sub CongestivePainCode_IsWrittenAsText()
-        StringAssert.Contains("<div class='PrintSubTitle'>Pain</div>Congestive", Job("EMR_InfertilitySummary&ptno=PI1&VisitNo=V3&opnkey=13&docode=D2"))
+        StringAssert.Contains("<div class='PrintSubTitle'>Pain</div>Congestive" & Environment.NewLine & "</div></div></td></tr>", Job("EMR_InfertilitySummary&ptno=PI1&VisitNo=V3&opnkey=13&docode=D2"))
+        StringAssert.Contains("<div class='DashContent' style='margin-bottom: 0px;'>" & Environment.NewLine & "<br/><div class='PrintSubTitle'>Clot</div>--", Job("EMR_InfertilitySummary&ptno=PI1&VisitNo=V4&opnkey=14&docode=D2"))
     End Sub
 
     <Test>
