@@ -133,10 +133,9 @@ Partial Public Class AjaxRequest
             If IsNothing(IsTeleConsultationON) Then IsTeleConsultationON = 0
             dtDocs = objDoctorBLL.GetDoctorHaveAppCession(sDoctors)
             dtDoctorLeave = objApp.GetDoctorsLeaveFortheDay(sDoctors, dDate, Session("HoCode"))
-            ' The total counts every doctor returned, including those with no consultation on this
-            ' date. Column widths and the page count use this total, not the number of doctors
-            ' actually shown.
-            nTotalDoctorCount = dtDocs.Count
+            ' The total counts only the doctors who consult on this date. Column widths and the
+            ' page count use this total.
+            nTotalDoctorCount = dtDocs.Where(Function(d) DoctorHaveConsultation(d.DoCode, dDate, Hospital, dtReason)).Count()
             dtHoliday = objApp.GetHospitalHolidays(Hospital)
 
 
@@ -159,6 +158,7 @@ Partial Public Class AjaxRequest
             ' On a hospital holiday no doctor columns are built. Only the banner, the summary and
             ' the paging fields are written.
             If bIsHoliday = True And bIsHoliday <> False Then
+                sbContent.Append("<div class='divDocOuter' style='width:100%'>")
                 sbContent.AppendLine("    <div class='DocDiv' style='text-align: center;background-color: rgba(235, 235, 235, 0.62); width:98%' id='Doc01Div'>")
                 sbContent.AppendLine(" <div style='background-color: #CA0505;color: #FFF;padding: 12px;border-radius: 6px;margin-top: 10px;margin-left: 10px;font-size: 2em;'> Hospital Holiday </div>")
                 sbContent.AppendLine(" <div style='background-color: #F8AC00; color:white;padding: 3px;border-radius: 6px;margin-top: 10px;margin-left: 10px;font-size: 3em;'> " & HttpUtility.HtmlEncode(sDesc) & " </div>")
@@ -648,12 +648,13 @@ Partial Public Class AjaxRequest
             sbContent.AppendLine("<input type='hidden' id='txtCurDate' value='" & (dDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)) & "'/>")
             sbContent.AppendLine("</div>")
             ' The page is written only at the end. A failure part way through therefore writes
-            ' nothing, and the Catch only logs.
+            ' none of it, and the Catch logs it and writes a failure text.
             Response.Write(sbContent.ToString())
 
         Catch ex As Exception
-            ' Errors are only logged. The caller receives an empty response.
+            ' Errors are logged, and the caller receives a failure text in place of the view.
             objGen.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " & ex.Message + " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            Response.Write("Failed to Display Appointment Slots.")
 
         End Try
     End Sub

@@ -22,7 +22,7 @@ Public Class TokenSchedulerTests
     <Test>
     Public Sub TokenDayView_PriorityBookedBlockedAndFreeTokens_WithoutTheNonConsultingDoctor()
         Dim html As String = Job("AppToken_DayView&Hospital=H1&sDate=" & BookingDay(0, "dd/MM/yyyy") & "&sDoctors=D1,D2,D3")
-        StringAssert.Contains("<div class='divDocOuter' style='width:33%'><div title='Dr. Anna King (Cardiology)' class='DoctorHead' data-doc='D1'>", html)
+        StringAssert.Contains("<div class='divDocOuter' style='width:50%'><div title='Dr. Anna King (Cardiology)' class='DoctorHead' data-doc='D1'>", html)
         StringAssert.Contains("data-token='1' data-SerialNo='1'>1" & Environment.NewLine & "<div class='Priority '>P</div>", html)
         StringAssert.Contains("<div class='AppEditSlot app WCPer EditEvent'  data-date='" & BookingDay(0, "dd/MM/yyyy") & "' data-doc='D1' data-mode='A' data-session='S1' id='divSlot" & BookingDay(0, "yyyyMMdd") & "S121' data-token='2' data-app='11'", html)
         StringAssert.Contains("title='2 - PT1 - John Smith Kochi [ Fasting ]' ><img src='img/confirm.png' border='0'  class='Confirmed' />", html)
@@ -37,7 +37,7 @@ Public Class TokenSchedulerTests
         Dim html As String = Job("AppToken_DayView&Hospital=H1&sDate=" & BookingDay(0, "dd/MM/yyyy") & "&sDoctors=D1,D2,D3&nCurrentPage=1&nDisplayCount=1")
         StringAssert.Contains("<div class='divDocOuter' style='width:100%'><div title='Dr. Ben Lee (Orthopaedics)'", html)
         StringAssert.DoesNotContain("data-doc='D1'", html)
-        StringAssert.Contains("<input type='hidden' id='txtPageCount' value='2'/>", html)
+        StringAssert.Contains("<input type='hidden' id='txtPageCount' value='1'/>", html)
         StringAssert.Contains("> Founders Day </div>", Job("AppToken_DayView&Hospital=H1&sDate=" & BookingDay(1, "dd/MM/yyyy") & "&sDoctors=D1"))
     End Sub
 
