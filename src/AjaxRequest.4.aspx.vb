@@ -136,6 +136,7 @@ Partial Class AjaxRequest
             Dim dtAppData As DataTable
             For nDCount As Integer = 0 To nDays
                 nTotalSession = 1
+                bDocConsult = False
                 dtAppData = New AppointmentBLL().GetDoctorsLeaveFortheDay(sDoctors, dCurrDate.AddDays(nDCount), Session("HoCode"))
 
                 sContent.Append("<div class='divDocOuter' style='width:" & Int(100 / (nDays + 1)) & "%'>")
@@ -205,11 +206,11 @@ Partial Class AjaxRequest
 
                                             Dim nSpan As Integer = Val(drAppBlkData(0)("APN_TOTOKEN") & "") - Val(drAppBlkData(0)("APN_FROMTOKEN") & "")
                                             nAppRowSpan = nSpan + 1
-                                            sAppBlkContent = " data-date='" & dCurrDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "'"
+                                            sAppBlkContent = " data-date='" & dCurrDate.AddDays(nDCount).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "'"
                                             sAppBlkContent &= " data-slot='" & nPCount & "'"
                                             sAppBlkContent = sAppBlkContent & " data-mode='B'"
                                             sAppBlkContent = sAppBlkContent & " data-app='" & drAppBlkData(0)("APBLK_NO") & "'"
-                                            sAppBlkContent = sAppBlkContent & " id='divSlot" & dCurrDate.ToString("yyyyMMdd", CultureInfo.InvariantCulture) & nPCount & "'"
+                                            sAppBlkContent = sAppBlkContent & " id='divSlot" & dCurrDate.AddDays(nDCount).ToString("yyyyMMdd", CultureInfo.InvariantCulture) & nPCount & "'"
                                             sAppBlkContent = sAppBlkContent & " data-token='" & Val(drAppBlkData(0)("APN_FROMTOKEN") & "") & "'"
                                             sAppBlkContent = sAppBlkContent & " data-totoken='" & Val(drAppBlkData(0)("APN_TOTOKEN") & "") & "'"
                                             sAppBlkContent = sAppBlkContent & " data-session='" & dr("cs_code") & "'"
@@ -357,7 +358,7 @@ Partial Class AjaxRequest
 
 
                                             sAppText = sAppText & "<span class='AppTime'>" & nPCount & "</span> - "
-                                            sAppText = sAppText & HttpUtility.HtmlEncode(StrConv(drAppData(0)("ApBk_PtName"), VbStrConv.ProperCase))
+                                            sAppText = sAppText & HttpUtility.HtmlEncode(StrConv(drAppData(0)("ApBk_PtName") & "", VbStrConv.ProperCase))
 
                                             If bShowDuration = 1 Then
                                                 Dim ndur As Integer = 0
@@ -545,6 +546,7 @@ Partial Class AjaxRequest
 
         Catch ex As Exception
             objGen.AddToLogFile("Method : " & Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            Response.Write("Failed to Display Appointment Slots.")
         Finally
 
         End Try

@@ -12,8 +12,9 @@ Public Class TokenSchedulerTests
             "INSERT INTO CONSULTSESSION VALUES ('S1','Morning','2000-01-01 09:00','2000-01-01 10:00'),('S2','Evening','2000-01-01 17:00','2000-01-01 18:00');" &
             "INSERT INTO DOCTOKENSETTINGS VALUES ('D1','H1','S1',6,3,10,NULL),('D1','H1','S2',2,1,NULL,NULL),('D2','H1','S1',3,1,NULL,NULL),('D3','H1','S1',2,1,NULL,NULL);" &
             "INSERT INTO APPBOOKING (APBK_SLNO, APBK_PTNO, APBK_PTNAME, APBK_APPDATE, APBK_DOCTORCODE, MH_CODE, APBK_APPFROM, APBK_APPTO, APBK_APPCONFIRM, APBK_APPREMARKS, APBK_PTADDRESS, APBK_APPTOKEN, APBK_SESSIONCODE) VALUES " &
-            "(11,'PT1','JOHN SMITH','" & BookingDay(0, "yyyy-MM-dd") & "','D1','H1','" & BookingDay(0, "yyyy-MM-dd") & " 09:10','" & BookingDay(0, "yyyy-MM-dd") & " 09:10','Y','Fasting','Kochi',2,'S1'),(12,NULL,'MARY JONES','" & BookingDay(3, "yyyy-MM-dd") & "','D1','H1','" & BookingDay(3, "yyyy-MM-dd") & " 09:00','" & BookingDay(3, "yyyy-MM-dd") & " 09:00','N',NULL,NULL,1,'S1');" &
-            "INSERT INTO APPBLOCK VALUES (8,'H1','D1','S1','" & BookingDay(0, "yyyy-MM-dd") & " 09:30','" & BookingDay(0, "yyyy-MM-dd") & " 09:40',4,5,'Late start');" &
+            "(11,'PT1','JOHN SMITH','" & BookingDay(0, "yyyy-MM-dd") & "','D1','H1','" & BookingDay(0, "yyyy-MM-dd") & " 09:10','" & BookingDay(0, "yyyy-MM-dd") & " 09:10','Y','Fasting','Kochi',2,'S1'),(12,NULL,'MARY JONES','" & BookingDay(3, "yyyy-MM-dd") & "','D1','H1','" & BookingDay(3, "yyyy-MM-dd") & " 09:00','" & BookingDay(3, "yyyy-MM-dd") & " 09:00','N',NULL,NULL,1,'S1')," &
+            "(13,'PT2',NULL,'" & BookingDay(3, "yyyy-MM-dd") & "','D1','H1','" & BookingDay(3, "yyyy-MM-dd") & " 09:20','" & BookingDay(3, "yyyy-MM-dd") & " 09:20','N',NULL,NULL,3,'S1');" &
+            "INSERT INTO APPBLOCK VALUES (8,'H1','D1','S1','" & BookingDay(0, "yyyy-MM-dd") & " 09:30','" & BookingDay(0, "yyyy-MM-dd") & " 09:40',4,5,'Late start'),(9,'H1','D1','S1','" & BookingDay(3, "yyyy-MM-dd") & " 09:50','" & BookingDay(3, "yyyy-MM-dd") & " 09:50',6,6,'Meeting');" &
             "INSERT INTO USERRIGHTS VALUES ('U1','WP','APPOINTMENT ENTRY','H1','Y','Y','Y'),('U1','WP','APPOINTMENT SLOT BLOCKING','H1','Y','Y','Y');" &
             "INSERT INTO HOSPHOLIDAY VALUES ('H1','" & BookingDay(1, "yyyy-MM-dd") & "','Founders Day');" &
             "INSERT INTO DOCLEAVE (DO_CODE, DO_DATE, CS_CODE, DOC_REMARKS) VALUES ('D1','" & BookingDay(2, "yyyy-MM-dd") & "','S1','Conference');")
@@ -49,8 +50,11 @@ Public Class TokenSchedulerTests
         StringAssert.Contains("title='Morning'>Morning</div>" & Environment.NewLine & "    <div class='DocDiv AppNewSlot leavediv WCPer' style='text-align: center;background-color: rgba(235, 235, 235, 0.62); width:97%;color:black;font-size:15px;font-weight:bold;height:35px;' id='Doc01Div'>" & Environment.NewLine & "Doctor on Leave", html)
         StringAssert.Contains("data-date='" & BookingDay(2, "dd/MM/yyyy") & "' data-doc='D1' data-mode='F' data-session='S2'", html)
         StringAssert.DoesNotContain("data-date='" & BookingDay(2, "dd/MM/yyyy") & "' data-doc='D1' data-mode='F' data-session='S1'", html)
-        StringAssert.Contains("<div  class='DoctorHead'>" & BookingDay(6, "dddd, dd MMM yyyy") & "</div>" & Environment.NewLine & "    <div class='DocDiv' id='DocDiv7'>" & Environment.NewLine & "<div class='WCPer' style='height:35px;float:left;'>&nbsp;</div>", html)
-        StringAssert.Contains("data-from='" & BookingDay(0, "dd/MM/yyyy") & "' data-to='" & BookingDay(6, "dd/MM/yyyy") & "'>Booked: <span id='spnAppBooked'>2</span>", html)
+        StringAssert.Contains("<div  class='DoctorHead'>" & BookingDay(6, "dddd, dd MMM yyyy") & "</div>" & Environment.NewLine & "    <div class='DocDiv' id='DocDiv7'>" & Environment.NewLine & "<div class='WCPer' style='height:35px;float:left;'>&nbsp;</div>" & Environment.NewLine &
+            "    <div class='DocDiv' style='text-align: center;width: 100%;height: 467px;background-color: rgba(250, 248, 207, 0.619608);white-space: normal;padding: 8px;' id='Doc01Div'>" & Environment.NewLine & "No Token Settings found for this Doctor.", html)
+        StringAssert.Contains("data-from='" & BookingDay(0, "dd/MM/yyyy") & "' data-to='" & BookingDay(6, "dd/MM/yyyy") & "'>Booked: <span id='spnAppBooked'>3</span>", html)
+        StringAssert.Contains("data-date='" & BookingDay(3, "dd/MM/yyyy") & "' data-slot='6' data-mode='B' data-app='9' id='divSlot" & BookingDay(3, "yyyyMMdd") & "6'", html)
+        StringAssert.Contains("data-app='13'", html)
     End Sub
 
 End Class
