@@ -79,7 +79,7 @@ Partial Class AjaxRequest
             ' shared write at the end.
             If dtexom.Rows.Count > 0 Then
                 ' This reuses i from the declarations. Each row is one visit and gets its own
-                ' table and dashboard box.
+                ' rows and dashboard box in the one outer table, opened with the first visit.
                 For i = 0 To dtexom.Rows.Count - 1
 
                     If i = 0 Then strFinal5.AppendLine("<table style='width:100%;margin-top:2%;'>")

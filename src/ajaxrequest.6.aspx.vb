@@ -175,8 +175,8 @@ Partial Class AjaxRequest
                         ' gender.
                         sbHTML.AppendLine("<td>" & Tage & " / " & GetGender(sdrowPaddVisit("PTC_SEX")) & "</td>")
                         insuranceflag = ""
-                        ' Insured takes precedence over scheme, so at most one icon appears in the
-                        ' Info column.
+                        ' Insured takes precedence over scheme, so at most one of them appears in the
+                        ' Info column, followed by the Emergency icon for an emergency request.
                         If Not IsDBNull(sdrowPaddVisit("INS_SLNO")) Then
                             insuranceflag = "<img src='../Img/umbrella.png' title='Insured'/>"
                         ElseIf Not IsDBNull(sdrowPaddVisit("SchemeCode")) Then
