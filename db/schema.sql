@@ -553,7 +553,7 @@ CREATE TABLE IPINVESTIGATION (
     IIC_REMARKS varchar(500)
 );
 
--- ajaxrequest.11, Ajaxrequest.21, ajaxrequest.6: in-patient lists, empanelled admission requests
+-- AjaxRequest.EmrInPatientList.vb, AjaxRequest.MrdInPatientList.vb, AjaxRequest.EmpanelledRequestList.vb: in-patient lists, empanelled admission requests
 CREATE TABLE SCHEME (
     SC_CODE   varchar(20) PRIMARY KEY,
     SCC_DESC  varchar(200) NOT NULL
@@ -599,7 +599,7 @@ SELECT I.IP_NO, I.PT_NO, I.DO_CODE AS DOCODE, D.DOC_NAME, I.NS_CODE, COALESCE(N.
 FROM INPATIENT I JOIN PATIENT P ON P.PT_NO = I.PT_NO LEFT JOIN SALUTATION S ON S.SA_CODE = P.SA_CODE
     LEFT JOIN NATIONALITY T ON T.NT_CODE = P.NT_CODE LEFT JOIN DOCTOR D ON D.DO_CODE = I.DO_CODE
     LEFT JOIN NURSESTATION N ON N.NS_CODE = I.NS_CODE LEFT JOIN SCHEME C ON C.SC_CODE = I.SC_CODE;
--- Antenatal summary (ajaxrequest.22): previous pregnancies, antenatal course and notes of a consultation
+-- Antenatal summary (AjaxRequest.AntenatalSummary.vb): previous pregnancies, antenatal course and notes of a consultation
 CREATE TABLE ANTPREVPREGNANCY (
     PT_NO          varchar(20) NOT NULL,
     OPN_KEY        integer NOT NULL,      -- consultation it was entered in
@@ -671,7 +671,7 @@ CREATE TABLE ANTENATALNOTES (           -- flags are Y or N; each xx_REM / xxREM
     ANC_DTOTHER varchar(1), ANC_DTOTHERSREM varchar(500)
 );
 
--- Infertility and gynaecology summaries (ajaxrequest.16, Ajaxrequest.17): one row a visit of a doctor
+-- Infertility and gynaecology summaries (AjaxRequest.InfertilitySummary.vb, AjaxRequest.GynecSummary.vb): one row a visit of a doctor
 CREATE TABLE INFERTILITY (              -- flags are Y or N; each xxDATA column is its detail text
     PT_NO     varchar(20) NOT NULL,
     VSC_SLNO  varchar(20) NOT NULL,     -- visit
@@ -735,7 +735,7 @@ CREATE TABLE GYNECOLOGY (
     BLOOD_DISORDER varchar(200), BLOOD_GROUP varchar(10), RH varchar(10), SMOKING varchar(200), SH_OTHERS varchar(2000)
 );
 
--- Appointment scheduler: ajaxrequest.aspx.vb (AppDayView), AjaxRequest.2.aspx.vb (AppWeekView)
+-- Appointment scheduler: AjaxRequest.AppDayView.vb (AppDayView), AjaxRequest.AppWeekView.vb (AppWeekView)
 CREATE TABLE CONSULTSESSION (           -- consulting sessions; only the time of day counts
     CS_CODE   varchar(20) PRIMARY KEY,
     CSC_DESC  varchar(100) NOT NULL,
@@ -800,7 +800,7 @@ CREATE TABLE USERSPECIALRIGHTS (        -- special rights, granted to a user cod
     USR_RIGHT  varchar(50) NOT NULL
 );
 
--- Token appointments: AjaxRequest.3.aspx.vb (AppToken_DayView), AjaxRequest.4.aspx.vb (AppToken_WeekView)
+-- Token appointments: AjaxRequest.AppTokenDayView.vb (AppToken_DayView), AjaxRequest.AppTokenWeekView.vb (AppToken_WeekView)
 CREATE TABLE DOCTOKENSETTINGS (         -- a doctor's token session
     DO_CODE         varchar(20) NOT NULL,
     MH_CODE         varchar(20) NOT NULL,
@@ -909,7 +909,7 @@ CREATE TABLE URINEMICRO (               -- urine microscopy
     REMARKS varchar(500)
 );
 
--- Nurses' assessment (ajaxrequest.9)
+-- Nurses' assessment (AjaxRequest.NursesAssessment.vb)
 CREATE TABLE CAREDESKSETTINGS (
     MH_CODE             varchar(20) PRIMARY KEY,
     CDC_MEDHISTHEAD     varchar(100),
@@ -1125,7 +1125,7 @@ CREATE TABLE ERINFUSION (
     EIC_CHECKEDBY varchar(20)
 );
 
--- ER discharge summary (AjaxRequest.23)
+-- ER discharge summary (AjaxRequest.ERDischargeSummary.vb)
 CREATE TABLE OPDIAGNOSIS (
     PT_NO       varchar(20) NOT NULL,
     OPN_KEY     integer NOT NULL,
@@ -1156,7 +1156,7 @@ CREATE TABLE OPDISCHARGE (              -- ER discharge of a visit
     ODC_OTHERINSTRUCTION varchar(4000)
 );
 
--- CSSD, dialysis and physiotherapy appointments (AjaxRequest.13)
+-- CSSD, dialysis and physiotherapy appointments (AjaxRequest.CssdDialysisPhysioAppointments.vb)
 CREATE TABLE CSSDBOOKING (
     CBN_SLNO          integer PRIMARY KEY,
     EQ_CODE           varchar(20) NOT NULL,   -- equipment
@@ -1214,7 +1214,7 @@ CREATE TABLE PHYSIOAPPOINTMENT (
     US_CODE      varchar(20) NOT NULL   -- last edited by
 );
 
--- Module notifications (AjaxRequest.20)
+-- Module notifications (AjaxRequest.Notifications.vb)
 CREATE TABLE OUTSIDEPROCEDURE (         -- results of tests done outside, a row per result line
     BMC_SLNO   varchar(20) NOT NULL,
     PT_NO      varchar(20) NOT NULL,
@@ -1279,7 +1279,7 @@ CREATE TABLE WASHINGLIST (              -- laundry washing lists
     WLC_STATUS varchar(1) NOT NULL DEFAULT 'S'   -- S sent, A accepted, R rejected
 );
 
--- AjaxRequest.24, AjaxRequest.25: quality incidents, user menus, chat and the drug database mapping
+-- AjaxRequest.DictionaryQualityChatDrugInfo.vb, AjaxRequest.DrugInteraction.vb: quality incidents, user menus, chat and the drug database mapping
 CREATE TABLE INCIDENTMASTER (           -- incident categories
     IM_CODE   varchar(20) PRIMARY KEY,
     IMC_DESC  varchar(200) NOT NULL
@@ -1345,7 +1345,7 @@ CREATE TABLE PATDRUGALLERGY (
     PDA_REMARKS varchar(500)
 );
 
--- Out-patient visits: AjaxRequest.10, AjaxRequest.5
+-- Out-patient visits: AjaxRequest.CareDeskPatients.vb, AjaxRequest.OutPatientList.vb
 CREATE TABLE VISIT (
     VSC_SLNO         varchar(20) PRIMARY KEY,
     PT_NO            varchar(20) NOT NULL,

@@ -1,6 +1,6 @@
 Imports NUnit.Framework
 
-''' <summary>The antenatal summary of ajaxrequest.22.</summary>
+''' <summary>The antenatal summary of AjaxRequest.AntenatalSummary.vb.</summary>
 <TestFixture>
 Public Class AntenatalSummaryTests
 

@@ -1,6 +1,6 @@
 Imports NUnit.Framework
 
-''' <summary>The care desk patient list of AjaxRequest.10.</summary>
+''' <summary>The care desk patient list of AjaxRequest.CareDeskPatients.vb.</summary>
 <TestFixture>
 Public Class CareDeskTests
 

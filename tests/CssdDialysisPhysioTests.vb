@@ -1,6 +1,6 @@
 Imports NUnit.Framework
 
-''' <summary>The CSSD booking copy and the dialysis and physiotherapy booking cards of AjaxRequest.13.</summary>
+''' <summary>The CSSD booking copy and the dialysis and physiotherapy booking cards of AjaxRequest.CssdDialysisPhysioAppointments.vb.</summary>
 <TestFixture>
 Public Class CssdDialysisPhysioTests
 

@@ -1,6 +1,6 @@
 Imports NUnit.Framework
 
-''' <summary>The doctor, call-status, physiotherapy and blood-bank look-ups of AjaxRequest.15, AjaxRequest.vb and AjaxRequest.19.</summary>
+''' <summary>The doctor, call-status, physiotherapy and blood-bank look-ups of AjaxRequest.DoctorLookups.vb, AjaxRequest.vb and AjaxRequest.PhysioResultMedicationBloodBank.vb.</summary>
 <TestFixture>
 Public Class DoctorPhysioBloodBankTests
 

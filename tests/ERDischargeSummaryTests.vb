@@ -1,6 +1,6 @@
 Imports NUnit.Framework
 
-''' <summary>The ER discharge summary of a visit, AjaxRequest.23.</summary>
+''' <summary>The ER discharge summary of a visit, AjaxRequest.ERDischargeSummary.vb.</summary>
 <TestFixture>
 Public Class ERDischargeSummaryTests
 

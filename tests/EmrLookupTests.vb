@@ -1,6 +1,6 @@
 Imports NUnit.Framework
 
-''' <summary>The EMR look-ups, favourites and empanelled admissions of ajaxrequest.8, ajaxrequest.14 and AjaxRequest.7.</summary>
+''' <summary>The EMR look-ups, favourites and empanelled admissions of AjaxRequest.ImplantsOpNotesInvestigations.vb, AjaxRequest.DiagnosisAndOpConsulting.vb and AjaxRequest.EmpanelledAdmitListAndTemplates.vb.</summary>
 <TestFixture>
 Public Class EmrLookupTests
 

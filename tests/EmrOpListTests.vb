@@ -1,6 +1,6 @@
 Imports NUnit.Framework
 
-''' <summary>The doctor's out-patient and appointment list of AjaxRequest.5.</summary>
+''' <summary>The doctor's out-patient and appointment list of AjaxRequest.OutPatientList.vb.</summary>
 <TestFixture>
 Public Class EmrOpListTests
 

@@ -1,7 +1,7 @@
 Imports System.Globalization
 Imports NUnit.Framework
 
-''' <summary>The in-patient, medical-records and empanelled request lists of ajaxrequest.11, Ajaxrequest.21 and ajaxrequest.6.</summary>
+''' <summary>The in-patient, medical-records and empanelled request lists of AjaxRequest.EmrInPatientList.vb, AjaxRequest.MrdInPatientList.vb and AjaxRequest.EmpanelledRequestList.vb.</summary>
 <TestFixture>
 Public Class InPatientListTests
 

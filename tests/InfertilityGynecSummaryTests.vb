@@ -1,6 +1,6 @@
 Imports NUnit.Framework
 
-''' <summary>The infertility and gynaecology summaries of ajaxrequest.16 and Ajaxrequest.17.</summary>
+''' <summary>The infertility and gynaecology summaries of AjaxRequest.InfertilitySummary.vb and AjaxRequest.GynecSummary.vb.</summary>
 <TestFixture>
 Public Class InfertilityGynecSummaryTests
 

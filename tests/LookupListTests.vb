@@ -1,6 +1,6 @@
 Imports NUnit.Framework
 
-''' <summary>The look-up lists of ajaxrequest.18.aspx.vb.</summary>
+''' <summary>The look-up lists of AjaxRequest.DietPhysioDeliveryLookups.vb.</summary>
 <TestFixture>
 Public Class LookupListTests
 

@@ -1,6 +1,6 @@
 Imports NUnit.Framework
 
-''' <summary>The module notification cards of AjaxRequest.20.</summary>
+''' <summary>The module notification cards of AjaxRequest.Notifications.vb.</summary>
 <TestFixture>
 Public Class NotificationTests
 

@@ -1,6 +1,6 @@
 Imports NUnit.Framework
 
-''' <summary>The nurses' assessment of a visit, ajaxrequest.9.</summary>
+''' <summary>The nurses' assessment of a visit, AjaxRequest.NursesAssessment.vb.</summary>
 <TestFixture>
 Public Class NursesAssessmentTests
 

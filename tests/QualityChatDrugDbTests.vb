@@ -1,6 +1,6 @@
 Imports NUnit.Framework
 
-''' <summary>The medical dictionary, templates, quality incidents, locations, chat and drug database of AjaxRequest.24 and AjaxRequest.25.</summary>
+''' <summary>The medical dictionary, templates, quality incidents, locations, chat and drug database of AjaxRequest.DictionaryQualityChatDrugInfo.vb and AjaxRequest.DrugInteraction.vb.</summary>
 <TestFixture>
 Public Class QualityChatDrugDbTests
 

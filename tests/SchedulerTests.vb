@@ -1,6 +1,6 @@
 Imports NUnit.Framework
 
-''' <summary>The appointment scheduler's day and week views of ajaxrequest.aspx.vb and AjaxRequest.2.aspx.vb.</summary>
+''' <summary>The appointment scheduler's day and week views of AjaxRequest.AppDayView.vb and AjaxRequest.AppWeekView.vb.</summary>
 <TestFixture>
 Public Class SchedulerTests
 

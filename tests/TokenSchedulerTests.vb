@@ -1,6 +1,6 @@
 Imports NUnit.Framework
 
-''' <summary>The token appointment day and week views of AjaxRequest.3.aspx.vb and AjaxRequest.4.aspx.vb.</summary>
+''' <summary>The token appointment day and week views of AjaxRequest.AppTokenDayView.vb and AjaxRequest.AppTokenWeekView.vb.</summary>
 <TestFixture>
 Public Class TokenSchedulerTests
 

@@ -1,6 +1,6 @@
 Imports NUnit.Framework
 
-''' <summary>The verbal orders, radiology counter, laundry outlets, head of department, discard reasons and diet summary of ajaxrequest.12 and AjaxRequest.2.</summary>
+''' <summary>The verbal orders, radiology counter, laundry outlets, head of department, discard reasons and diet summary of AjaxRequest.VerbalOrderAndRadiology.vb and AjaxRequest.HeadOfDepartmentLaundryDiet.vb.</summary>
 <TestFixture>
 Public Class VerbalOrderDietTests
 
