@@ -77,7 +77,7 @@ Partial Public Class AjaxRequest
         Try
             Dim objAppBLL As New Cylaza.Mediware.CAS.Domain.AppointmentBLL()
             Dim arrHosptimeformatTypeCln As String() = objAppBLL.getHospitalTimeFormatType()
-            Dim hostimeTypeCln As String = arrHosptimeformatTypeCln(2)
+            Dim sHospStandByCAS As String = arrHosptimeformatTypeCln(2)
             Dim bIshorizontalSlot As String = "Y"
 
             objuserrights = objuserprofileBLL.GetUserRights(Session("UserCode"), "WP", "APPOINTMENT ENTRY", Hospital)
@@ -165,13 +165,13 @@ Partial Public Class AjaxRequest
 
                     'Check setup DOC_SHOWSTANDBYAPP = 'Y' ,then show standby appointment
                     Dim dts As DataTable = New Cylaza.Mediware.CAS.Domain.AppointmentBLL().GetDrStandByappParam(objDoc.DoCode, Session("HoCode"))
-                    Dim bIsShowFinaleBlk As String = "Y"
+                    Dim sShowStandByApp As String = "Y"
                     If dts.Rows.Count > 0 AndAlso Not IsDBNull(dts.Rows(0)("DOC_SHOWSTANDBYAPP")) Then
-                        bIsShowFinaleBlk = dts.Rows(0)("DOC_SHOWSTANDBYAPP").ToString
+                        sShowStandByApp = dts.Rows(0)("DOC_SHOWSTANDBYAPP").ToString
                     End If
 
-                    If hostimeTypeCln = "Y" Then
-                        If bIsShowFinaleBlk = "Y" Then
+                    If sHospStandByCAS = "Y" Then
+                        If sShowStandByApp = "Y" Then
                             bIshorizontalSlot = "Y"
                         Else
                             bIshorizontalSlot = "N"
@@ -193,15 +193,15 @@ Partial Public Class AjaxRequest
                         bAddWaitingTR = False
                         For Each drSch As DataRow In dtScheduleDetails.Select("[DocCode]='" & objDoc.DoCode & "'")
                             bAddWaitingTR = True
-                            Dim dtHoli As Date = CDate(drSch("fromTime"))
+                            Dim dtSlotTime As Date = CDate(drSch("fromTime"))
 
                             '-- CHECK IF SCHEDULE TITLE AVAILABLE
                             If IsDBNull(drSch("ScheduleTitle")) = False Then
                                 sbHTML.AppendLine("<div style='clear:both;'/><div class='SchTitleDiv'>" & HttpUtility.HtmlEncode(Trim(drSch("ScheduleTitle"))) & "</div>")
                             End If
 
-                            While dtHoli <= drSch("ToTime")
-                                Dim nTime As Double = Val(dtHoli.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture))
+                            While dtSlotTime <= drSch("ToTime")
+                                Dim nTime As Double = Val(dtSlotTime.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture))
                                 Dim sLeaveFilter As String = "[DO_CODE]='" & objDoc.DoCode & "' AND " & nTime & " >= [ST_TIME] AND " & nTime & "<=[EN_TIME] "
                                 '-- CHECK DOC ON LEAVE
                                 If dtDoctorLeave.Rows.Count > 0 Then
@@ -214,12 +214,12 @@ Partial Public Class AjaxRequest
                                     End If
                                 End If
                                 If bIsOnLeave = True Then
-                                    Dim skusestime As String = ""
+                                    Dim sLeaveStyle As String = ""
                                     If nAppCount > 1 Then
-                                        skusestime = " style='height:" & CStr(nSlotHeight * nAppCount - 2) & "px;width: 100%;color:black;font-weight:bold;'"
+                                        sLeaveStyle = " style='height:" & CStr(nSlotHeight * nAppCount - 2) & "px;width: 100%;color:black;font-weight:bold;'"
                                     End If
 
-                                    sbHTML.AppendLine("<div class='leavediv WCPer' " & skusestime & " >Doctor on Leave</div>")
+                                    sbHTML.AppendLine("<div class='leavediv WCPer' " & sLeaveStyle & " >Doctor on Leave</div>")
                                     bIsOnLeave = False
                                 Else
                                     Dim sFilter As String = ""
@@ -227,8 +227,8 @@ Partial Public Class AjaxRequest
                                     '-- CHECK APPOINTMENT BLOCKED
 
                                     sFilter = "[AB_DoctorCode]='" & objDoc.DoCode & "' and "
-                                    sFilter = sFilter & Val(dtHoli.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture)) & " >= [AB_AppNFrom] and "
-                                    sFilter = sFilter & Val(dtHoli.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture)) & " <= [AB_AppNTo] "
+                                    sFilter = sFilter & Val(dtSlotTime.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture)) & " >= [AB_AppNFrom] and "
+                                    sFilter = sFilter & Val(dtSlotTime.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture)) & " <= [AB_AppNTo] "
                                     Dim drnotes() As DataRow = dtSlotBlockings.Select(sFilter)
 
                                     If drnotes.Count > 0 Then
@@ -238,11 +238,11 @@ Partial Public Class AjaxRequest
                                         nAppCount = (nDimins / drSch("SlotDuation")) + 1
                                         sAppTitle = " data-date='" & drSch("datestring") & "'"
                                         sAppTitle = sAppTitle & " data-doc='" & drSch("DocCode") & "'"
-                                        sAppTitle = sAppTitle & " data-slot='" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "'"
+                                        sAppTitle = sAppTitle & " data-slot='" & dtSlotTime.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "'"
                                         sAppTitle = sAppTitle & " data-Sch='" & drSch("ScheduleCode") & "'"
                                         sAppTitle = sAppTitle & " data-mode='B'"
                                         sAppTitle = sAppTitle & " data-app='" & drnotes(0)("APBLK_NO") & "'"
-                                        sAppTitle = sAppTitle & " id='divSlot" & SelectedDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & dtHoli.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture) & nPosition & "" & nSlotshead & "'"
+                                        sAppTitle = sAppTitle & " id='divSlot" & SelectedDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & dtSlotTime.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture) & nPosition & "" & nSlotshead & "'"
                                         sAppTitle = sAppTitle & " data-token='" & nPosition & "'"
                                         If nAppCount > 1 Then
                                             sAppTitle = sAppTitle & " style='height:" & CStr(nSlotHeight * nAppCount - 2) & "px;'"
@@ -265,10 +265,10 @@ Partial Public Class AjaxRequest
 
                                         If TimeFormatCAS.Equals("24") Then
                                             sbHTML.AppendLine("<div " & sAppTitle & " class='" & sSlotClass & "'>" &
-                                                              "<span class='AppTime'>" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "</span> - " & HttpUtility.HtmlEncode(drnotes(0)("AB_BlockRemarks").ToString()))
+                                                              "<span class='AppTime'>" & dtSlotTime.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "</span> - " & HttpUtility.HtmlEncode(drnotes(0)("AB_BlockRemarks").ToString()))
                                         Else
                                             sbHTML.AppendLine("<div " & sAppTitle & " class='" & sSlotClass & "'>" &
-                                                              "<span class='AppTime'>" & dtHoli.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & "</span> - " & HttpUtility.HtmlEncode(drnotes(0)("AB_BlockRemarks").ToString()))
+                                                              "<span class='AppTime'>" & dtSlotTime.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & "</span> - " & HttpUtility.HtmlEncode(drnotes(0)("AB_BlockRemarks").ToString()))
                                         End If
 
                                         sbHTML.AppendLine("</div>")
@@ -277,7 +277,7 @@ Partial Public Class AjaxRequest
                                             nPositionCount = nPositionCount + nAppCount
                                         End If
                                         sAppTitle = ""
-                                    ElseIf dtHoli >= drSch("BreakStartTime") And dtHoli < drSch("BreakEndTime") Then
+                                    ElseIf dtSlotTime >= drSch("BreakStartTime") And dtSlotTime < drSch("BreakEndTime") Then
                                         Dim nDimins As Integer = DateDiff(DateInterval.Minute, CDate(drSch("BreakStartTime")), CDate(drSch("BreakEndTime")))
                                         nAppCount = (nDimins / drSch("SlotDuation"))
                                         If nAppCount > 1 Then
@@ -285,15 +285,15 @@ Partial Public Class AjaxRequest
                                         End If
                                         sAppTitle = ""
                                         If TimeFormatCAS.Equals("24") Then
-                                            sbHTML.AppendLine("<div class='blue WCPer' " & sAppTitle & ">" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & " - Break</div>")
+                                            sbHTML.AppendLine("<div class='blue WCPer' " & sAppTitle & ">" & dtSlotTime.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & " - Break</div>")
                                         Else
-                                            sbHTML.AppendLine("<div class='blue WCPer' " & sAppTitle & ">" & dtHoli.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & " - Break</div>")
+                                            sbHTML.AppendLine("<div class='blue WCPer' " & sAppTitle & ">" & dtSlotTime.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & " - Break</div>")
                                         End If
                                     Else
                                         '-- CHECK APPOINTMENT AVAILABLE DURING THIS TIME
                                         sFilter = "[ApBk_DoctorCode]='" & objDoc.DoCode & "' and  [ApBk_AppCancel]='N' and "
-                                        sFilter = sFilter & Val(dtHoli.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture)) & " >= [ApBk_AppNFrom] and "
-                                        sFilter = sFilter & Val(dtHoli.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture)) & " <= [ApBk_AppNTo] "
+                                        sFilter = sFilter & Val(dtSlotTime.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture)) & " >= [ApBk_AppNFrom] and "
+                                        sFilter = sFilter & Val(dtSlotTime.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture)) & " <= [ApBk_AppNTo] "
                                         Dim drnote() As DataRow = dtAppoinmentDetails.Select(sFilter)
 
 
@@ -308,10 +308,10 @@ Partial Public Class AjaxRequest
                                                     If drnote.Count = 1 Then
                                                         sAppTitle = "data-date='" & drSch("datestring") & "'"
                                                         sAppTitle = sAppTitle & " data-doc='" & drSch("DocCode") & "'"
-                                                        sAppTitle = sAppTitle & " data-slot='" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "'"
+                                                        sAppTitle = sAppTitle & " data-slot='" & dtSlotTime.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "'"
                                                         sAppTitle = sAppTitle & " data-Sch='" & drSch("ScheduleCode") & "'"
                                                         sAppTitle = sAppTitle & " data-mode='AF'"
-                                                        sAppTitle = sAppTitle & " id='divSlot" & SelectedDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & dtHoli.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture) & (nPosition + 749) & "" & nSlotshead & "'"
+                                                        sAppTitle = sAppTitle & " id='divSlot" & SelectedDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & dtSlotTime.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture) & (nPosition + 749) & "" & nSlotshead & "'"
                                                         sAppTitle = sAppTitle & " data-token='" & nPosition + 749 & "'"
                                                         sAppTitle = sAppTitle & " data-serialno='" & nPositionCount & "'"
                                                         If IsDBNull(drSch("OPDC_CODE")) = False Then
@@ -325,7 +325,7 @@ Partial Public Class AjaxRequest
                                                             End If
 
                                                             Dim dDtmArrival As Date
-                                                            If objuserrights.Add AndAlso Date.TryParseExact(SelectedDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & " " & dtHoli.ToString("HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.AdjustToUniversal, dDtmArrival) Then
+                                                            If objuserrights.Add AndAlso Date.TryParseExact(SelectedDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & " " & dtSlotTime.ToString("HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.AdjustToUniversal, dDtmArrival) Then
                                                                 If dDtmArrival >= Date.Now.AddDays(nGraceTimeDt1) Then
                                                                     sSlotClass = sSlotClass & " NewEvent"
                                                                     If objNewregistrationrights.Add = True Then
@@ -340,9 +340,9 @@ Partial Public Class AjaxRequest
                                                             sbHTML.AppendLine("<span class='spnSerialno' style='color:#DCD2D2;'>" & nPositionCount & "/2</span>")
 
                                                             If TimeFormatCAS.Equals("24") Then
-                                                                sbHTML.AppendLine("<span>" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "</span>")
+                                                                sbHTML.AppendLine("<span>" & dtSlotTime.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "</span>")
                                                             Else
-                                                                sbHTML.AppendLine("<span>" & dtHoli.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & "</span>")
+                                                                sbHTML.AppendLine("<span>" & dtSlotTime.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & "</span>")
                                                             End If
 
                                                             If IsDBNull(drSch("OPShort")) = False Then
@@ -368,7 +368,7 @@ Partial Public Class AjaxRequest
                                                         nAppCount = (nDimins / drSch("SlotDuation")) + 1
                                                         sAppTitle = "data-date='" & drSch("datestring") & "'"
                                                         sAppTitle = sAppTitle & " data-doc='" & drSch("DocCode") & "'"
-                                                        sAppTitle = sAppTitle & " data-slot='" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "'"
+                                                        sAppTitle = sAppTitle & " data-slot='" & dtSlotTime.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "'"
                                                         sAppTitle = sAppTitle & " data-Sch='" & drSch("ScheduleCode") & "'"
                                                         If drnote.Count > 1 Then
                                                             sAppTitle = sAppTitle & " data-mode='AS'"
@@ -379,7 +379,7 @@ Partial Public Class AjaxRequest
                                                         sAppTitle = sAppTitle & " data-app='" & drConAppoint("ApBk_SLNO") & "'"
                                                         sAppTitle = sAppTitle & " data-tooltip='" & drConAppoint("ApBk_SLNO") & "'"
                                                         sAppTitle = sAppTitle & " data-Lh='" & drConAppoint("ApBk_LocalHospitalCode") & "'"
-                                                        sAppTitle = sAppTitle & " id='divSlot" & SelectedDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & dtHoli.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture) & nPosition & "" & nSlotshead & "'"
+                                                        sAppTitle = sAppTitle & " id='divSlot" & SelectedDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & dtSlotTime.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture) & nPosition & "" & nSlotshead & "'"
                                                         sAppTitle = sAppTitle & " data-token='" & nPosition & "'"
                                                         sAppTitle = sAppTitle & " data-serialno='" & nPositionCount & "'"
                                                         If IsDBNull(drConAppoint("ApBk_AppRemarks")) = False Then
@@ -398,7 +398,7 @@ Partial Public Class AjaxRequest
                                                             End If
 
                                                         End If
-                                                        sAppTitle = sAppTitle & " title='" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & " - " & drConAppoint("ApBk_PtNo") & " - " & HttpUtility.HtmlAttributeEncode(StrConv(drConAppoint("ApBk_PtName") & "", VbStrConv.ProperCase))
+                                                        sAppTitle = sAppTitle & " title='" & dtSlotTime.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & " - " & drConAppoint("ApBk_PtNo") & " - " & HttpUtility.HtmlAttributeEncode(StrConv(drConAppoint("ApBk_PtName") & "", VbStrConv.ProperCase))
                                                         sAppTitle = sAppTitle & " " & HttpUtility.HtmlAttributeEncode(StrConv(drConAppoint("APBK_PTADDRESS").ToString(), VbStrConv.ProperCase)) & ""
 
                                                         If IsDBNull(drConAppoint("NSC_Alias")) = False Then
@@ -472,9 +472,9 @@ Partial Public Class AjaxRequest
                                                         End If
 
                                                         If TimeFormatCAS.Equals("24") Then
-                                                            sStatusVis = sStatusVis & "<span class='AppTime'>" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "</span> - "
+                                                            sStatusVis = sStatusVis & "<span class='AppTime'>" & dtSlotTime.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "</span> - "
                                                         Else
-                                                            sStatusVis = sStatusVis & "<span class='AppTime'>" & dtHoli.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & "</span> - "
+                                                            sStatusVis = sStatusVis & "<span class='AppTime'>" & dtSlotTime.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & "</span> - "
                                                         End If
 
                                                         If drConAppoint("ApBk_PtNo").ToString <> "" Then
@@ -507,7 +507,7 @@ Partial Public Class AjaxRequest
                                                         If drConAppoint("ApBk_AppArrivalMark") = "N" Then
                                                             Dim dDtmArrival1 As Date
 
-                                                            If objuserrights.Edit AndAlso Date.TryParseExact(SelectedDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & " " & dtHoli.ToString("HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.AdjustToUniversal, dDtmArrival1) Then
+                                                            If objuserrights.Edit AndAlso Date.TryParseExact(SelectedDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & " " & dtSlotTime.ToString("HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.AdjustToUniversal, dDtmArrival1) Then
                                                                 If dDtmArrival1 >= Date.Now.AddDays(nGraceTimeDt1) Then
                                                                     sSlotClass = sSlotClass & " EditEvent"
                                                                 End If
@@ -537,10 +537,10 @@ Partial Public Class AjaxRequest
                                                     If drnote.Count = 1 Then
                                                         sAppTitle = "data-date='" & drSch("datestring") & "'"
                                                         sAppTitle = sAppTitle & " data-doc='" & drSch("DocCode") & "'"
-                                                        sAppTitle = sAppTitle & " data-slot='" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "'"
+                                                        sAppTitle = sAppTitle & " data-slot='" & dtSlotTime.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "'"
                                                         sAppTitle = sAppTitle & " data-Sch='" & drSch("ScheduleCode") & "'"
                                                         sAppTitle = sAppTitle & " data-mode='FS'"
-                                                        sAppTitle = sAppTitle & " id='divSlot" & SelectedDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & dtHoli.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture) & nPosition & "" & nSlotshead & "'"
+                                                        sAppTitle = sAppTitle & " id='divSlot" & SelectedDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & dtSlotTime.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture) & nPosition & "" & nSlotshead & "'"
                                                         sAppTitle = sAppTitle & " data-token='" & nPosition & "'"
                                                         sAppTitle = sAppTitle & " data-serialno='" & nPositionCount & "'"
                                                         If IsDBNull(drSch("OPDC_CODE")) = False Then
@@ -555,7 +555,7 @@ Partial Public Class AjaxRequest
                                                         End If
 
                                                         Dim dDtmArrival As Date
-                                                        If objuserrights.Add AndAlso Date.TryParseExact(SelectedDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & " " & dtHoli.ToString("HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.AdjustToUniversal, dDtmArrival) Then
+                                                        If objuserrights.Add AndAlso Date.TryParseExact(SelectedDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & " " & dtSlotTime.ToString("HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.AdjustToUniversal, dDtmArrival) Then
                                                             If dDtmArrival >= Date.Now.AddDays(nGraceTimeDt1) Then
                                                                 sSlotClass = sSlotClass & " NewEvent"
                                                                 If objNewregistrationrights.Add = True Then
@@ -569,9 +569,9 @@ Partial Public Class AjaxRequest
                                                         sbHTML.AppendLine("<span class='spnSerialno' style='color:#DCD2D2;'>" & nPositionCount & "</span>")
 
                                                         If TimeFormatCAS.Equals("24") Then
-                                                            sbHTML.AppendLine("<span>" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "</span>")
+                                                            sbHTML.AppendLine("<span>" & dtSlotTime.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "</span>")
                                                         Else
-                                                            sbHTML.AppendLine("<span>" & dtHoli.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & "</span>")
+                                                            sbHTML.AppendLine("<span>" & dtSlotTime.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & "</span>")
                                                         End If
 
                                                         If IsDBNull(drSch("OPShort")) = False Then
@@ -596,7 +596,7 @@ Partial Public Class AjaxRequest
                                                         nAppCount = (nDimins / drSch("SlotDuation")) + 1
                                                         sAppTitle = "data-date='" & drSch("datestring") & "'"
                                                         sAppTitle = sAppTitle & " data-doc='" & drSch("DocCode") & "'"
-                                                        sAppTitle = sAppTitle & " data-slot='" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "'"
+                                                        sAppTitle = sAppTitle & " data-slot='" & dtSlotTime.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "'"
                                                         sAppTitle = sAppTitle & " data-Sch='" & drSch("ScheduleCode") & "'"
                                                         If drnote.Count > 1 Then
                                                             sAppTitle = sAppTitle & " data-mode='AS'"
@@ -604,7 +604,7 @@ Partial Public Class AjaxRequest
                                                             sAppTitle = sAppTitle & " data-mode='S'"
                                                         End If
 
-                                                        sAppTitle = sAppTitle & " id='divSlot" & SelectedDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & dtHoli.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture) & (nPosition + 749) & "" & nSlotshead & "'"
+                                                        sAppTitle = sAppTitle & " id='divSlot" & SelectedDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & dtSlotTime.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture) & (nPosition + 749) & "" & nSlotshead & "'"
                                                         sAppTitle = sAppTitle & " data-app='" & drConAppoint("ApBk_SLNO") & "'"
                                                         sAppTitle = sAppTitle & " data-tooltip='" & drConAppoint("ApBk_SLNO") & "'"
                                                         sAppTitle = sAppTitle & " data-Lh='" & drConAppoint("ApBk_LocalHospitalCode") & "'"
@@ -625,7 +625,7 @@ Partial Public Class AjaxRequest
                                                             End If
 
                                                         End If
-                                                        sAppTitle = sAppTitle & " title='" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & " - " & HttpUtility.HtmlAttributeEncode(StrConv(drConAppoint("ApBk_PtName") & "", VbStrConv.ProperCase))
+                                                        sAppTitle = sAppTitle & " title='" & dtSlotTime.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & " - " & HttpUtility.HtmlAttributeEncode(StrConv(drConAppoint("ApBk_PtName") & "", VbStrConv.ProperCase))
                                                         If IsDBNull(drConAppoint("NSC_Alias")) = False Then
                                                             sAppTitle = sAppTitle & " |[NS- " & HttpUtility.HtmlAttributeEncode(drConAppoint("NSC_Alias").ToString()) & "]"
                                                         End If
@@ -688,9 +688,9 @@ Partial Public Class AjaxRequest
                                                                 End If
                                                             End If
                                                             If TimeFormatCAS.Equals("24") Then
-                                                                sStatusVis = sStatusVis & "<span class='AppTime'>" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "</span> - "
+                                                                sStatusVis = sStatusVis & "<span class='AppTime'>" & dtSlotTime.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "</span> - "
                                                             Else
-                                                                sStatusVis = sStatusVis & "<span class='AppTime'>" & dtHoli.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & "</span> - "
+                                                                sStatusVis = sStatusVis & "<span class='AppTime'>" & dtSlotTime.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & "</span> - "
                                                             End If
 
                                                             sStatusVis = sStatusVis & HttpUtility.HtmlEncode(StrConv(drConAppoint("ApBk_PtName"), VbStrConv.ProperCase))
@@ -715,7 +715,7 @@ Partial Public Class AjaxRequest
                                                             If drConAppoint("ApBk_AppArrivalMark") = "N" Then
                                                                 Dim dDtmArrival As Date
 
-                                                                If objuserrights.Edit AndAlso Date.TryParseExact(SelectedDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & " " & dtHoli.ToString("HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.AdjustToUniversal, dDtmArrival) Then
+                                                                If objuserrights.Edit AndAlso Date.TryParseExact(SelectedDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & " " & dtSlotTime.ToString("HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.AdjustToUniversal, dDtmArrival) Then
                                                                     If dDtmArrival >= Date.Now.AddDays(nGraceTimeDt1) Then
                                                                         sSlotClass = sSlotClass & " EditEvent"
                                                                     End If
@@ -746,10 +746,10 @@ Partial Public Class AjaxRequest
                                         Else
                                             sAppTitle = "data-date='" & drSch("datestring") & "'"
                                             sAppTitle = sAppTitle & " data-doc='" & drSch("DocCode") & "'"
-                                            sAppTitle = sAppTitle & " data-slot='" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "'"
+                                            sAppTitle = sAppTitle & " data-slot='" & dtSlotTime.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "'"
                                             sAppTitle = sAppTitle & " data-Sch='" & drSch("ScheduleCode") & "'"
                                             sAppTitle = sAppTitle & " data-mode='F'"
-                                            sAppTitle = sAppTitle & " id='divSlot" & SelectedDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & dtHoli.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture) & nPosition & "" & nSlotshead & "'"
+                                            sAppTitle = sAppTitle & " id='divSlot" & SelectedDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & dtSlotTime.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture) & nPosition & "" & nSlotshead & "'"
                                             sAppTitle = sAppTitle & " data-token='" & nPosition & "'"
                                             sAppTitle = sAppTitle & " data-serialno='" & nPositionCount & "'"
                                             If IsDBNull(drSch("OPDC_CODE")) = False Then
@@ -759,7 +759,7 @@ Partial Public Class AjaxRequest
                                             sSlotClass = "AppNewSlot gray WCPer "
 
                                             Dim dDtmArrival As Date
-                                            If objuserrights.Add AndAlso Date.TryParseExact(SelectedDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & " " & dtHoli.ToString("HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.AdjustToUniversal, dDtmArrival) Then
+                                            If objuserrights.Add AndAlso Date.TryParseExact(SelectedDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & " " & dtSlotTime.ToString("HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.AdjustToUniversal, dDtmArrival) Then
                                                 If dDtmArrival >= Date.Now.AddDays(nGraceTimeDt1) Then
                                                     sSlotClass = sSlotClass & " NewEvent"
                                                     If objNewregistrationrights.Add = True Then
@@ -773,9 +773,9 @@ Partial Public Class AjaxRequest
                                             sbHTML.AppendLine("<div class='" & sSlotClass & "'  " & sAppTitle & ">")
                                             sbHTML.AppendLine("<span class='spnSerialno' style='color:#DCD2D2;'>" & nPositionCount & "</span>")
                                             If TimeFormatCAS.Equals("24") Then
-                                                sbHTML.AppendLine("<span>" & dtHoli.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "</span>")
+                                                sbHTML.AppendLine("<span>" & dtSlotTime.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) & "</span>")
                                             Else
-                                                sbHTML.AppendLine("<span>" & dtHoli.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & "</span>")
+                                                sbHTML.AppendLine("<span>" & dtSlotTime.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & "</span>")
                                             End If
 
                                             If IsDBNull(drSch("OPShort")) = False Then
@@ -798,7 +798,7 @@ Partial Public Class AjaxRequest
                                 End If
                                 If nAppCount = 0 Then nAppCount = 1
 
-                                dtHoli = dtHoli.AddMinutes(drSch("SlotDuation") * nAppCount)
+                                dtSlotTime = dtSlotTime.AddMinutes(drSch("SlotDuation") * nAppCount)
                             End While
 
                             sbHTML.AppendLine("<div class='WCPer' style='height: 10px;float: left;background-color: gray;width: 100%;'>&nbsp;</div>")

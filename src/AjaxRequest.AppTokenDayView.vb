@@ -33,7 +33,7 @@ Partial Public Class AjaxRequest
         Dim dtHoliday As New DataTable
         Dim dDate As Date
         Dim dateForCAS As Date
-        Dim leaveDate As Date
+        Dim holidayDate As Date
         Dim tokenstart As Date
         Dim dtCurrent As Date
         Dim dtTocurrent As Date
@@ -59,7 +59,7 @@ Partial Public Class AjaxRequest
         Dim sDesc As String = ""
         Dim bDoctorHasLeave As Boolean = False
         Dim sDocRemarks As String = ""
-        Dim sleavetill As String = ""
+        Dim sHolidayDate As String = ""
         Dim tokenstartingtime As Long = 0
         Dim tokenendingtime As Long = 0
         Dim tempSession As String = ""
@@ -68,11 +68,11 @@ Partial Public Class AjaxRequest
         Dim tokenAppClass As String = ""
         Dim userrightforappentry As New UserRightsDto
         Dim ObjUserProfile As New UserProfileBLL
-        Dim UserrightforSchedule As New UserRightsDto
+        Dim UserrightforSlotBlocking As New UserRightsDto
         Dim UserrightforRegistration As New UserRightsDto
         Dim Userrightforvisitentry As New UserRightsDto
-        Dim tmepNoofTokens As Integer = 0
-        Dim IsTeleConsultationON As Integer = 0
+        Dim nColumnsOnPage As Integer = 0
+        Dim IsApproxDurationON As Integer = 0
         Dim GraceTimeforEditAppCAS As Integer = 0
         Dim sUserCode As String = ""
         Dim sMenuCode As String = ""
@@ -103,7 +103,7 @@ Partial Public Class AjaxRequest
             Dim scheduleEndingTimeCAS As String
 
             userrightforappentry = ObjUserProfile.GetUserRights(Session("UserCode"), "WP", "APPOINTMENT ENTRY", Hospital)
-            UserrightforSchedule = ObjUserProfile.GetUserRights(Session("UserCode"), "WP", "APPOINTMENT SLOT BLOCKING", Hospital)
+            UserrightforSlotBlocking = ObjUserProfile.GetUserRights(Session("UserCode"), "WP", "APPOINTMENT SLOT BLOCKING", Hospital)
             UserrightforRegistration = ObjUserProfile.GetUserRights(Session("UserCode"), "WP", "NEW REGISTRATION", Hospital)
             Userrightforvisitentry = ObjUserProfile.GetUserRights(Session("UserCode"), "WP", "VISIT ENTRY", Hospital)
 
@@ -126,11 +126,11 @@ Partial Public Class AjaxRequest
             dtAppBlock = objAppBlock.GetAppSlotBlockingForDoctor(Hospital, sDoctors, dDate, dDate)
             dt = objApp.GetAppointmentAsDt(sDoctors, dDate, dDate, Session("HoCode"))
             dtReason = objApp.GetNonConsultingDays(sDoctors, Hospital)
-            tmepNoofTokens = 0
+            nColumnsOnPage = 0
 
             ' Approximate times are shown only when this setting is exactly 1.
-            IsTeleConsultationON = System.Configuration.ConfigurationManager.AppSettings("ShowApproximateDurationInCAS")
-            If IsNothing(IsTeleConsultationON) Then IsTeleConsultationON = 0
+            IsApproxDurationON = System.Configuration.ConfigurationManager.AppSettings("ShowApproximateDurationInCAS")
+            If IsNothing(IsApproxDurationON) Then IsApproxDurationON = 0
             dtDocs = objDoctorBLL.GetDoctorHaveAppCession(sDoctors)
             dtDoctorLeave = objApp.GetDoctorsLeaveFortheDay(sDoctors, dDate, Session("HoCode"))
             ' The total counts only the doctors who consult on this date. Column widths and the
@@ -145,9 +145,9 @@ Partial Public Class AjaxRequest
             ' on the date alone. This matches dDate, which is a date at midnight.
             If Not IsNothing(dtHoliday) AndAlso dtHoliday.Rows.Count > 0 Then
                 For Each dr As DataRow In dtHoliday.Rows
-                    sleavetill = objGen.GetDateString(dr("HOD_DATE"), "dd/MM/yyyy")
-                    objGen.ConvertToDate(sleavetill, leaveDate, "dd/MM/yyyy")
-                    If DateTime.Compare(dDate, leaveDate) = 0 Then
+                    sHolidayDate = objGen.GetDateString(dr("HOD_DATE"), "dd/MM/yyyy")
+                    objGen.ConvertToDate(sHolidayDate, holidayDate, "dd/MM/yyyy")
+                    If DateTime.Compare(dDate, holidayDate) = 0 Then
                         bIsHoliday = True
                         sDesc = If(Not IsDBNull(dr("HOC_DESC")), dr("HOC_DESC"), "")
                         Exit For
@@ -177,7 +177,7 @@ Partial Public Class AjaxRequest
                         ' 1. nCurrentPage is zero-based, so page 1 with 7 per page shows doctors 8
                         ' to 14.
                         If nDoctorCount >= (nCurrentPage * nTokenDisplayCount) + 1 And nDoctorCount < (nCurrentPage * nTokenDisplayCount) + 1 + nTokenDisplayCount Then
-                            tmepNoofTokens = IIf((nTotalDoctorCount < nTokenDisplayCount), nTotalDoctorCount, nTokenDisplayCount)
+                            nColumnsOnPage = IIf((nTotalDoctorCount < nTokenDisplayCount), nTotalDoctorCount, nTokenDisplayCount)
                             ' With fewer doctors than columns the width is shared among the
                             ' doctors. For example, 3 doctors with 7 columns gives 33% each, while
                             ' 10 doctors gives 14%.
@@ -259,7 +259,7 @@ Partial Public Class AjaxRequest
                                                 tokenAppClass = tokenAppClass + " style='height:" & (nTokenHeight * nTokenTotalHeight) & "px;text-align:center;white-space: normal;word-break: break-word;'"
                                                 Dim UnBlockRightAndDate As String
                                                 UnBlockRightAndDate = "appblock WCPer "
-                                                If UserrightforSchedule.Delete Then
+                                                If UserrightforSlotBlocking.Delete Then
                                                     ' Unblocking needs the delete right on slot blocking
                                                     ' and a date inside the grace window.
                                                     If DateTime.Compare(dDate, DateTime.Today.AddDays(GraceTimeforEditAppCAS)) >= 0 Then
@@ -318,7 +318,7 @@ Partial Public Class AjaxRequest
                                                 ' lands inside the tooltip text.
                                                 sDesc = tokenAppClass + " title='" & nTokenStartingPoint & " - " & HttpUtility.HtmlEncode(filteredRow(0)("ApBk_PtNo").ToString()) & " - " & HttpUtility.HtmlEncode(StrConv((filteredRow(0)("ApBk_PtName") & ""), vbProperCase))
                                                 sDesc = sDesc + " " + HttpUtility.HtmlEncode(StrConv(filteredRow(0)("APBK_PTADDRESS").ToString(), vbProperCase)) + ""
-                                                If IsTeleConsultationON = 1 Then
+                                                If IsApproxDurationON = 1 Then
                                                     Dim sessionAvgConsultingTime As Integer = 0
                                                     Dim SessionstartingTime As String = ""
                                                     If Not IsDBNull(drSession("SSN_DURATION")) Then
@@ -428,7 +428,7 @@ Partial Public Class AjaxRequest
                                                 If nDisplayCount < 4 Then
                                                     sbArrival = sbArrival & "<span class='ApAddress'>, " & HttpUtility.HtmlEncode(StrConv(filteredRow(0)("APBK_PTADDRESS").ToString(), vbProperCase)) & "</span>"
                                                 End If
-                                                If IsTeleConsultationON = 1 Then
+                                                If IsApproxDurationON = 1 Then
                                                     Dim sessionAvgConsultingTime As Integer = 0
                                                     Dim SessionstartingTime As String = ""
                                                     If Not IsDBNull(drSession("SSN_DURATION")) Then
@@ -481,7 +481,7 @@ Partial Public Class AjaxRequest
 
                                                 End If
 
-                                                If IsTeleConsultationON = 1 Then
+                                                If IsApproxDurationON = 1 Then
                                                     Dim sessionAvgConsultingTime As Integer = 0
                                                     Dim SessionstartingTime As String = ""
                                                     If Not IsDBNull(drSession("SSN_DURATION")) Then
@@ -564,7 +564,7 @@ Partial Public Class AjaxRequest
                                                     End If
                                                 End If
 
-                                                If IsTeleConsultationON = 1 Then
+                                                If IsApproxDurationON = 1 Then
                                                     Dim sessionAvgConsultingTime As Integer = 0
                                                     Dim SessionstartingTime As String = ""
                                                     If Not IsDBNull(drSession("SSN_DURATION")) Then

@@ -43,7 +43,7 @@ Partial Class AjaxRequest
         Dim objAppBlkBLL As AppBlockBLL
         Dim dtAppBlocking As DataTable
         Dim dtNonConsultingDays As DataTable
-        Dim dtLeaveDates As DataTable
+        Dim dtHospitalHolidays As DataTable
         Dim dtTokenSettings As New DataTable
         Dim nDays As Integer = 6 ' Number of days to be displayed
         Dim lstDoctors As List(Of DoctorDto)
@@ -55,7 +55,7 @@ Partial Class AjaxRequest
         Dim sAppData As String = ""
         Dim nTotalSession As Integer = 0
         Dim nAppRowSpan As Integer
-        Dim nHourHeight As Integer = 25
+        Dim nTokenHeight As Integer = 25
         Dim nCurrentHour As Long = 0
         Dim nRowSpan As Long = 0
         Dim sAppContent As String = ""
@@ -65,12 +65,12 @@ Partial Class AjaxRequest
         Dim sAppText As String = ""
         Dim nPCount As Integer = 0
         Dim bLeaveavailable As Boolean = False
-        Dim bLeaveHavingdoc As Boolean = False
+        Dim bHospHoliday As Boolean = False
         Dim sLeaveText As String = ""
         Dim sAppNo As String = ""
         Dim objRightsBLL As UserProfileBLL
         Dim objEdit As New Cylaza.Mediware.CAS.Core.UserRightsDto
-        Dim objAppAdd As New Cylaza.Mediware.CAS.Core.UserRightsDto()
+        Dim objSlotBlock As New Cylaza.Mediware.CAS.Core.UserRightsDto()
         Dim objRegClk As New Cylaza.Mediware.CAS.Core.UserRightsDto()
         Dim objVisitEntryClk As New Cylaza.Mediware.CAS.Core.UserRightsDto()
         Dim nDocApCounter As Integer = 0
@@ -78,18 +78,18 @@ Partial Class AjaxRequest
         Dim nGrace As Integer
 
         Dim nDocId As Integer = 0
-        Dim nAppart As Integer = 0
+        Dim nGraceConfig As Integer = 0
 
-        nAppart = ConfigurationManager.AppSettings("AppointmentGraceTimeforCAS")
-        If IsNothing(nAppart) Then nAppart = 0
-        If nAppart < 0 Then nAppart = 0
-        nGrace = nAppart
+        nGraceConfig = ConfigurationManager.AppSettings("AppointmentGraceTimeforCAS")
+        If IsNothing(nGraceConfig) Then nGraceConfig = 0
+        If nGraceConfig < 0 Then nGraceConfig = 0
+        nGrace = nGraceConfig
 
         Try
             objEdit = New UserRightsDto()
             objRightsBLL = New UserProfileBLL()
             objEdit = objRightsBLL.GetUserRights(Session("UserCode"), "WP", "APPOINTMENT ENTRY", Hospital)
-            objAppAdd = objRightsBLL.GetUserRights(Session("UserCode"), "WP", "APPOINTMENT SLOT BLOCKING", Hospital)
+            objSlotBlock = objRightsBLL.GetUserRights(Session("UserCode"), "WP", "APPOINTMENT SLOT BLOCKING", Hospital)
             objRegClk = objRightsBLL.GetUserRights(Session("UserCode"), "WP", "NEW REGISTRATION", Hospital)
             objVisitEntryClk = objRightsBLL.GetUserRights(Session("UserCode"), "WP", "VISIT ENTRY", Hospital)
             Dim CancelVisit As Boolean = False
@@ -121,7 +121,7 @@ Partial Class AjaxRequest
 
             Dim Blocktext As String = ""
 
-            dtLeaveDates = objAppointmentBLL.GetHospitalHolidays(Hospital)
+            dtHospitalHolidays = objAppointmentBLL.GetHospitalHolidays(Hospital)
             dtNonConsultingDays = objAppointmentBLL.GetNonConsultingDays(sDoctors, Hospital)
             dtTokenSettings = objAppointmentBLL.GetDocTokenSettings(sDoctors, Hospital, "")
 
@@ -133,28 +133,28 @@ Partial Class AjaxRequest
             sContent.Append("<div style='width:100%; overflow:auto'>")
 
             Dim bAvailable As Boolean = False
-            Dim dtAppData As DataTable
+            Dim dtDoctorLeave As DataTable
             For nDCount As Integer = 0 To nDays
                 nTotalSession = 1
                 bDocConsult = False
-                dtAppData = New AppointmentBLL().GetDoctorsLeaveFortheDay(sDoctors, dCurrDate.AddDays(nDCount), Session("HoCode"))
+                dtDoctorLeave = New AppointmentBLL().GetDoctorsLeaveFortheDay(sDoctors, dCurrDate.AddDays(nDCount), Session("HoCode"))
 
                 sContent.Append("<div class='divDocOuter' style='width:" & Int(100 / (nDays + 1)) & "%'>")
                 sContent.AppendLine("<div  class='DoctorHead'>" & dCurrDate.AddDays(nDCount).ToString("dddd, dd MMM yyyy", CultureInfo.InvariantCulture) & "</div>")
 
-                If Not IsNothing(dtLeaveDates) Then
-                    If dtLeaveDates.Rows.Count > 0 Then
-                        Dim dr As DataRow() = dtLeaveDates.Select("[HOD_DATE]='" & dCurrDate.AddDays(nDCount) & "'")
+                If Not IsNothing(dtHospitalHolidays) Then
+                    If dtHospitalHolidays.Rows.Count > 0 Then
+                        Dim dr As DataRow() = dtHospitalHolidays.Select("[HOD_DATE]='" & dCurrDate.AddDays(nDCount) & "'")
                         If dr.Count > 0 Then
-                            bLeaveHavingdoc = True
+                            bHospHoliday = True
                             sLeaveText = If(Not IsDBNull(dr(0)("HOC_DESC")), dr(0)("HOC_DESC"), "")
                         Else
-                            bLeaveHavingdoc = False
+                            bHospHoliday = False
                         End If
                     End If
                 End If
 
-                If bLeaveHavingdoc = True Then
+                If bHospHoliday = True Then
                     sContent.AppendLine("    <div class='DocDiv' style='text-align: center;background-color: rgba(235, 235, 235, 0.62); width:87%;' id='Doc01Div'>")
                     sContent.AppendLine(" <div style='background-color: #CA0505;color: #FFF;padding: 12px;border-radius: 6px;margin-top: 10px;margin-left: 10px;font-size: 1.4em;padding-left: 7px;'> Hospital Holiday </div>")
                     sContent.AppendLine(" <div style='background-color: #F8AC00; color:white;padding: 3px;border-radius: 6px;margin-top: 10px;margin-left: 10px;font-size: 1.4em;'> " & HttpUtility.HtmlEncode(sLeaveText) & " </div>")
@@ -175,8 +175,8 @@ Partial Class AjaxRequest
                             nPCount = 0
                             sContent.AppendLine("<div class='WCPer green' style='float:left;' title='" & HttpUtility.HtmlEncode(dr("CSC_DESC") & "") & "'>" & HttpUtility.HtmlEncode(dr("CSC_DESC") & "") & "</div>")
                             nTotalSession = 1
-                            If dtAppData.Rows.Count > 0 Then
-                                Dim dr1 As DataRow() = dtAppData.Select("[DO_CODE]='" & sDoctors & "' AND [CS_CODE]='" & dr("CS_CODE") & "'")
+                            If dtDoctorLeave.Rows.Count > 0 Then
+                                Dim dr1 As DataRow() = dtDoctorLeave.Select("[DO_CODE]='" & sDoctors & "' AND [CS_CODE]='" & dr("CS_CODE") & "'")
                                 If dr1.Count > 0 Then
                                     bLeaveavailable = True
                                     sLeaveText = dr1(0)("DOC_REMARKS").ToString
@@ -215,11 +215,11 @@ Partial Class AjaxRequest
                                             sAppBlkContent = sAppBlkContent & " data-totoken='" & Val(drAppBlkData(0)("APN_TOTOKEN") & "") & "'"
                                             sAppBlkContent = sAppBlkContent & " data-session='" & dr("cs_code") & "'"
 
-                                            sAppBlkContent = sAppBlkContent & " style='height:" & (nHourHeight * nAppRowSpan) & "px;text-align:center;white-space: normal;word-break: break-word;'"
+                                            sAppBlkContent = sAppBlkContent & " style='height:" & (nTokenHeight * nAppRowSpan) & "px;text-align:center;white-space: normal;word-break: break-word;'"
 
                                             Blocktext = "appblock WCPer "
 
-                                            If objAppAdd.Delete = True Then
+                                            If objSlotBlock.Delete = True Then
                                                 If dCurrDate.AddDays(nDCount) >= Date.Today.AddDays(nGrace) Then
                                                     Blocktext = Blocktext + " UnBlockEvent"
                                                 End If

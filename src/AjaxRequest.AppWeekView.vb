@@ -36,20 +36,20 @@ Partial Public Class AjaxRequest
             Dim blnleave As Boolean = False
             Dim blnHoliday As Boolean = False
             Dim doc_rmks As String = ""
-            Dim maxSlot As Integer = 25
+            Dim nSlotHeight As Integer = 25
             Dim nSlot As Integer = 0
-            Dim ldst As Double
-            Dim leddt As Long = 0
-            Dim leSt As Integer
-            Dim ldst_dt As String = ""
-            Dim ldst_dtMn As Long = 0
-            Dim sapp_title As String = ""
-            Dim AppCome As String = ""
+            Dim nSlotTime As Double
+            Dim nPrevStandBySlNo As Long = 0
+            Dim nSpanMinutes As Integer
+            Dim sSlotAttributes As String = ""
+            Dim nPrevAppSlNo As Long = 0
+            Dim sSlotClass As String = ""
+            Dim sStatusHtml As String = ""
             Dim SlotNo As Integer
 
             Dim urAppEntry As New UserRightsDto
             Dim UsProfBLL As New UserProfileBLL
-            Dim uractapp As New UserRightsDto
+            Dim urNewRegistration As New UserRightsDto
 
             Dim uractSlot As New UserRightsDto
 
@@ -66,14 +66,14 @@ Partial Public Class AjaxRequest
             Try
                 urAppEntry = UsProfBLL.GetUserRights(Session("UserCode"), "WP", "APPOINTMENT ENTRY", Hospital)
                 uractSlot = UsProfBLL.GetUserRights(Session("UserCode"), "WP", "APPOINTMENT SLOT BLOCKING", Hospital)
-                uractapp = UsProfBLL.GetUserRights(Session("UserCode"), "WP", "NEW REGISTRATION", Hospital)
+                urNewRegistration = UsProfBLL.GetUserRights(Session("UserCode"), "WP", "NEW REGISTRATION", Hospital)
                 Dim urVisitEntry As New UserRightsDto
                 urVisitEntry = UsProfBLL.GetUserRights(Session("UserCode"), "WP", "VISIT ENTRY", Hospital)
-                Dim istVisitEdit As Boolean = False
+                Dim bCancelVisit As Boolean = False
 
                 Dim nCnt As Integer = New LabResultBLL().GetUserRightsCount(Hospital, Session("UserCode"), Session("UserName"), "OP", "S", "ALLOW_CANCEL_VISIT")
                 If nCnt > 0 Then
-                    istVisitEdit = True
+                    bCancelVisit = True
                 End If
 
                 If sDate = "" Then
@@ -90,7 +90,7 @@ Partial Public Class AjaxRequest
                 Dim cl As New AppointmentBLL
                 Dim sParms() As String = cl.getHospitalTimeFormatType()
                 Dim st_standbyCAs As String = sParms(2)
-                Dim stbalow As String = "Y"
+                Dim sAllowStandBy As String = "Y"
 
                 dtHospitalHoliday = New AppointmentBLL().GetHospitalHolidays(Hospital)
                 dtschedl = SCHBLL.GetScheduleForDoctor(sDoctors, DateTime_Start, DateTime_Start.AddDays(app_days), Hospital)
@@ -102,12 +102,12 @@ Partial Public Class AjaxRequest
                 For vn_days = 0 To app_days
                     sbHtml.Append("<div class='divDocOuter' style='width:" & Int(100 / (app_days + 1)) & "%'>")
                     sbHtml.AppendLine("<div  class='DoctorHead'>" & DateTime_Start.AddDays(vn_days).ToString("dddd, dd MMM yyyy", CultureInfo.InvariantCulture) & "</div>")
-                    Dim SchRow As DataRow()
+                    Dim drHoliday As DataRow()
                     If IsNothing(dtHospitalHoliday) = False AndAlso dtHospitalHoliday.Rows.Count > 0 Then
-                        SchRow = dtHospitalHoliday.Select("[HOD_DATE]='" & DateTime_Start.AddDays(vn_days) & "'")
-                        If SchRow.Count > 0 Then
+                        drHoliday = dtHospitalHoliday.Select("[HOD_DATE]='" & DateTime_Start.AddDays(vn_days) & "'")
+                        If drHoliday.Count > 0 Then
                             blnHoliday = True
-                            hoc_desc = If(Not IsDBNull(SchRow(0)("HOC_DESC")), SchRow(0)("HOC_DESC"), "")
+                            hoc_desc = If(Not IsDBNull(drHoliday(0)("HOC_DESC")), drHoliday(0)("HOC_DESC"), "")
                         Else
                             blnHoliday = False
                         End If
@@ -132,18 +132,18 @@ Partial Public Class AjaxRequest
                             blnAppFound = True
 
                             Dim dt_dr As DataTable = New AppointmentBLL().GetDrStandByappParam(sDoctors, Session("HoCode"))
-                            Dim Gen_show As String = "Y"
+                            Dim sShowStandByApp As String = "Y"
                             If dt_dr.Rows.Count > 0 AndAlso IsDBNull(dt_dr.Rows(0)("DOC_SHOWSTANDBYAPP")) = False Then
-                                Gen_show = dt_dr.Rows(0)("DOC_SHOWSTANDBYAPP").ToString
+                                sShowStandByApp = dt_dr.Rows(0)("DOC_SHOWSTANDBYAPP").ToString
                             End If
                             If st_standbyCAs = "Y" Then
-                                If Gen_show = "Y" Then
-                                    stbalow = "Y"
+                                If sShowStandByApp = "Y" Then
+                                    sAllowStandBy = "Y"
                                 Else
-                                    stbalow = "N"
+                                    sAllowStandBy = "N"
                                 End If
                             Else
-                                stbalow = "N"
+                                sAllowStandBy = "N"
                             End If
 
 
@@ -156,8 +156,8 @@ Partial Public Class AjaxRequest
 
                             Dim strSQL As String
                             Do While sDtfrom <= row("ToTime")
-                                ldst = Val(sDtfrom.ToString("HHmm", CultureInfo.InvariantCulture))
-                                strSQL = "[DO_CODE]='" & Replace(sDoctors, "'", "''") & "' AND " & ldst & " >= [ST_TIME] AND " & ldst & "<=[EN_TIME] "
+                                nSlotTime = Val(sDtfrom.ToString("HHmm", CultureInfo.InvariantCulture))
+                                strSQL = "[DO_CODE]='" & Replace(sDoctors, "'", "''") & "' AND " & nSlotTime & " >= [ST_TIME] AND " & nSlotTime & "<=[EN_TIME] "
 
                                 If dtLeave.Rows.Count > 0 Then
                                     Dim SchLeaveRow As DataRow()
@@ -165,14 +165,14 @@ Partial Public Class AjaxRequest
                                     If SchLeaveRow.Count > 0 Then
                                         blnleave = True
                                         doc_rmks = SchLeaveRow(0)("DOC_REMARKS").ToString
-                                        leSt = DateDiff(DateInterval.Minute, SchLeaveRow(0)("CSN_STIME"), SchLeaveRow(0)("CSN_ETIME"))
-                                        nSlot = (leSt / row("SlotDuation")) + 1
+                                        nSpanMinutes = DateDiff(DateInterval.Minute, SchLeaveRow(0)("CSN_STIME"), SchLeaveRow(0)("CSN_ETIME"))
+                                        nSlot = (nSpanMinutes / row("SlotDuation")) + 1
                                     End If
                                 End If
                                 If blnleave = True Then
                                     Dim sapp As String = ""
                                     If nSlot > 1 Then
-                                        sapp = " style='height:" & (maxSlot * nSlot) - 2 & "px;width: 98%;color:black;font-weight:bold;'"
+                                        sapp = " style='height:" & (nSlotHeight * nSlot) - 2 & "px;width: 98%;color:black;font-weight:bold;'"
                                     End If
                                     sbHtml.AppendLine("<div class='leavediv WCPer' " & sapp & " >Doctor on Leave</div>")
                                     blnleave = False
@@ -186,59 +186,59 @@ Partial Public Class AjaxRequest
                                     Dim rowBlock As DataRow()
                                     rowBlock = dtAbt.Select(strAppSql)
                                     If rowBlock.Count > 0 Then
-                                        Dim cols As String = ""
-                                        leSt = DateDiff(DateInterval.Minute, rowBlock(0)("AB_AppFrom"), rowBlock(0)("AB_AppTo"))
-                                        nSlot = (leSt / row("SlotDuation")) + 1
-                                        ldst_dt = " data-date='" & row("datestring") & "'"
-                                        ldst_dt = ldst_dt & " data-doc='" & row("DocCode") & "'"
-                                        ldst_dt = ldst_dt & " data-slot='" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & "'"
-                                        ldst_dt = ldst_dt & " data-Sch='" & row("ScheduleCode") & "'"
-                                        ldst_dt = ldst_dt & " data-mode='B'"
-                                        ldst_dt = ldst_dt & " data-app='" & rowBlock(0)("APBLK_NO") & "'"
-                                        ldst_dt = ldst_dt & " id='divSlot" & DateTime_Start.AddDays(vn_days).ToString("yyyyMMdd", CultureInfo.InvariantCulture) & sDtfrom.ToString("HHmm", CultureInfo.InvariantCulture) & token & vn_days & "'"
-                                        ldst_dt = ldst_dt & " data-token='" & token & "'"
-                                        ldst_dt = ldst_dt & " data-serialno='" & SlotNo & "'"
+                                        Dim sBlockClass As String = ""
+                                        nSpanMinutes = DateDiff(DateInterval.Minute, rowBlock(0)("AB_AppFrom"), rowBlock(0)("AB_AppTo"))
+                                        nSlot = (nSpanMinutes / row("SlotDuation")) + 1
+                                        sSlotAttributes = " data-date='" & row("datestring") & "'"
+                                        sSlotAttributes = sSlotAttributes & " data-doc='" & row("DocCode") & "'"
+                                        sSlotAttributes = sSlotAttributes & " data-slot='" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & "'"
+                                        sSlotAttributes = sSlotAttributes & " data-Sch='" & row("ScheduleCode") & "'"
+                                        sSlotAttributes = sSlotAttributes & " data-mode='B'"
+                                        sSlotAttributes = sSlotAttributes & " data-app='" & rowBlock(0)("APBLK_NO") & "'"
+                                        sSlotAttributes = sSlotAttributes & " id='divSlot" & DateTime_Start.AddDays(vn_days).ToString("yyyyMMdd", CultureInfo.InvariantCulture) & sDtfrom.ToString("HHmm", CultureInfo.InvariantCulture) & token & vn_days & "'"
+                                        sSlotAttributes = sSlotAttributes & " data-token='" & token & "'"
+                                        sSlotAttributes = sSlotAttributes & " data-serialno='" & SlotNo & "'"
 
-                                        ldst_dt = ldst_dt & " title='" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & " - " & HttpUtility.HtmlEncode(rowBlock(0)("AB_BlockRemarks").ToString()) & "'"
+                                        sSlotAttributes = sSlotAttributes & " title='" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & " - " & HttpUtility.HtmlEncode(rowBlock(0)("AB_BlockRemarks").ToString()) & "'"
                                         If nSlot > 1 Then
-                                            ldst_dt = ldst_dt & " style='height:" & (maxSlot * nSlot) - 2 & "px;'"
+                                            sSlotAttributes = sSlotAttributes & " style='height:" & (nSlotHeight * nSlot) - 2 & "px;'"
                                         End If
-                                        cols = "appblock WCPer "
+                                        sBlockClass = "appblock WCPer "
 
-                                        Dim dt_acntCancel_GraPer As Date
+                                        Dim dBlockEnd As Date
                                         If uractSlot.Delete = True Then
-                                            If Date.TryParseExact(DateTime_Start.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & " " & CDate(rowBlock(0)("AB_AppTo")).ToString("HH:mm:ss", CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, dt_acntCancel_GraPer) Then
-                                                dt_acntCancel_GraPer = dt_acntCancel_GraPer.AddMinutes(row("SlotDuation"))
-                                                Dim date_addIteration As DateTime = dt_acntCancel_GraPer.AddDays(vn_days)
+                                            If Date.TryParseExact(DateTime_Start.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & " " & CDate(rowBlock(0)("AB_AppTo")).ToString("HH:mm:ss", CultureInfo.InvariantCulture), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, dBlockEnd) Then
+                                                dBlockEnd = dBlockEnd.AddMinutes(row("SlotDuation"))
+                                                Dim date_addIteration As DateTime = dBlockEnd.AddDays(vn_days)
                                                 If Date.Compare(date_addIteration, Date.Now.AddDays(nGracePeriod)) > 0 Then
-                                                    cols = cols & " UnBlockEvent"
+                                                    sBlockClass = sBlockClass & " UnBlockEvent"
                                                 End If
                                             End If
                                         End If
 
                                         If TimeFormatCAS.Equals("24") Then
-                                            sbHtml.AppendLine("<div " & ldst_dt & " class='" & cols & "'><span class='AppTime'>" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & "</span> - " & HttpUtility.HtmlEncode(rowBlock(0)("AB_BlockRemarks").ToString()) & "</div>")
+                                            sbHtml.AppendLine("<div " & sSlotAttributes & " class='" & sBlockClass & "'><span class='AppTime'>" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & "</span> - " & HttpUtility.HtmlEncode(rowBlock(0)("AB_BlockRemarks").ToString()) & "</div>")
                                         Else
-                                            sbHtml.AppendLine("<div " & ldst_dt & " class='" & cols & "'><span class='AppTime'>" & sDtfrom.ToString("hh:mm tt", CultureInfo.InvariantCulture) & "</span> - " & HttpUtility.HtmlEncode(rowBlock(0)("AB_BlockRemarks").ToString()) & "</div>")
+                                            sbHtml.AppendLine("<div " & sSlotAttributes & " class='" & sBlockClass & "'><span class='AppTime'>" & sDtfrom.ToString("hh:mm tt", CultureInfo.InvariantCulture) & "</span> - " & HttpUtility.HtmlEncode(rowBlock(0)("AB_BlockRemarks").ToString()) & "</div>")
                                         End If
 
                                         If nSlot > 1 Then
                                             token = token + nSlot - 1
                                         End If
                                         SlotNo = SlotNo + nSlot
-                                        ldst_dt = ""
+                                        sSlotAttributes = ""
                                     ElseIf sDtfrom >= row("BreakStartTime") And sDtfrom < row("BreakEndTime") Then
-                                        leSt = DateDiff(DateInterval.Minute, row("BreakStartTime"), row("BreakEndTime"))
-                                        nSlot = leSt / row("SlotDuation")
+                                        nSpanMinutes = DateDiff(DateInterval.Minute, row("BreakStartTime"), row("BreakEndTime"))
+                                        nSlot = nSpanMinutes / row("SlotDuation")
                                         If nSlot > 1 Then
                                             token = token + nSlot - 1
                                         End If
-                                        ldst_dt = ""
+                                        sSlotAttributes = ""
 
                                         If TimeFormatCAS.Equals("24") Then
-                                            sbHtml.AppendLine("<div class='blue WCPer' " & ldst_dt & ">" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & " - Break</div>")
+                                            sbHtml.AppendLine("<div class='blue WCPer' " & sSlotAttributes & ">" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & " - Break</div>")
                                         Else
-                                            sbHtml.AppendLine("<div class='blue WCPer' " & ldst_dt & ">" & sDtfrom.ToString("hh:mm tt", CultureInfo.InvariantCulture) & " - Break</div>")
+                                            sbHtml.AppendLine("<div class='blue WCPer' " & sSlotAttributes & ">" & sDtfrom.ToString("hh:mm tt", CultureInfo.InvariantCulture) & " - Break</div>")
                                         End If
 
                                     Else
@@ -250,39 +250,38 @@ Partial Public Class AjaxRequest
                                         Dim rowAppointment As DataRow()
                                         rowAppointment = dtm.Select(strAppSql)
                                         If rowAppointment.Count > 0 Then
-                                            sapp_title = ""
+                                            sSlotClass = ""
                                             For Each rowApp As DataRow In rowAppointment
-                                                sapp_title = ""
+                                                sSlotClass = ""
                                                 If rowApp("ApBk_AppStandBy") = "N" Then
 
-                                                    Dim nsj As Integer = rowAppointment.Count
-                                                    If nsj = 1 Then
-                                                        ldst_dt = " data-date='" & row("datestring") & "'"
-                                                        ldst_dt = ldst_dt & " data-doc='" & row("DocCode") & "'"
-                                                        ldst_dt = ldst_dt & " data-slot='" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & "'"
-                                                        ldst_dt = ldst_dt & " data-Sch='" & row("ScheduleCode") & "'"
-                                                        ldst_dt = ldst_dt & " data-mode='AF'"
-                                                        ldst_dt = ldst_dt & " id='divSlot" & DateTime_Start.AddDays(vn_days).ToString("yyyyMMdd", CultureInfo.InvariantCulture) & sDtfrom.ToString("HHmm", CultureInfo.InvariantCulture) & (token + 749) & vn_days & "'"
-                                                        ldst_dt = ldst_dt & " data-token='" & token + 749 & "'"
-                                                        ldst_dt = ldst_dt & " data-serialno='" & SlotNo & "'"
+                                                    If rowAppointment.Count = 1 Then
+                                                        sSlotAttributes = " data-date='" & row("datestring") & "'"
+                                                        sSlotAttributes = sSlotAttributes & " data-doc='" & row("DocCode") & "'"
+                                                        sSlotAttributes = sSlotAttributes & " data-slot='" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & "'"
+                                                        sSlotAttributes = sSlotAttributes & " data-Sch='" & row("ScheduleCode") & "'"
+                                                        sSlotAttributes = sSlotAttributes & " data-mode='AF'"
+                                                        sSlotAttributes = sSlotAttributes & " id='divSlot" & DateTime_Start.AddDays(vn_days).ToString("yyyyMMdd", CultureInfo.InvariantCulture) & sDtfrom.ToString("HHmm", CultureInfo.InvariantCulture) & (token + 749) & vn_days & "'"
+                                                        sSlotAttributes = sSlotAttributes & " data-token='" & token + 749 & "'"
+                                                        sSlotAttributes = sSlotAttributes & " data-serialno='" & SlotNo & "'"
 
-                                                        If stbalow <> "N" Then
-                                                            sapp_title = "AppNewSlot gray WCPer Right50"
+                                                        If sAllowStandBy <> "N" Then
+                                                            sSlotClass = "AppNewSlot gray WCPer Right50"
                                                             If urAppEntry.Add Then
                                                                 Dim dt As Date
                                                                 If Date.TryParseExact((DateTime_Start.AddDays(vn_days).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & " " & sDtfrom.ToString("HH:mm:ss", CultureInfo.InvariantCulture)), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, dt) Then
                                                                     If Date.Compare(dt, Date.Now.AddDays(nGracePeriod)) >= 0 Then
-                                                                        sapp_title = sapp_title & " NewEvent"
-                                                                        If uractapp.Add Then
+                                                                        sSlotClass = sSlotClass & " NewEvent"
+                                                                        If urNewRegistration.Add Then
                                                                             If Date.Compare(DateTime_Start.Date.AddDays(vn_days), Date.Now.Date.AddDays(nGracePeriod)) = 0 Then
-                                                                                sapp_title = sapp_title & " NewRegistration"
+                                                                                sSlotClass = sSlotClass & " NewRegistration"
                                                                             End If
                                                                         End If
                                                                     End If
                                                                 End If
                                                             End If
 
-                                                            sbHtml.AppendLine("<div class='" & sapp_title & "'  " & ldst_dt & ">")
+                                                            sbHtml.AppendLine("<div class='" & sSlotClass & "'  " & sSlotAttributes & ">")
                                                             sbHtml.AppendLine("<span class='spnSerialno' style='color:#DCD2D2;'>" & SlotNo & "/2</span>")
                                                             If TimeFormatCAS.Equals("24") Then
                                                                 sbHtml.AppendLine("<span>" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & "</span>")
@@ -304,93 +303,93 @@ Partial Public Class AjaxRequest
                                                         End If
                                                     End If
 
-                                                    leSt = DateDiff(DateInterval.Minute, rowApp("ApBk_AppFrom"), rowApp("ApBk_AppTo"))
-                                                    nSlot = (leSt / row("SlotDuation")) + 1
-                                                    If ldst_dtMn <> rowApp("ApBk_SLNO") Then
+                                                    nSpanMinutes = DateDiff(DateInterval.Minute, rowApp("ApBk_AppFrom"), rowApp("ApBk_AppTo"))
+                                                    nSlot = (nSpanMinutes / row("SlotDuation")) + 1
+                                                    If nPrevAppSlNo <> rowApp("ApBk_SLNO") Then
 
-                                                        sapp_title = ""
+                                                        sSlotClass = ""
 
-                                                        ldst_dt = "data-date='" & row("datestring") & "'"
-                                                        ldst_dt = ldst_dt & " data-doc='" & row("DocCode") & "'"
-                                                        ldst_dt = ldst_dt & " data-slot='" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & "'"
-                                                        ldst_dt = ldst_dt & " data-Sch='" & row("ScheduleCode") & "'"
+                                                        sSlotAttributes = "data-date='" & row("datestring") & "'"
+                                                        sSlotAttributes = sSlotAttributes & " data-doc='" & row("DocCode") & "'"
+                                                        sSlotAttributes = sSlotAttributes & " data-slot='" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & "'"
+                                                        sSlotAttributes = sSlotAttributes & " data-Sch='" & row("ScheduleCode") & "'"
                                                         If rowAppointment.Count > 1 Then
-                                                            ldst_dt = ldst_dt & " data-mode='AS'"
+                                                            sSlotAttributes = sSlotAttributes & " data-mode='AS'"
                                                         Else
-                                                            ldst_dt = ldst_dt & " data-mode='A'"
+                                                            sSlotAttributes = sSlotAttributes & " data-mode='A'"
                                                         End If
 
-                                                        ldst_dt = ldst_dt & " data-app='" & rowApp("ApBk_SLNO") & "'"
-                                                        ldst_dt = ldst_dt & " data-Lh='" & rowApp("ApBk_LocalHospitalCode") & "'"
-                                                        ldst_dt = ldst_dt & " data-tooltip='" & rowApp("ApBk_SLNO") & "'"
-                                                        ldst_dt = ldst_dt & " id='divSlot" & DateTime_Start.AddDays(vn_days).ToString("yyyyMMdd", CultureInfo.InvariantCulture) & sDtfrom.ToString("HHmm", CultureInfo.InvariantCulture) & token & vn_days & "'"
-                                                        ldst_dt = ldst_dt & " data-token='" & token & "'"
-                                                        ldst_dt = ldst_dt & " data-serialno='" & SlotNo & "'"
+                                                        sSlotAttributes = sSlotAttributes & " data-app='" & rowApp("ApBk_SLNO") & "'"
+                                                        sSlotAttributes = sSlotAttributes & " data-Lh='" & rowApp("ApBk_LocalHospitalCode") & "'"
+                                                        sSlotAttributes = sSlotAttributes & " data-tooltip='" & rowApp("ApBk_SLNO") & "'"
+                                                        sSlotAttributes = sSlotAttributes & " id='divSlot" & DateTime_Start.AddDays(vn_days).ToString("yyyyMMdd", CultureInfo.InvariantCulture) & sDtfrom.ToString("HHmm", CultureInfo.InvariantCulture) & token & vn_days & "'"
+                                                        sSlotAttributes = sSlotAttributes & " data-token='" & token & "'"
+                                                        sSlotAttributes = sSlotAttributes & " data-serialno='" & SlotNo & "'"
 
                                                         If IsDBNull(rowApp("ApBk_AppRemarks")) = False Then
                                                             If Len(Trim(rowApp("ApBk_AppRemarks"))) > 0 Then
-                                                                ldst_dt = ldst_dt & " data-Remarks='" & HttpUtility.HtmlEncode(rowApp("ApBk_AppRemarks").ToString()) & "'"
+                                                                sSlotAttributes = sSlotAttributes & " data-Remarks='" & HttpUtility.HtmlEncode(rowApp("ApBk_AppRemarks").ToString()) & "'"
                                                             Else
-                                                                ldst_dt = ldst_dt & " data-Remarks=''"
+                                                                sSlotAttributes = sSlotAttributes & " data-Remarks=''"
                                                             End If
                                                         End If
                                                         If IsDBNull(rowApp("OPDC_CODE")) = False Then
                                                             If Len(Trim(rowApp("OPDC_CODE"))) > 0 Then
-                                                                ldst_dt = ldst_dt & " data-opdcode='" & rowApp("OPDC_CODE") & "'"
+                                                                sSlotAttributes = sSlotAttributes & " data-opdcode='" & rowApp("OPDC_CODE") & "'"
                                                             Else
-                                                                ldst_dt = ldst_dt & " data-opdcode=''"
+                                                                sSlotAttributes = sSlotAttributes & " data-opdcode=''"
                                                             End If
                                                         End If
                                                         If IsDBNull(rowApp("ApBk_PtNo")) = False Then
                                                             If Len(Trim(rowApp("ApBk_PtNo"))) > 0 Then
-                                                                ldst_dt = ldst_dt & " data-ptno='" & rowApp("ApBk_PtNo") & "'"
+                                                                sSlotAttributes = sSlotAttributes & " data-ptno='" & rowApp("ApBk_PtNo") & "'"
                                                             Else
-                                                                ldst_dt = ldst_dt & " data-ptno=''"
+                                                                sSlotAttributes = sSlotAttributes & " data-ptno=''"
                                                             End If
                                                         End If
-                                                        ldst_dt = ldst_dt & " title='" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & "-" & HttpUtility.HtmlEncode(StrConv(rowApp("ApBk_PtName") & "", vbProperCase))
+                                                        sSlotAttributes = sSlotAttributes & " title='" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & "-" & HttpUtility.HtmlEncode(StrConv(rowApp("ApBk_PtName") & "", vbProperCase))
 
                                                         If IsDBNull(rowApp("ApBk_AppRemarks")) = False AndAlso Len(Trim(rowApp("ApBk_AppRemarks"))) > 0 Then
-                                                            ldst_dt = ldst_dt & " [ " & HttpUtility.HtmlEncode(rowApp("ApBk_AppRemarks").ToString()) & " ]"
+                                                            sSlotAttributes = sSlotAttributes & " [ " & HttpUtility.HtmlEncode(rowApp("ApBk_AppRemarks").ToString()) & " ]"
                                                             If rowApp("AppType") = "D" Then
-                                                                sapp_title = sapp_title & " NoButtons"
+                                                                sSlotClass = sSlotClass & " NoButtons"
                                                             End If
                                                         End If
-                                                        ldst_dt = ldst_dt & "' "
+                                                        sSlotAttributes = sSlotAttributes & "' "
 
                                                         If nSlot > 1 Then
-                                                            ldst_dt = ldst_dt & " style='height:" & (maxSlot * nSlot) - 2 & "px;'"
+                                                            sSlotAttributes = sSlotAttributes & " style='height:" & (nSlotHeight * nSlot) - 2 & "px;'"
                                                         End If
 
-                                                        AppCome = ""
+                                                        sStatusHtml = ""
                                                         If rowApp("ApBk_AppArrivalMark") = "Y" Then
-                                                            AppCome = "<img src='img/Arrived.png' border='0'  class='Arrived' />"
+                                                            sStatusHtml = "<img src='img/Arrived.png' border='0'  class='Arrived' />"
 
                                                             If IsDBNull(rowApp("ApBk_PtNo")) = True Or rowApp("ApBk_PtNo").ToString.Trim = "" Then
-                                                                sapp_title = sapp_title & " NoCancel "
-                                                            ElseIf istVisitEdit = True AndAlso Not rowApp("AppType") = "D" Then
-                                                                sapp_title = sapp_title & " NoCancel CancelVisit "
+                                                                sSlotClass = sSlotClass & " NoCancel "
+                                                            ElseIf bCancelVisit = True AndAlso Not rowApp("AppType") = "D" Then
+                                                                sSlotClass = sSlotClass & " NoCancel CancelVisit "
                                                             End If
                                                         ElseIf rowApp("ApBk_AppConfirm") = "Y" Then
-                                                            AppCome = "<img src='img/confirm.png' border='0'  class='Confirmed' />"
+                                                            sStatusHtml = "<img src='img/confirm.png' border='0'  class='Confirmed' />"
                                                         End If
 
                                                         If rowApp("VSC_FOLLOWUP") = "Y" Then
-                                                            AppCome = AppCome + "<img src='Img/followup.png' border='0'  class='FollowUP'  />"
+                                                            sStatusHtml = sStatusHtml + "<img src='Img/followup.png' border='0'  class='FollowUP'  />"
                                                         End If
                                                         If rowApp("ADC_TELECONSULT") = "Y" Then
-                                                            AppCome = AppCome + "<img src='Img/Tele-medicine.png' border='0'   class='Teleconsult' />"
+                                                            sStatusHtml = sStatusHtml + "<img src='Img/Tele-medicine.png' border='0'   class='Teleconsult' />"
                                                         End If
                                                         If IsDBNull(rowApp("ApBk_PtNo")) = True Or rowApp("ApBk_PtNo").ToString.Trim = "" Then
-                                                            AppCome = AppCome + "<img src='img/add_fd.png' border='0'  class='NewPatient'  />"
+                                                            sStatusHtml = sStatusHtml + "<img src='img/add_fd.png' border='0'  class='NewPatient'  />"
                                                         End If
 
                                                         If IsDBNull(rowApp("pttype")) = False Then
 
                                                             If rowApp("pttype") = "VI" Then
-                                                                AppCome = AppCome + "<img src='img/vip.png' border='0' style='margin-top: 0%;float:left;' class='ImgVIP' />"
+                                                                sStatusHtml = sStatusHtml + "<img src='img/vip.png' border='0' style='margin-top: 0%;float:left;' class='ImgVIP' />"
                                                             ElseIf rowApp("pttype") = "VV" Then
-                                                                AppCome = AppCome + "<img src='img/vvip.png' border='0'  style='margin-top: 0%;float:left;' class='ImgVVIP'   />"
+                                                                sStatusHtml = sStatusHtml + "<img src='img/vvip.png' border='0'  style='margin-top: 0%;float:left;' class='ImgVVIP'   />"
                                                             End If
                                                         End If
 
@@ -398,25 +397,25 @@ Partial Public Class AjaxRequest
                                                             If rowApp("APBK_APPFROMMODULE") = "WP" Then
                                                                 ''do nothing for WP
                                                             ElseIf rowApp("APBK_APPFROMMODULE") = "PP" Then
-                                                                AppCome = AppCome + " <div title='Appointment from Patient Portal'  style='width: 19px;background-color: rgb(253, 108, 5);color: white; float: left; margin-right: 4px;text-shadow:none;'>PP</div>"
+                                                                sStatusHtml = sStatusHtml + " <div title='Appointment from Patient Portal'  style='width: 19px;background-color: rgb(253, 108, 5);color: white; float: left; margin-right: 4px;text-shadow:none;'>PP</div>"
                                                             ElseIf rowApp("APBK_APPFROMMODULE") = "MM" Then
-                                                                AppCome = AppCome + " <div title='Appointment from Media Partner' class='LGShadow' style='width: 19px;background-color:rgb(253, 108, 5);padding: 2px;border-radius: 5px;color: white; float: left; margin-right: 4px;'>MM</div>"
+                                                                sStatusHtml = sStatusHtml + " <div title='Appointment from Media Partner' class='LGShadow' style='width: 19px;background-color:rgb(253, 108, 5);padding: 2px;border-radius: 5px;color: white; float: left; margin-right: 4px;'>MM</div>"
                                                             End If
                                                         End If
 
                                                         If TimeFormatCAS.Equals("24") Then
-                                                            AppCome = AppCome + "<span class='AppTime'>" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & "</span> - "
+                                                            sStatusHtml = sStatusHtml + "<span class='AppTime'>" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & "</span> - "
                                                         Else
-                                                            AppCome = AppCome + "<span class='AppTime'>" & sDtfrom.ToString("hh:mm tt", CultureInfo.InvariantCulture) & "</span> - "
+                                                            sStatusHtml = sStatusHtml + "<span class='AppTime'>" & sDtfrom.ToString("hh:mm tt", CultureInfo.InvariantCulture) & "</span> - "
                                                         End If
 
-                                                        AppCome = AppCome + "" & HttpUtility.HtmlEncode(StrConv(rowApp("ApBk_PtName") & "", vbProperCase)) & ""
+                                                        sStatusHtml = sStatusHtml + "" & HttpUtility.HtmlEncode(StrConv(rowApp("ApBk_PtName") & "", vbProperCase)) & ""
                                                         If nSlot > 1 Then
-                                                            AppCome = ("" & AppCome & "<br/><span class='AppSlotStatus'>" & nSlot & " Slots [") & leSt + row("SlotDuation") & " Minutes]</span>"
+                                                            sStatusHtml = ("" & sStatusHtml & "<br/><span class='AppSlotStatus'>" & nSlot & " Slots [") & nSpanMinutes + row("SlotDuation") & " Minutes]</span>"
                                                         End If
-                                                        sapp_title = sapp_title + " AppEditSlot app WCPer"
-                                                        If stbalow <> "N" Then
-                                                            sapp_title = sapp_title + " Left50"
+                                                        sSlotClass = sSlotClass + " AppEditSlot app WCPer"
+                                                        If sAllowStandBy <> "N" Then
+                                                            sSlotClass = sSlotClass + " Left50"
                                                         End If
 
                                                         If rowApp("ApBk_AppArrivalMark") = "N" Then
@@ -424,67 +423,66 @@ Partial Public Class AjaxRequest
                                                                 Dim dt As Date
                                                                 If Date.TryParseExact((DateTime_Start.AddDays(vn_days).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & " " & sDtfrom.ToString("HH:mm:ss", CultureInfo.InvariantCulture)), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, dt) Then
                                                                     If Date.Compare(dt, Date.Now.AddDays(nGracePeriod)) >= 0 Then
-                                                                        sapp_title = sapp_title & " EditEvent"
+                                                                        sSlotClass = sSlotClass & " EditEvent"
                                                                     End If
                                                                 End If
                                                             End If
                                                             If IsDBNull(rowApp("APBK_PTNO")) = False Then
                                                                 If urVisitEntry.Edit = True Then
                                                                     If Date.Compare(DateTime_Start.AddDays(vn_days), Date.Now.Date.AddDays(nGracePeriod)) = 0 Then
-                                                                        sapp_title = sapp_title + " NewVisitEdit"
+                                                                        sSlotClass = sSlotClass + " NewVisitEdit"
                                                                     End If
                                                                 End If
-                                                            ElseIf uractapp.Add Then
+                                                            ElseIf urNewRegistration.Add Then
                                                                 If Date.Compare(DateTime_Start.AddDays(vn_days), Date.Now.Date.AddDays(nGracePeriod)) = 0 Then
-                                                                    sapp_title = sapp_title + " NewRegistration"
+                                                                    sSlotClass = sSlotClass + " NewRegistration"
                                                                 End If
                                                             End If
                                                         End If
 
-                                                        sbHtml.AppendLine("<div class='" & sapp_title & "'  " & ldst_dt & ">" & AppCome)
+                                                        sbHtml.AppendLine("<div class='" & sSlotClass & "'  " & sSlotAttributes & ">" & sStatusHtml)
                                                         sbHtml.AppendLine("</div>")
                                                     End If
 
-                                                    ldst_dtMn = rowApp("ApBk_SLNO")
+                                                    nPrevAppSlNo = rowApp("ApBk_SLNO")
                                                     SlotNo = SlotNo + 1
                                                 Else
-                                                    If stbalow <> "N" Then
+                                                    If sAllowStandBy <> "N" Then
 
-                                                        Dim nsj As Integer = rowAppointment.Count
-                                                        If nsj = 1 Then
-                                                            ldst_dt = " data-date='" & row("datestring") & "'"
-                                                            ldst_dt = ldst_dt & " data-doc='" & row("DocCode") & "'"
-                                                            ldst_dt = ldst_dt & " data-slot='" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & "'"
-                                                            ldst_dt = ldst_dt & " data-Sch='" & row("ScheduleCode") & "'"
-                                                            ldst_dt = ldst_dt & " data-mode='FS'"
-                                                            ldst_dt = ldst_dt & " id='divSlot" & DateTime_Start.AddDays(vn_days).ToString("yyyyMMdd", CultureInfo.InvariantCulture) & sDtfrom.ToString("HHmm", CultureInfo.InvariantCulture) & token & vn_days & "'"
-                                                            ldst_dt = ldst_dt & " data-token='" & token & "'"
-                                                            ldst_dt = ldst_dt & " data-serialno='" & SlotNo & "'"
+                                                        If rowAppointment.Count = 1 Then
+                                                            sSlotAttributes = " data-date='" & row("datestring") & "'"
+                                                            sSlotAttributes = sSlotAttributes & " data-doc='" & row("DocCode") & "'"
+                                                            sSlotAttributes = sSlotAttributes & " data-slot='" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & "'"
+                                                            sSlotAttributes = sSlotAttributes & " data-Sch='" & row("ScheduleCode") & "'"
+                                                            sSlotAttributes = sSlotAttributes & " data-mode='FS'"
+                                                            sSlotAttributes = sSlotAttributes & " id='divSlot" & DateTime_Start.AddDays(vn_days).ToString("yyyyMMdd", CultureInfo.InvariantCulture) & sDtfrom.ToString("HHmm", CultureInfo.InvariantCulture) & token & vn_days & "'"
+                                                            sSlotAttributes = sSlotAttributes & " data-token='" & token & "'"
+                                                            sSlotAttributes = sSlotAttributes & " data-serialno='" & SlotNo & "'"
 
                                                             If IsDBNull(rowApp("OPDC_CODE")) = False Then
                                                                 If Len(Trim(rowApp("OPDC_CODE"))) > 0 Then
 
-                                                                    ldst_dt = ldst_dt & " data-opdcode='" & rowApp("OPDC_CODE") & "'"
+                                                                    sSlotAttributes = sSlotAttributes & " data-opdcode='" & rowApp("OPDC_CODE") & "'"
                                                                 Else
-                                                                    ldst_dt = ldst_dt & " data-opdcode=''"
+                                                                    sSlotAttributes = sSlotAttributes & " data-opdcode=''"
                                                                 End If
                                                             End If
 
-                                                            sapp_title = "AppNewSlot gray WCPer Left50"
+                                                            sSlotClass = "AppNewSlot gray WCPer Left50"
 
                                                             If urAppEntry.Add Then
                                                                 Dim dt As Date
                                                                 If Date.TryParseExact((DateTime_Start.AddDays(vn_days).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & " " & sDtfrom.ToString("HH:mm:ss", CultureInfo.InvariantCulture)), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, dt) Then
                                                                     If Date.Compare(dt, Date.Now.AddDays(nGracePeriod)) >= 0 Then
-                                                                        sapp_title = sapp_title & " NewEvent"
-                                                                        If uractapp.Add Then
-                                                                            sapp_title = sapp_title & " NewRegistration"
+                                                                        sSlotClass = sSlotClass & " NewEvent"
+                                                                        If urNewRegistration.Add Then
+                                                                            sSlotClass = sSlotClass & " NewRegistration"
                                                                         End If
                                                                     End If
                                                                 End If
                                                             End If
 
-                                                            sbHtml.AppendLine("<div class='" & sapp_title & "'  " & ldst_dt & ">")
+                                                            sbHtml.AppendLine("<div class='" & sSlotClass & "'  " & sSlotAttributes & ">")
                                                             sbHtml.AppendLine("<span class='spnSerialno' style='color:#DCD2D2;'>" & SlotNo & "</span>")
                                                             If TimeFormatCAS.Equals("24") Then
                                                                 sbHtml.AppendLine("<span>" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & "</span>")
@@ -504,167 +502,167 @@ Partial Public Class AjaxRequest
                                                             sbHtml.AppendLine("</div>")
                                                             nSlot = 1
                                                         End If
-                                                        If leddt <> rowApp("ApBk_SLNO") Then
+                                                        If nPrevStandBySlNo <> rowApp("ApBk_SLNO") Then
 
-                                                            sapp_title = ""
-                                                            leSt = DateDiff(DateInterval.Minute, rowApp("ApBk_AppFrom"), rowApp("ApBk_AppTo"))
-                                                            nSlot = (leSt / row("SlotDuation")) + 1
-                                                            ldst_dt = "data-date='" & row("datestring") & "'"
-                                                            ldst_dt = ldst_dt & " data-doc='" & row("DocCode") & "'"
-                                                            ldst_dt = ldst_dt & " data-slot='" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & "'"
-                                                            ldst_dt = ldst_dt & " data-Sch='" & row("ScheduleCode") & "'"
+                                                            sSlotClass = ""
+                                                            nSpanMinutes = DateDiff(DateInterval.Minute, rowApp("ApBk_AppFrom"), rowApp("ApBk_AppTo"))
+                                                            nSlot = (nSpanMinutes / row("SlotDuation")) + 1
+                                                            sSlotAttributes = "data-date='" & row("datestring") & "'"
+                                                            sSlotAttributes = sSlotAttributes & " data-doc='" & row("DocCode") & "'"
+                                                            sSlotAttributes = sSlotAttributes & " data-slot='" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & "'"
+                                                            sSlotAttributes = sSlotAttributes & " data-Sch='" & row("ScheduleCode") & "'"
                                                             If rowAppointment.Count > 1 Then
-                                                                ldst_dt = ldst_dt & " data-mode='AS'"
+                                                                sSlotAttributes = sSlotAttributes & " data-mode='AS'"
                                                             Else
-                                                                ldst_dt = ldst_dt & " data-mode='S'"
+                                                                sSlotAttributes = sSlotAttributes & " data-mode='S'"
                                                             End If
 
-                                                            ldst_dt = ldst_dt & " data-app='" & rowApp("ApBk_SLNO") & "'"
-                                                            ldst_dt = ldst_dt & " data-Lh='" & rowApp("ApBk_LocalHospitalCode") & "'"
-                                                            ldst_dt = ldst_dt & " data-tooltip='" & rowApp("ApBk_SLNO") & "'"
-                                                            ldst_dt = ldst_dt & " id='divSlot" & DateTime_Start.AddDays(vn_days).ToString("yyyyMMdd", CultureInfo.InvariantCulture) & sDtfrom.ToString("HHmm", CultureInfo.InvariantCulture) & (token + 749) & vn_days & "'"
-                                                            ldst_dt = ldst_dt & " data-token='" & rowApp("ApBk_AppToken") & "'"
-                                                            ldst_dt = ldst_dt & " data-serialno='" & SlotNo & "'"
+                                                            sSlotAttributes = sSlotAttributes & " data-app='" & rowApp("ApBk_SLNO") & "'"
+                                                            sSlotAttributes = sSlotAttributes & " data-Lh='" & rowApp("ApBk_LocalHospitalCode") & "'"
+                                                            sSlotAttributes = sSlotAttributes & " data-tooltip='" & rowApp("ApBk_SLNO") & "'"
+                                                            sSlotAttributes = sSlotAttributes & " id='divSlot" & DateTime_Start.AddDays(vn_days).ToString("yyyyMMdd", CultureInfo.InvariantCulture) & sDtfrom.ToString("HHmm", CultureInfo.InvariantCulture) & (token + 749) & vn_days & "'"
+                                                            sSlotAttributes = sSlotAttributes & " data-token='" & rowApp("ApBk_AppToken") & "'"
+                                                            sSlotAttributes = sSlotAttributes & " data-serialno='" & SlotNo & "'"
                                                             If IsDBNull(rowApp("ApBk_AppRemarks")) = False Then
                                                                 If Len(Trim(rowApp("ApBk_AppRemarks"))) > 0 Then
-                                                                    ldst_dt = ldst_dt & " data-Remarks='" & HttpUtility.HtmlEncode(rowApp("ApBk_AppRemarks").ToString()) & "'"
+                                                                    sSlotAttributes = sSlotAttributes & " data-Remarks='" & HttpUtility.HtmlEncode(rowApp("ApBk_AppRemarks").ToString()) & "'"
                                                                 Else
-                                                                    ldst_dt = ldst_dt & " data-Remarks=''"
+                                                                    sSlotAttributes = sSlotAttributes & " data-Remarks=''"
                                                                 End If
                                                             End If
 
                                                             If IsDBNull(rowApp("ApBk_PtNo")) = False Then
                                                                 If Len(Trim(rowApp("ApBk_PtNo"))) > 0 Then
-                                                                    ldst_dt = ldst_dt & " data-ptno='" & rowApp("ApBk_PtNo") & "'"
+                                                                    sSlotAttributes = sSlotAttributes & " data-ptno='" & rowApp("ApBk_PtNo") & "'"
                                                                 Else
-                                                                    ldst_dt = ldst_dt & " data-ptno=''"
+                                                                    sSlotAttributes = sSlotAttributes & " data-ptno=''"
                                                                 End If
                                                             End If
 
-                                                            ldst_dt = ldst_dt & " title='" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & "-" & HttpUtility.HtmlEncode(StrConv(rowApp("ApBk_PtName") & "", vbProperCase))
+                                                            sSlotAttributes = sSlotAttributes & " title='" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & "-" & HttpUtility.HtmlEncode(StrConv(rowApp("ApBk_PtName") & "", vbProperCase))
 
                                                             If IsDBNull(rowApp("ApBk_AppRemarks")) = False AndAlso Len(Trim(rowApp("ApBk_AppRemarks"))) > 0 Then
-                                                                ldst_dt = ldst_dt & " [ " & HttpUtility.HtmlEncode(rowApp("ApBk_AppRemarks").ToString()) & " ]"
+                                                                sSlotAttributes = sSlotAttributes & " [ " & HttpUtility.HtmlEncode(rowApp("ApBk_AppRemarks").ToString()) & " ]"
                                                                 If rowApp("AppType") = "D" Then
-                                                                    sapp_title = sapp_title & " NoButtons"
+                                                                    sSlotClass = sSlotClass & " NoButtons"
                                                                 End If
                                                             End If
-                                                            ldst_dt = ldst_dt & "' "
+                                                            sSlotAttributes = sSlotAttributes & "' "
 
                                                             If nSlot > 1 Then
-                                                                ldst_dt = ldst_dt & " style='height:" & (maxSlot * nSlot) - 2 & "px;'"
+                                                                sSlotAttributes = sSlotAttributes & " style='height:" & (nSlotHeight * nSlot) - 2 & "px;'"
                                                             End If
 
-                                                            AppCome = ""
+                                                            sStatusHtml = ""
                                                             If rowApp("ApBk_AppArrivalMark") = "Y" Then
-                                                                AppCome = "<img src='img/Arrived.png' border='0'  class='Arrived' />"
+                                                                sStatusHtml = "<img src='img/Arrived.png' border='0'  class='Arrived' />"
 
                                                                 If IsDBNull(rowApp("ApBk_PtNo")) = True Or rowApp("ApBk_PtNo").ToString.Trim = "" Then
-                                                                    sapp_title = sapp_title & " NoCancel "
-                                                                ElseIf istVisitEdit = True AndAlso Not rowApp("AppType") = "D" Then
-                                                                    sapp_title = sapp_title & " NoCancel CancelVisit "
+                                                                    sSlotClass = sSlotClass & " NoCancel "
+                                                                ElseIf bCancelVisit = True AndAlso Not rowApp("AppType") = "D" Then
+                                                                    sSlotClass = sSlotClass & " NoCancel CancelVisit "
                                                                 End If
                                                             ElseIf rowApp("ApBk_AppConfirm") = "Y" Then
-                                                                AppCome = "<img src='img/confirm.png' border='0'  class='Confirmed' />"
+                                                                sStatusHtml = "<img src='img/confirm.png' border='0'  class='Confirmed' />"
                                                             End If
                                                             If rowApp("VSC_FOLLOWUP") = "Y" Then
-                                                                AppCome = AppCome + "<img src='Img/followup.png' border='0'   class='FollowUP' />"
+                                                                sStatusHtml = sStatusHtml + "<img src='Img/followup.png' border='0'   class='FollowUP' />"
                                                             End If
 
                                                             If rowApp("ADC_TELECONSULT") = "Y" Then
-                                                                AppCome = AppCome + "<img src='Img/Tele-medicine.png' border='0'   class='Teleconsult' />"
+                                                                sStatusHtml = sStatusHtml + "<img src='Img/Tele-medicine.png' border='0'   class='Teleconsult' />"
                                                             End If
                                                             If IsDBNull(rowApp("ApBk_PtNo")) = True Or rowApp("ApBk_PtNo").ToString.Trim = "" Then
-                                                                AppCome = AppCome + "<img src='img/add_fd.png' border='0'    class='NewPatient' />"
+                                                                sStatusHtml = sStatusHtml + "<img src='img/add_fd.png' border='0'    class='NewPatient' />"
                                                             End If
 
                                                             If IsDBNull(rowApp("pttype")) = False Then
                                                                 If rowApp("pttype") = "VI" Then
-                                                                    AppCome = AppCome + "<img src='img/vip.png' border='0' style='margin-top: 0%;float:left;' class='ImgVIP'/>"
+                                                                    sStatusHtml = sStatusHtml + "<img src='img/vip.png' border='0' style='margin-top: 0%;float:left;' class='ImgVIP'/>"
                                                                 ElseIf rowApp("pttype") = "VV" Then
-                                                                    AppCome = AppCome + "<img src='img/vvip.png' border='0'  style='margin-top: 0%;float:left;' class='ImgVVIP'   />"
+                                                                    sStatusHtml = sStatusHtml + "<img src='img/vvip.png' border='0'  style='margin-top: 0%;float:left;' class='ImgVVIP'   />"
                                                                 End If
                                                             End If
                                                             If IsDBNull(rowApp("APBK_APPFROMMODULE")) = False Then
                                                                 If rowApp("APBK_APPFROMMODULE") = "WP" Then
                                                                     ''do nothing for WP
                                                                 ElseIf rowApp("APBK_APPFROMMODULE") = "PP" Then
-                                                                    AppCome = AppCome + " <div title='Appointment from Patient Portal'  style='width: 19px;background-color: rgb(253, 108, 5);color: white; float: left; margin-right: 4px;text-shadow:none;'>PP</div>"
+                                                                    sStatusHtml = sStatusHtml + " <div title='Appointment from Patient Portal'  style='width: 19px;background-color: rgb(253, 108, 5);color: white; float: left; margin-right: 4px;text-shadow:none;'>PP</div>"
                                                                 ElseIf rowApp("APBK_APPFROMMODULE") = "MM" Then
-                                                                    AppCome = AppCome + " <div title='Appointment from Media Partner' class='LGShadow' style='width: 19px;background-color:rgb(253, 108, 5);padding: 2px;border-radius: 5px;color: white; float: left; margin-right: 4px;'>MM</div>"
+                                                                    sStatusHtml = sStatusHtml + " <div title='Appointment from Media Partner' class='LGShadow' style='width: 19px;background-color:rgb(253, 108, 5);padding: 2px;border-radius: 5px;color: white; float: left; margin-right: 4px;'>MM</div>"
                                                                 End If
                                                             End If
                                                             If TimeFormatCAS.Equals("24") Then
-                                                                AppCome = AppCome + "<span class='AppTime'>" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & "</span> - "
+                                                                sStatusHtml = sStatusHtml + "<span class='AppTime'>" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & "</span> - "
                                                             Else
-                                                                AppCome = AppCome + "<span class='AppTime'>" & sDtfrom.ToString("hh:mm tt", CultureInfo.InvariantCulture) & "</span> - "
+                                                                sStatusHtml = sStatusHtml + "<span class='AppTime'>" & sDtfrom.ToString("hh:mm tt", CultureInfo.InvariantCulture) & "</span> - "
                                                             End If
 
-                                                            AppCome = AppCome + "" & HttpUtility.HtmlEncode(StrConv(rowApp("ApBk_PtName") & "", vbProperCase)) & ""
+                                                            sStatusHtml = sStatusHtml + "" & HttpUtility.HtmlEncode(StrConv(rowApp("ApBk_PtName") & "", vbProperCase)) & ""
                                                             If nSlot > 1 Then
-                                                                AppCome = ("" & AppCome & "<br/><span class='AppSlotStatus'>" & nSlot & " Slots [") & leSt + row("SlotDuation") & " Minutes]</span>"
+                                                                sStatusHtml = ("" & sStatusHtml & "<br/><span class='AppSlotStatus'>" & nSlot & " Slots [") & nSpanMinutes + row("SlotDuation") & " Minutes]</span>"
                                                             End If
 
-                                                            sapp_title = sapp_title + " AppEditSlot appStandBy app WCPer Right50 W7"
+                                                            sSlotClass = sSlotClass + " AppEditSlot appStandBy app WCPer Right50 W7"
                                                             If rowApp("ApBk_AppArrivalMark") = "N" Then
                                                                 If urAppEntry.Edit Then
                                                                     Dim dt As Date
                                                                     If Date.TryParseExact((DateTime_Start.AddDays(vn_days).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & " " & sDtfrom.ToString("HH:mm:ss", CultureInfo.InvariantCulture)), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, dt) Then
                                                                         If Date.Compare(dt, Date.Now.AddDays(nGracePeriod)) >= 0 Then
-                                                                            sapp_title = sapp_title & " EditEvent"
+                                                                            sSlotClass = sSlotClass & " EditEvent"
                                                                         End If
                                                                     End If
                                                                 End If
                                                                 If IsDBNull(rowApp("APBK_PTNO")) = False Then
                                                                     If urVisitEntry.Edit = True Then
                                                                         If Date.Compare(DateTime_Start.AddDays(vn_days), Date.Now.Date.AddDays(nGracePeriod)) = 0 Then
-                                                                            sapp_title = sapp_title + " NewVisitEdit"
+                                                                            sSlotClass = sSlotClass + " NewVisitEdit"
                                                                         End If
                                                                     End If
-                                                                ElseIf uractapp.Add Then
+                                                                ElseIf urNewRegistration.Add Then
                                                                     If Date.Compare(DateTime_Start.AddDays(vn_days), Date.Now.Date.AddDays(nGracePeriod)) = 0 Then
-                                                                        sapp_title = sapp_title + " NewRegistration"
+                                                                        sSlotClass = sSlotClass + " NewRegistration"
                                                                     End If
                                                                 End If
                                                             End If
 
-                                                            sbHtml.AppendLine("<div class='" & sapp_title & "' " & ldst_dt & ">" & AppCome & "</div>")
+                                                            sbHtml.AppendLine("<div class='" & sSlotClass & "' " & sSlotAttributes & ">" & sStatusHtml & "</div>")
                                                         End If
                                                     End If
-                                                    leddt = rowApp("ApBk_SLNO")
+                                                    nPrevStandBySlNo = rowApp("ApBk_SLNO")
                                                 End If
                                             Next
                                             nSlot = 1
                                         Else
                                             nSlot = 1
-                                            ldst_dt = " data-date='" & row("datestring") & "'"
-                                            ldst_dt = ldst_dt & " data-doc='" & row("DocCode") & "'"
-                                            ldst_dt = ldst_dt & " data-slot='" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & "'"
-                                            ldst_dt = ldst_dt & " data-Sch='" & row("ScheduleCode") & "'"
-                                            ldst_dt = ldst_dt & " data-mode='F'"
-                                            ldst_dt = ldst_dt & " id='divSlot" & DateTime_Start.AddDays(vn_days).ToString("yyyyMMdd", CultureInfo.InvariantCulture) & sDtfrom.ToString("HHmm", CultureInfo.InvariantCulture) & token & vn_days & "'"
-                                            ldst_dt = ldst_dt & " data-token='" & token & "'"
-                                            ldst_dt = ldst_dt & " data-serialno='" & SlotNo & "'"
+                                            sSlotAttributes = " data-date='" & row("datestring") & "'"
+                                            sSlotAttributes = sSlotAttributes & " data-doc='" & row("DocCode") & "'"
+                                            sSlotAttributes = sSlotAttributes & " data-slot='" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & "'"
+                                            sSlotAttributes = sSlotAttributes & " data-Sch='" & row("ScheduleCode") & "'"
+                                            sSlotAttributes = sSlotAttributes & " data-mode='F'"
+                                            sSlotAttributes = sSlotAttributes & " id='divSlot" & DateTime_Start.AddDays(vn_days).ToString("yyyyMMdd", CultureInfo.InvariantCulture) & sDtfrom.ToString("HHmm", CultureInfo.InvariantCulture) & token & vn_days & "'"
+                                            sSlotAttributes = sSlotAttributes & " data-token='" & token & "'"
+                                            sSlotAttributes = sSlotAttributes & " data-serialno='" & SlotNo & "'"
                                             If IsDBNull(row("OPDC_CODE")) = False Then
-                                                ldst_dt = ldst_dt & " data-OPDCode='" & row("OPDC_CODE") & "'"
+                                                sSlotAttributes = sSlotAttributes & " data-OPDCode='" & row("OPDC_CODE") & "'"
                                             End If
 
-                                            sapp_title = "AppNewSlot gray WCPer"
+                                            sSlotClass = "AppNewSlot gray WCPer"
                                             If urAppEntry.Add Then
                                                 Dim dt As Date
                                                 If Date.TryParseExact((DateTime_Start.AddDays(vn_days).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & " " & sDtfrom.ToString("HH:mm:ss", CultureInfo.InvariantCulture)), "dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, dt) Then
                                                     If Date.Compare(dt, Date.Now.AddDays(nGracePeriod)) >= 0 Then
-                                                        sapp_title = sapp_title & " NewEvent"
-                                                        If uractapp.Add Then
+                                                        sSlotClass = sSlotClass & " NewEvent"
+                                                        If urNewRegistration.Add Then
                                                             If Date.Compare(DateTime_Start.Date.AddDays(vn_days), Date.Now.Date.AddDays(nGracePeriod)) = 0 Then
-                                                                sapp_title = sapp_title & " NewRegistration"
+                                                                sSlotClass = sSlotClass & " NewRegistration"
                                                             End If
                                                         End If
                                                     End If
                                                 End If
                                             End If
 
-                                            sbHtml.AppendLine("<div class='" & sapp_title & "'  " & ldst_dt & ">")
+                                            sbHtml.AppendLine("<div class='" & sSlotClass & "'  " & sSlotAttributes & ">")
                                             sbHtml.AppendLine("<span class='spnSerialno' style='color:#DCD2D2;'>" & SlotNo & "</span>")
                                             If TimeFormatCAS.Equals("24") Then
                                                 sbHtml.AppendLine("<span>" & sDtfrom.ToString("HH:mm", CultureInfo.InvariantCulture) & "</span>")
