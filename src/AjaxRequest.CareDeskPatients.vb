@@ -680,21 +680,21 @@ Partial Public Class AjaxRequest
                         End If
 
                         If PageCode = "ERLIST" Then
-                            Dim TriageCat3 As String
+                            Dim TriageVal As String
                             Triage_dt_Color.Clear()
                             ' Reset for the same reason as in the waiting list, so one row's
                             ' colour never carries into the next.
                             Triage_dt_Color.Reset()
 
-                            TriageCat3 = IIf(IsDBNull(r1("VSC_TRIAGE")), "", r1("VSC_TRIAGE"))
-                            If dtColor.Select("TSC_DEFAULT='" & TriageCat3 & "'", "").Length > 0 Then
-                                Triage_dt_Color = dtColor.Select("TSC_DEFAULT='" & TriageCat3 & "'", "").CopyToDataTable()
+                            TriageVal = IIf(IsDBNull(r1("VSC_TRIAGE")), "", r1("VSC_TRIAGE"))
+                            If dtColor.Select("TSC_DEFAULT='" & TriageVal & "'", "").Length > 0 Then
+                                Triage_dt_Color = dtColor.Select("TSC_DEFAULT='" & TriageVal & "'", "").CopyToDataTable()
                             End If
 
 
                             If dtTriageCat.Rows.Count > 0 Then
 
-                                If Triage_dt_Color.Rows.Count > 0 And TriageCat3 <> "" Then
+                                If Triage_dt_Color.Rows.Count > 0 And TriageVal <> "" Then
                                     sb.AppendLine("<td><div id='divTriage' class='RowLegend'" & strLocalInfo & "style='background-color:" & HtmlText(Triage_dt_Color.Rows(0).Item(0)) & ";Width:21px;Height:10px;'>" & "</div>" & " </td>")
                                 Else
                                     sb.AppendLine("<td></td>")

@@ -22,7 +22,7 @@ Partial Public Class AjaxRequest
         Dim Replacesf As String = ""
         Dim PatientFlag As String = ""
         Dim nIndex As Integer = 0
-        Dim objgen As New SettingsBLL
+        Dim objSettings As New SettingsBLL
         Dim HosSettings As New HospitalSettingsDto()
         Dim objReference As New ReferenceBLL()
         Dim objInvestigation As New InvestigationBLL()
@@ -34,7 +34,7 @@ Partial Public Class AjaxRequest
 
         Try
 
-            DoctorSettings = objgen.GetDoctorSettings(Session("DoCode"))
+            DoctorSettings = objSettings.GetDoctorSettings(Session("DoCode"))
 
             ' Builds the end of today as text in a fixed dd/MM/yyyy layout with the invariant
             ' culture. The parse uses the matching format, so the server culture cannot swap day
@@ -42,7 +42,7 @@ Partial Public Class AjaxRequest
             Dim stdate As String = Date.Today().ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) + " " + "23:59:59"
             objGenFun.ConvertToDate(stdate, ToDT, "dd/MM/yyyy HH:mm:ss")
 
-            HosSettings = objgen.GetHospitalSettings()
+            HosSettings = objSettings.GetHospitalSettings()
 
             ' Len of a missing parameter is 0, so without "ref" ShowInfo stays empty.
             If Len(Request("ref")) > 0 Then

@@ -27,7 +27,7 @@ Partial Class AjaxRequest
         Dim oGeneralFunction As New GenFunction()
         Dim oInPatientBLL As New InPatientBLL
         Dim ohosdto As HospitalSettingsDto
-        Dim oInpatientdt, oTblAppointment As New DataTable
+        Dim oInpatientdt, oTblInPatient As New DataTable
         Dim oAppointmentBLL As New AppointmentBLL
         Dim oSettingsBll As SettingsBLL
         Dim HtmlContent As New System.Text.StringBuilder
@@ -38,7 +38,7 @@ Partial Class AjaxRequest
         Dim odocdto As DoctorSettingsDto
         ohosdto = New HospitalSettingsDto()
         Dim oreferencebll As New ReferenceBLL
-        Dim ofnindllc As New InvestigationBLL
+        Dim oInvestigationBll As New InvestigationBLL
         odocdto = New DoctorSettingsDto
         Dim odocbll As New DoctorBLL
         Dim oPhysiobll As New PhysiotherapyBLL
@@ -49,12 +49,12 @@ Partial Class AjaxRequest
             ' invariant culture so that its day/month order matches the "dd/MM/yyyy" pattern used
             ' for parsing, whatever the server culture.
             Dim inputDateStr As String = [DateTime].Today.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) + " 23:59:59"
-            Dim [Cdate] As DateTime
-            oGeneralFunction.ConvertToDate(inputDateStr, [Cdate], "dd/MM/yyyy HH:mm:ss")
+            Dim cutOffDate As DateTime
+            oGeneralFunction.ConvertToDate(inputDateStr, cutOffDate, "dd/MM/yyyy HH:mm:ss")
 
             ohosdto = oSettingsBll.GetHospitalSettings
 
-            oTblAppointment = oInPatientBLL.GetEMRInPatientList(DoCode, [Cdate], "", "REF", ohosdto.DichargeHours, "")
+            oTblInPatient = oInPatientBLL.GetEMRInPatientList(DoCode, cutOffDate, "", "REF", ohosdto.DichargeHours, "")
 
             HtmlContent.AppendLine("<div id='DivDashBoardIP' style='width: 99%; ' class='LGShadow'>")
             HtmlContent.AppendLine("   <h1>In-Patients </h1>")
@@ -88,7 +88,7 @@ Partial Class AjaxRequest
             PtCount = 0
             ' PtCount gives the 1-based serial number and the tdindxid_ suffix, so each row's id
             ' is unique within the table.
-            For Each oItem As DataRow In oTblAppointment.Rows
+            For Each oItem As DataRow In oTblInPatient.Rows
                 Dim IsChecked As Boolean = False
                 Dim PT_Alert As String = ""
                 PtCount = PtCount + 1

@@ -47,7 +47,7 @@ Partial Public Class AjaxRequest
         ' serial numbers and the "no rows" check apply per table.
         i = 0
         Dim objset As New SettingsBLL
-        Dim HospitaSetDto As New HospitalSettingsDto
+        Dim HospitalSetDto As New HospitalSettingsDto
         Dim objRef As New ReferenceBLL
 
 
@@ -57,7 +57,7 @@ Partial Public Class AjaxRequest
         Dim rowMicro As DataRow
         Dim rowPath As DataRow
         Dim rowInv As DataRow
-        Dim rowProceudure As DataRow
+        Dim rowProcedure As DataRow
         Dim ColorGray As String
         Dim TestStatusColor As String
         Dim dtImgRes As DataTable
@@ -100,7 +100,7 @@ Partial Public Class AjaxRequest
             ' notes icon, and the summary counts use them too.
             dsApp = objAppBLL.GetAppointmentDetails(Session("HoCode"), DoCode, nowdate, ToAppDate)
             dsView = objOpBLL.GetOutPatientList(DoCode, nowdate, ToAppDate, "", "", "", "")
-            HospitaSetDto = objset.GetHospitalSettings()
+            HospitalSetDto = objset.GetHospitalSettings()
 
             ' Only "App" and "Op" produce a list. The summary after this block is written for
             ' every screen value.
@@ -115,7 +115,7 @@ Partial Public Class AjaxRequest
                     strBuilder.AppendLine("        <th align='center'>Sl#</th>  ")
                     ' Mode 0 schedules by slot time and any other mode by token. Both the second
                     ' column and the time/session column follow this setting.
-                    If HospitaSetDto.AppointmentMode = 0 Then
+                    If HospitalSetDto.AppointmentMode = HospitalSettingsDto.AppointmentModes.Slot Then
                         strBuilder.AppendLine("        <th>Slot Time</th> ")
                     Else
                         strBuilder.AppendLine("        <th>Token No</th> ")
@@ -128,7 +128,7 @@ Partial Public Class AjaxRequest
                     strBuilder.AppendLine("        <th>Nationality</th> ")
                     strBuilder.AppendLine("        <th>Info</th>        ")
                     strBuilder.AppendLine("        <th>Status</th>      ")
-                    If HospitaSetDto.AppointmentMode = 0 Then
+                    If HospitalSetDto.AppointmentMode = HospitalSettingsDto.AppointmentModes.Slot Then
                         strBuilder.AppendLine("        <th>App.Time</th>      ")
                     Else
                         strBuilder.AppendLine("        <th>Session</th>      ")
@@ -145,7 +145,7 @@ Partial Public Class AjaxRequest
                     Dim appSortSql As String = ""
                     ' Appointments are ordered by slot start in slot mode and by token number
                     ' otherwise.
-                    If HospitaSetDto.AppointmentMode = 0 Then
+                    If HospitalSetDto.AppointmentMode = HospitalSettingsDto.AppointmentModes.Slot Then
                         appSortSql = "ApBk_AppFrom"
                     Else
                         appSortSql = "ApBk_AppToken"
@@ -156,7 +156,7 @@ Partial Public Class AjaxRequest
                         i = i + 1
                         strBuilder.AppendLine("<tr style='cursor:default'>")
                         strBuilder.AppendLine("<td>" & i & "</td>")
-                        If HospitaSetDto.AppointmentMode = 0 Then
+                        If HospitalSetDto.AppointmentMode = HospitalSettingsDto.AppointmentModes.Slot Then
                             If Not IsDBNull(dr("ApBk_AppFrom")) Then
                                 strBuilder.AppendLine("<td>" & objGen.GetLocalTime(dr("ApBk_AppFrom"), "hh:mm tt") & "</td>")
                             Else
@@ -223,17 +223,17 @@ Partial Public Class AjaxRequest
                         Dim vulnerableImg As String = ""
 
                         If Not IsDBNull(dr("InfectStatus")) Then
-                            Dim InfDipsNo As String = ""
+                            Dim InfDispNo As String = ""
                             If Not IsDBNull(dr("ApBk_PtNo")) Then
-                                InfDipsNo = dr("ApBk_PtNo")
+                                InfDispNo = dr("ApBk_PtNo")
                             End If
                             ' "VL" and "CN" share one icon. The Contagious class is what tells the
                             ' two apart for styling and script.
                             If dr("InfectStatus") = "VL" Then
-                                ImgRes = ImgRes + "<img id='imgalert' class='Vulnerable InfectionFlag' data-infdisptno='" & InfDipsNo & "' src='../img/Diseases.png' alt='alert img' width='16px' >"
+                                ImgRes = ImgRes + "<img id='imgalert' class='Vulnerable InfectionFlag' data-infdisptno='" & InfDispNo & "' src='../img/Diseases.png' alt='alert img' width='16px' >"
                             End If
                             If dr("InfectStatus") = "CN" Then
-                                ImgRes = ImgRes + "<img id='imgalert ' class='Vulnerable Contagious InfectionFlag' data-infdisptno='" & InfDipsNo & "' src='../img/Diseases.png' alt='alert img' width='16px'>"
+                                ImgRes = ImgRes + "<img id='imgalert ' class='Vulnerable Contagious InfectionFlag' data-infdisptno='" & InfDispNo & "' src='../img/Diseases.png' alt='alert img' width='16px'>"
                             End If
                         End If
 
@@ -293,7 +293,7 @@ Partial Public Class AjaxRequest
 
                         strBuilder.AppendLine("<td>" & MicroRes & "</td>")
                         'column Session (morning, evening, night)
-                        If HospitaSetDto.AppointmentMode = 0 Then
+                        If HospitalSetDto.AppointmentMode = HospitalSettingsDto.AppointmentModes.Slot Then
                             If Not IsDBNull(dr("AppointmentTime")) Then
                                 Dim apptime As DateTime = dr("AppointmentTime")
                                 strBuilder.AppendLine("<td>" & apptime.ToString("hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture) & "</td>")
@@ -314,7 +314,6 @@ Partial Public Class AjaxRequest
                             strBuilder.AppendLine("<td></td>")
                         End If
                         If Not IsDBNull(dr("APBK_APPDATE")) Then
-                            'column Request by Enhancement Id 433
                             'If AppointmentDate Change day not submit visit once again 
 
                             If (dr("APBK_APPARRIVALMARK") <> "Y" And objGen.GetDateString(dr("APBK_APPDATE"), "dd/MM/yyyy") = objGen.GetDateString(Date.Today, "dd/MM/yyyy")) AndAlso dr("ApBk_AppCancel") = "N" Then
@@ -422,7 +421,7 @@ Partial Public Class AjaxRequest
                     ' Every optional header in this block has a matching optional cell in the row
                     ' loop, added in the same order. If a condition changes on one side only,
                     ' every later column shifts under the wrong heading.
-                    If HospitaSetDto.ShowPatientTypeInList = "Y" Then
+                    If HospitalSetDto.ShowPatientTypeInList = "Y" Then
                         strBuilder.AppendLine("        <th style= 'text-align:left;'>Patient Type</th>")
                     End If
                     strBuilder.AppendLine("        <th style='text-align: left;'>Contacts</th>")
@@ -434,7 +433,7 @@ Partial Public Class AjaxRequest
                         End If
                     End If
                     strBuilder.AppendLine("        <th>Token</th>")
-                    If HospitaSetDto.AppointmentMode = 1 Then
+                    If HospitalSetDto.AppointmentMode = HospitalSettingsDto.AppointmentModes.Token Then
                         strBuilder.AppendLine("        <th>Session</th>")
                     Else
                         strBuilder.AppendLine("        <th>App Time</th>")
@@ -442,7 +441,7 @@ Partial Public Class AjaxRequest
                     ' In token mode, a computed App Time column is added after Session when the
                     ' doctor shows appointment times for all patients ("Y") or for booked patients
                     ' only ("A").
-                    If HospitaSetDto.AppointmentMode = 1 And (objDocSetDto.ShowAppointmentTimeinPatList = "Y" Or objDocSetDto.ShowAppointmentTimeinPatList = "A") Then
+                    If HospitalSetDto.AppointmentMode = HospitalSettingsDto.AppointmentModes.Token And (objDocSetDto.ShowAppointmentTimeinPatList = "Y" Or objDocSetDto.ShowAppointmentTimeinPatList = "A") Then
                         strBuilder.AppendLine("        <th>App Time</th>")
                     End If
                     strBuilder.AppendLine("        <th style='text-align: left;'>Arrival Time</th>")
@@ -474,7 +473,7 @@ Partial Public Class AjaxRequest
                     ' is the token in token mode and the visit serial number otherwise. Without
                     ' that setting no sort expression is used.
                     If objDocSetDto.OrderByToken = "Y" Then
-                        If HospitaSetDto.AppointmentMode = 1 Then
+                        If HospitalSetDto.AppointmentMode = HospitalSettingsDto.AppointmentModes.Token Then
                             sorting = "vsn_token ASC"
                         Else
                             sorting = "VSN_SERIALNO ASC"
@@ -501,7 +500,7 @@ Partial Public Class AjaxRequest
                         If IsDBNull(dr("PATIENTPHOTO")) Then
                             strBuilder.AppendLine("<img src='../img/nophoto.png' style='width:20px;vertical-align: middle;' id='imgPatient'/>")
                         Else
-                            strBuilder.AppendLine("<img src='" + HospitaSetDto.WebImagePath & "/PatientPhoto/" & HttpUtility.HtmlEncode(dr("PATIENTPHOTO").ToString()) & "' style='width:20px;vertical-align: middle;' id='imgPatient'/>")
+                            strBuilder.AppendLine("<img src='" + HospitalSetDto.WebImagePath & "/PatientPhoto/" & HttpUtility.HtmlEncode(dr("PATIENTPHOTO").ToString()) & "' style='width:20px;vertical-align: middle;' id='imgPatient'/>")
                         End If
 
                         ' The salutation alias has its dots removed and one ". " added back, so an
@@ -564,7 +563,7 @@ Partial Public Class AjaxRequest
                         strBuilder.AppendLine("<td title='" & HttpUtility.HtmlEncode(dr("Nationality").ToString()) & "'><span style='width: auto; display: inline-block; text-overflow: ellipsis; max-width:65px;overflow: hidden; vertical-align: middle;'>" & HttpUtility.HtmlEncode(dr("Nationality").ToString()) & "</span></td>")
                         ''column patient type (inpatient/observation)
 
-                        If HospitaSetDto.ShowPatientTypeInList = "Y" Then
+                        If HospitalSetDto.ShowPatientTypeInList = "Y" Then
                             If Not IsDBNull(dr("PatientType")) Then
                                 strBuilder.AppendLine("<td>" & HttpUtility.HtmlEncode(dr("PatientType").ToString()) & "</td>")
                             Else
@@ -584,7 +583,7 @@ Partial Public Class AjaxRequest
                         ' the token itself is shown. When the doctor displays tokens, a button is
                         ' placed beside the number, and TokenDispTV chooses the TV icon over the
                         ' megaphone.
-                        If HospitaSetDto.AppointmentMode <> 1 Then
+                        If HospitalSetDto.AppointmentMode <> HospitalSettingsDto.AppointmentModes.Token Then
                             If Not objDocSetDto1.DispToken = "Y" Then
                                 strBuilder.AppendLine("<td>" & dr("VSN_SERIALNO") & "</td>") 'column token
                             Else
@@ -595,7 +594,7 @@ Partial Public Class AjaxRequest
                                 End If
 
                             End If
-                        ElseIf HospitaSetDto.AppointmentMode = 1 Then
+                        ElseIf HospitalSetDto.AppointmentMode = HospitalSettingsDto.AppointmentModes.Token Then
                             If objDocSetDto1.DispToken = "Y" Then
                                 If objDocSetDto.TokenDispTV = "Y" Then
                                     strBuilder.AppendLine("<td class='Tokendisp' ><img id='imgBtnToken' runat='server' src='../tv/img/Display.png' onclick='toggleDropList();' alt='' title='TV Display' class='NewButton' style='padding: 0px; cursor: pointer; width: 21px; height: 19px; margin-top: 1px;' /><span style='text-align:right;display:inline-block;width: 18px;' >" & dr("vsn_token") & "</span></td>")
@@ -607,7 +606,7 @@ Partial Public Class AjaxRequest
                             End If
                         End If
                         'column Time
-                        If HospitaSetDto.AppointmentMode = 1 Then
+                        If HospitalSetDto.AppointmentMode = HospitalSettingsDto.AppointmentModes.Token Then
                             strBuilder.AppendLine("<td title='" & HttpUtility.HtmlEncode(dr("CSC_DESC").ToString()) & "'>" & HttpUtility.HtmlEncode(dr("csc_alias").ToString()) & "</td>")
                         Else
                             If Not IsDBNull(dr("AppointmentTime")) Then
@@ -622,7 +621,7 @@ Partial Public Class AjaxRequest
                         ' Every branch of this block writes exactly one cell. That keeps the row
                         ' in step with the extra App Time header added under the same condition in
                         ' the header.
-                        If HospitaSetDto.AppointmentMode = 1 And (objDocSetDto.ShowAppointmentTimeinPatList = "Y" Or objDocSetDto.ShowAppointmentTimeinPatList = "A") Then
+                        If HospitalSetDto.AppointmentMode = HospitalSettingsDto.AppointmentModes.Token And (objDocSetDto.ShowAppointmentTimeinPatList = "Y" Or objDocSetDto.ShowAppointmentTimeinPatList = "A") Then
                             Dim dtAppSetting As New DataTable
                             ' Token settings are looked up for every row with that row's own
                             ' do_code and cs_code. Rows in an all-doctors list may each belong to
@@ -661,7 +660,7 @@ Partial Public Class AjaxRequest
                                     ' With "A", only rows that came from a booking get a time:
                                     ' BookingNo must be present and non-zero. Walk-in tokens get
                                     ' an empty cell. With "Y", every row gets a time.
-                                    If objDocSetDto.ShowAppointmentTimeinPatList = "A" Then 'added for showing appointment time only for appointment patient based on doctor settings
+                                    If objDocSetDto.ShowAppointmentTimeinPatList = "A" Then
                                         If Not IsDBNull(dr("BookingNo")) Then
                                             If dr("BookingNo") <> 0 Then
                                                 strBuilder.AppendLine("<td>" & objGen.GetDateString(datetime, "hh:mm tt") & "</td>")
@@ -781,7 +780,7 @@ Partial Public Class AjaxRequest
 
                         ' Doctor remark icons are shown only when the hospital keeps remarks per
                         ' doctor and the row has at least one remark.
-                        If HospitaSetDto.Docwisepatremarks = "Y" Then
+                        If HospitalSetDto.Docwisepatremarks = "Y" Then
                             If dr("DrRemarksCnt") > 0 Then
                                 MicroRes = MicroRes & "<img src='../Img/Remarks.png' title='Doctor Remarks'/>"
                             End If
@@ -791,15 +790,15 @@ Partial Public Class AjaxRequest
                         ' same icon. data-infdisptno carries the patient number, or an empty value
                         ' when there is none.
                         If Not IsDBNull(dr("InfectStatus")) Then
-                            Dim InfDipsNo As String = ""
+                            Dim InfDispNo As String = ""
                             If Not IsDBNull(dr("PT_NO")) Then
-                                InfDipsNo = dr("PT_NO")
+                                InfDispNo = dr("PT_NO")
                             End If
                             If dr("InfectStatus") = "VL" Then
-                                MicroRes = MicroRes & "<img id='imgalert' class='Vulnerable InfectionFlag'  data-infdisptno='" & InfDipsNo & "' src='../img/Diseases.png' alt='alert img' width='16px' />"
+                                MicroRes = MicroRes & "<img id='imgalert' class='Vulnerable InfectionFlag'  data-infdisptno='" & InfDispNo & "' src='../img/Diseases.png' alt='alert img' width='16px' />"
                             End If
                             If dr("InfectStatus") = "CN" Then
-                                MicroRes = MicroRes & "<img id='imgalert' class='Vulnerable Contagious InfectionFlag'  data-infdisptno='" & InfDipsNo & "' src='../img/Diseases.png' alt='alert img' width='16px' />"
+                                MicroRes = MicroRes & "<img id='imgalert' class='Vulnerable Contagious InfectionFlag'  data-infdisptno='" & InfDispNo & "' src='../img/Diseases.png' alt='alert img' width='16px' />"
                             End If
                         End If
 
@@ -1016,7 +1015,7 @@ Partial Public Class AjaxRequest
                     strBuilder.AppendLine("        <th style='text-align: left;'>Age/Gender</th>")
                     strBuilder.AppendLine("        <th style='text-align: left;'>Type</th>")
                     strBuilder.AppendLine("        <th style='text-align: left;'>Nationality</th>")
-                    If HospitaSetDto.ShowPatientTypeInList = "Y" Then
+                    If HospitalSetDto.ShowPatientTypeInList = "Y" Then
                         strBuilder.AppendLine("        <th style='text-align:left;'>Patient Type</th>")
                     End If
                     strBuilder.AppendLine("        <th style='text-align: left;'>Contacts</th>")
@@ -1026,12 +1025,12 @@ Partial Public Class AjaxRequest
                         End If
                     End If
                     strBuilder.AppendLine("        <th>Token</th>")
-                    If HospitaSetDto.AppointmentMode = 1 Then
+                    If HospitalSetDto.AppointmentMode = HospitalSettingsDto.AppointmentModes.Token Then
                         strBuilder.AppendLine("        <th>Session</th>")
                     Else
                         strBuilder.AppendLine("        <th>App Time</th>")
                     End If
-                    If HospitaSetDto.AppointmentMode = 1 And (objDocSetDto.ShowAppointmentTimeinPatList = "Y" Or objDocSetDto.ShowAppointmentTimeinPatList = "A") Then
+                    If HospitalSetDto.AppointmentMode = HospitalSettingsDto.AppointmentModes.Token And (objDocSetDto.ShowAppointmentTimeinPatList = "Y" Or objDocSetDto.ShowAppointmentTimeinPatList = "A") Then
                         strBuilder.AppendLine("        <th>App Time</th>")
                     End If
                     strBuilder.AppendLine("        <th style='text-align: left;'>Arrival Time</th>")
@@ -1073,7 +1072,7 @@ Partial Public Class AjaxRequest
                         If IsDBNull(dr("PATIENTPHOTO")) Then
                             strBuilder.AppendLine("<img src='../img/nophoto.png' style='width:20px;vertical-align: middle;' id='imgPatient'/>")
                         Else
-                            strBuilder.AppendLine("<img src='" + HospitaSetDto.WebImagePath & "/PatientPhoto/" & HttpUtility.HtmlEncode(dr("PATIENTPHOTO").ToString()) & "' style='width:20px;vertical-align: middle;' id='imgPatient'/>")
+                            strBuilder.AppendLine("<img src='" + HospitalSetDto.WebImagePath & "/PatientPhoto/" & HttpUtility.HtmlEncode(dr("PATIENTPHOTO").ToString()) & "' style='width:20px;vertical-align: middle;' id='imgPatient'/>")
                         End If
 
                         strBuilder.AppendLine("<span class='spnPatientName'>" + HttpUtility.HtmlEncode(dr("sac_alias").ToString().Replace(".", "") & ". " & dr("PATIENTNAME").ToString()) & "</span></td>")
@@ -1124,7 +1123,7 @@ Partial Public Class AjaxRequest
 
                         strBuilder.AppendLine("<td title='" & HttpUtility.HtmlEncode(dr("Nationality").ToString()) & "'><span style='width: auto; display: inline-block; text-overflow: ellipsis; max-width:65px;overflow: hidden; vertical-align: middle;'>" & HttpUtility.HtmlEncode(dr("Nationality").ToString()) & "</span></td>")
                         ''column patient type (inpatient/observation)
-                        If HospitaSetDto.ShowPatientTypeInList = "Y" Then
+                        If HospitalSetDto.ShowPatientTypeInList = "Y" Then
                             If Not IsDBNull(dr("PatientType")) Then
                                 strBuilder.AppendLine("<td>" & HttpUtility.HtmlEncode(dr("PatientType").ToString()) & "</td>")
                             Else
@@ -1142,7 +1141,7 @@ Partial Public Class AjaxRequest
 
                         ' Consulted rows show the plain token or serial number, without the token
                         ' display button used in the waiting list.
-                        If HospitaSetDto.AppointmentMode = 1 Then
+                        If HospitalSetDto.AppointmentMode = HospitalSettingsDto.AppointmentModes.Token Then
                             strBuilder.AppendLine("<td>" & dr("vsn_token") & "</td>") 'column token
                             strBuilder.AppendLine("<td title='" & HttpUtility.HtmlEncode(dr("CSC_DESC").ToString()) & "'>" & HttpUtility.HtmlEncode(dr("csc_alias").ToString()) & "</td>")
                         Else
@@ -1155,7 +1154,7 @@ Partial Public Class AjaxRequest
                             End If
                         End If
 
-                        If HospitaSetDto.AppointmentMode = 1 And (objDocSetDto.ShowAppointmentTimeinPatList = "Y" Or objDocSetDto.ShowAppointmentTimeinPatList = "A") Then
+                        If HospitalSetDto.AppointmentMode = HospitalSettingsDto.AppointmentModes.Token And (objDocSetDto.ShowAppointmentTimeinPatList = "Y" Or objDocSetDto.ShowAppointmentTimeinPatList = "A") Then
                             Dim dtAppSetting As New DataTable
                             dtAppSetting = objAppBLL.GetDocTokenSettings(dr("do_code"), Session("HoCode"), dr("cs_code"))
                             Dim apptime As Integer = 0
@@ -1173,7 +1172,7 @@ Partial Public Class AjaxRequest
                                 objGen.ConvertToDate(appstime, datetime, "dd/MM/yyyy hh:mm tt")
                                 If apptime <> 0 Then
                                     datetime = datetime.AddMinutes((dr("vsn_token") - 1) * apptime)
-                                    If objDocSetDto.ShowAppointmentTimeinPatList = "A" Then 'added for showing appointment time only for appointment patient based on doctor settings
+                                    If objDocSetDto.ShowAppointmentTimeinPatList = "A" Then
                                         If Not IsDBNull(dr("BookingNo")) Then
                                             If dr("BookingNo") <> 0 Then
                                                 strBuilder.AppendLine("<td>" & objGen.GetDateString(datetime, "hh:mm tt") & "</td>")
@@ -1214,16 +1213,16 @@ Partial Public Class AjaxRequest
                         End If
                         'column Info - Images (Vulnerable, Arrived)
                         strAgeSex = ""
-                        Dim AppDate2 As String = ""
+                        Dim AppPtno2 As String = ""
                         ' In the consulted list the notes lookup matches on patient number only.
                         ' The first matching appointment decides whether the notes icon is shown.
                         If dsApp.Select("ApBk_PtNo = '" & dr("PT_NO") & "'").Length > 0 Then
                             Dim dtNot As New DataTable
                             dtNot = dsApp.Select("ApBk_PtNo = '" & dr("PT_NO") & "'").CopyToDataTable
                             If Not IsDBNull(dtNot.Rows(0)("ApBk_PtNo")) AndAlso Not IsDBNull(dtNot.Rows(0)("ApBk_AppRemarks")) Then
-                                AppDate2 = dtNot.Rows(0)("ApBk_PtNo")
+                                AppPtno2 = dtNot.Rows(0)("ApBk_PtNo")
 
-                                strAgeSex = strAgeSex + "<img id='imgNotes' class='AppointNotes'  data-infdisptno='" & AppDate2 & "' data-bkslno='" & dr("BookingNo") & "' src='../img/Letters.png' >"
+                                strAgeSex = strAgeSex + "<img id='imgNotes' class='AppointNotes'  data-infdisptno='" & AppPtno2 & "' data-bkslno='" & dr("BookingNo") & "' src='../img/Letters.png' >"
                             End If
                         End If
 
@@ -1292,22 +1291,22 @@ Partial Public Class AjaxRequest
                                 strAgeSex = strAgeSex + "<img src='../Img/followup.png' title='FollowUp'/>"
                             End If
                         End If
-                        If HospitaSetDto.Docwisepatremarks = "Y" Then
+                        If HospitalSetDto.Docwisepatremarks = "Y" Then
                             If dr("DrRemarksCnt") > 0 Then
                                 strAgeSex = strAgeSex + "<img src='../Img/Remarks.png' title='Doctor Remarks'/>"
                             End If
                         End If
 
                         If Not IsDBNull(dr("InfectStatus")) Then
-                            Dim InfDipsNo As String = ""
+                            Dim InfDispNo As String = ""
                             If Not IsDBNull(dr("PT_NO")) Then
-                                InfDipsNo = dr("PT_NO")
+                                InfDispNo = dr("PT_NO")
                             End If
                             If dr("InfectStatus") = "VL" Then
-                                strAgeSex = strAgeSex & "<img id='imgalert' class='Vulnerable InfectionFlag' data-infdisptno='" & InfDipsNo & "' src='../img/Diseases.png' alt='alert img' width='16px' />"
+                                strAgeSex = strAgeSex & "<img id='imgalert' class='Vulnerable InfectionFlag' data-infdisptno='" & InfDispNo & "' src='../img/Diseases.png' alt='alert img' width='16px' />"
                             End If
                             If dr("InfectStatus") = "CN" Then
-                                strAgeSex = strAgeSex & "<img id='imgalert' class='Vulnerable Contagious InfectionFlag' data-infdisptno='" & InfDipsNo & "' src='../img/Diseases.png' alt='alert img' width='16px' />"
+                                strAgeSex = strAgeSex & "<img id='imgalert' class='Vulnerable Contagious InfectionFlag' data-infdisptno='" & InfDispNo & "' src='../img/Diseases.png' alt='alert img' width='16px' />"
                             End If
                         End If
 
