@@ -111,7 +111,7 @@ Partial Public Class AjaxRequest
         Dim EmpBLL As New Cylaza.Mediware.CAS.Domain.DialysisBLL
         Dim AppDTO As New DialAppoinment
         Dim bTable As New DataTable
-        Dim DialTable As DataTable
+        Dim DocTable As DataTable
         Dim VisitsTable As DataTable
         Dim PatientDateBirth As Date
         Dim dob As String
@@ -134,12 +134,12 @@ Partial Public Class AjaxRequest
         spec = ""
         AppDTO = EmpBLL.GetAppoinmentDTO(Bkslno)
         VisitsTable = EmpBLL.GetDialysisVisits(AppDTO.DV_SLNO, "")
-        DialTable = objDoc.GetDatatable("", "", "", "")
+        DocTable = objDoc.GetDatatable("", "", "", "")
         If VisitsTable.Rows.Count > 0 Then
             ' The doctor comes from the first visit row only. Select(...)(0) throws if no doctor
             ' in the table has that code.
-            doc = DialTable.Select("[DoCode]='" & VisitsTable.Rows(0)("DO_CODE") & "'")(0)("DOCNAME")
-            spec = DialTable.Select("[DoCode]='" & VisitsTable.Rows(0)("DO_CODE") & "'")(0)("DocSpeciality")
+            doc = DocTable.Select("[DoCode]='" & VisitsTable.Rows(0)("DO_CODE") & "'")(0)("DOCNAME")
+            spec = DocTable.Select("[DoCode]='" & VisitsTable.Rows(0)("DO_CODE") & "'")(0)("DocSpeciality")
         End If
         PatTable = New DataTable
         ' With no patient number the table stays empty, so the birth date falls back to the one

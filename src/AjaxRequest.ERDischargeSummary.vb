@@ -36,7 +36,7 @@ Partial Public Class AjaxRequest
         Dim strTmp As String = ""
         Dim dtArrivalTime As DateTime = Date.Now()
         Dim nasl As Integer = 0
-        Dim F As String = ""
+        Dim sLocation As String = ""
         Dim sHTML As String = String.Empty
         Dim StrcondIDSB As New StringBuilder()
         Dim StrICDSB As New StringBuilder()
@@ -81,7 +81,7 @@ Partial Public Class AjaxRequest
                 ' The patient and doctor passed here come from the request fields pt_no and
                 ' DoCode, not from the method arguments. dtArrivalTime is still Date.Now unless a
                 ' nurse note supplied ENT_DATE. nasl is 0 when there is no note.
-                Dim dtArrival As DataTable = objBLLctrldsk.LoadArrivalDate(dtArrivalTime, nasl, F, Request("pt_no"), Request("DoCode"), visitno, "ERASSESSMENT")
+                Dim dtArrival As DataTable = objBLLctrldsk.LoadArrivalDate(dtArrivalTime, nasl, sLocation, Request("pt_no"), Request("DoCode"), visitno, "ERASSESSMENT")
                 If Not dtArrival Is Nothing AndAlso dtArrival.Rows.Count > 0 Then
                     drow = dtArrival.Rows(0)
                     If Not IsDBNull(drow("NAD_ARRIVALTIME")) Then

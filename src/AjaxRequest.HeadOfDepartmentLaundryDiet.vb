@@ -202,14 +202,14 @@ Partial Class AjaxRequest
             Dim strHead As String = ""
             Dim dgCode As String = ""
             Dim ddDate As String = ""
-            Dim strDtiume As String = ""
-            Dim strPatientSlno As String = ""
+            Dim strSupplyTimeCode As String = ""
+            Dim strDietSlno As String = ""
             For Each dr As DataRow In dtString.Rows
                 dtstring1 = oBLLPatDBkng.LoadDietDetails(dr("DietSlno"))
                 If dtstring1 IsNot Nothing AndAlso dtstring1.Rows.Count > 0 Then
                     For Each drrow As DataRow In dtstring1.Rows
                         '' Booked From Date '''
-                        If Not IsDBNull(drrow("DBDDATE")) AndAlso strPatientSlno <> dr("DIETSLNO") Then
+                        If Not IsDBNull(drrow("DBDDATE")) AndAlso strDietSlno <> dr("DIETSLNO") Then
                             tblhtml.AppendLine("<tr class='DataRow'>")
                             tblhtml.AppendLine("<td class='TableData'   style='background-color:rgb(234, 225, 232);font-weight:bold;'> " & IIf(IsDBNull(drrow("DBDDATE")), "", drrow("DBDDATE")) & "</td>")
                             dt = oInpatdietbookingbll.LoadNpoDetails(sPatientNo, VisitIpNo, OPIP)
@@ -280,8 +280,8 @@ Partial Class AjaxRequest
                         LoopIndex = LoopIndex + 1
                         strHead = IIf(IsDBNull(drrow("DG_CODE")), "", drrow("DG_CODE"))
                         ddDate = IIf(IsDBNull(drrow("DBDDATE")), "", drrow("DBDDATE"))
-                        strDtiume = IIf(IsDBNull(drrow("CS_CODE")), "", drrow("CS_CODE"))
-                        strPatientSlno = IIf(IsDBNull(dr("DIETSLNO")), "", dr("DIETSLNO"))
+                        strSupplyTimeCode = IIf(IsDBNull(drrow("CS_CODE")), "", drrow("CS_CODE"))
+                        strDietSlno = IIf(IsDBNull(dr("DIETSLNO")), "", dr("DIETSLNO"))
 
 
                     Next

@@ -283,7 +283,7 @@ Partial Public Class AjaxRequest
                            strTempProcName = InvestRow("PROCNAME")
                         End If
 
-                        htmlstr = htmlstr & "<td class='TableData' style='color:#000203;font-weight:bold;text-align:left;padding:5px;box-shadow: 1px 1px 1px 1px rgb(174, 215, 235);' colspan='4' >" & HttpUtility.HtmlEncode(Convert.ToString(strTempProcName)) & "</td>"
+                        htmlstr = htmlstr & "<td class='TableData' style='color:#000203;font-weight:bold;text-align:left;padding:5px;box-shadow: 1px 1px 1px 1px rgb(174, 215, 235);' colspan='4' >" & HttpUtility.HtmlEncode(strTempProcName) & "</td>"
                         htmlstr = htmlstr & "</tr>"
                         htmlstr = htmlstr & "<tr><td></td></tr>"
                      End If

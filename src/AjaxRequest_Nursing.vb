@@ -9,7 +9,7 @@ Imports Cylaza.Mediware.CAS.Domain
 Imports Cylaza.Sysatro.CAS.CrossCutting
 Imports System.Web.Services
 Imports System.Web.Script.Services
-Imports System.web.UI.WebcontrolS
+Imports System.Web.UI.WebControls
 Imports Cylaza.Sysatro.Security
 Imports System.IO
 
@@ -21,7 +21,7 @@ Partial Class AjaxRequest
         Dim BllLabResult As New LabResultBLL()
         Dim dtLabResult As New DataTable
         Dim objgen As New GenFunction()
-        Dim dtChemistry As New DataTable
+        Dim dtHistopath As New DataTable
         Dim dtGtt As New DataTable
         Dim dtDifferent As New DataTable
         Dim dtNormalValue As New DataTable
@@ -34,10 +34,10 @@ Partial Class AjaxRequest
         Dim rowHistopath As DataRow()
         Dim BMD_DATE As DateTime
         Dim BMD_COLL As Date
-        Dim i_PdNormal As Integer
+        Dim iResultRow As Integer
         Dim iCNT As Integer
-        Dim blnIsEmpty As Boolean = False
-        Dim rowWHEND As DataRow()
+        Dim blnGroupVisible As Boolean = False
+        Dim rowHidden As DataRow()
         Dim PdCode As String = ""
         Dim iRow As Integer = 0
         Dim dtReportDetail As New DataTable
@@ -47,11 +47,11 @@ Partial Class AjaxRequest
         Dim newconstr As New StringBuilder()
         Dim newstr As String = ""
         Dim strPdHEADER As String = ""
-        Dim PullOffSET2 As String = ""
-        Dim PullOffSET As String = ""
-        Dim strTestName As String
+        Dim strPrevPdCode As String = ""
+        Dim strCurPdCode As String = ""
+        Dim strSampleTime As String
         Dim UrineResult As Boolean = False
-        Dim i_PdNospace As Integer
+        Dim iNormalRow As Integer
         Dim strstool As String
         Dim strsem As String
         Dim tempresult As String
@@ -122,8 +122,8 @@ Partial Class AjaxRequest
                 End If
 
 
-                For i_PdNormal = 0 To rowResult.Length - 1
-                    If rowResult(i_PdNormal).Item("TSC_CHECKED") = "P" Then
+                For iResultRow = 0 To rowResult.Length - 1
+                    If rowResult(iResultRow).Item("TSC_CHECKED") = "P" Then
                         ProvisionalResultTitle = "<span class='Provisional' title='Provisional Result'>P</span>"
                         ProvisionalResultTitleclass = "class='ProvisionalColor' title='Provisional Result' "
                         ProvisionalResultTitled = True
@@ -132,55 +132,55 @@ Partial Class AjaxRequest
                         ProvisionalResultTitleclass = ""
                     End If
 
-                    Select Case (rowResult(i_PdNormal).Item("PDC_REPTYPE").ToString)
+                    Select Case (rowResult(iResultRow).Item("PDC_REPTYPE").ToString)
 
                         Case "I", "N", "X", "H", "J", "K", "M", "C", "G", "D", "P", "L", "F", "R", "S", "Y", "E", "U"
 
-                            PullOffSET = rowResult(i_PdNormal).Item("PD_CODE")
+                            strCurPdCode = rowResult(iResultRow).Item("PD_CODE")
 
-                            PdCode = rowResult(i_PdNormal).Item("PD_CODE")
+                            PdCode = rowResult(iResultRow).Item("PD_CODE")
 
                             If strPdHEADER <> PdCode Then
                                 strHTML = strHTML & NIXString(iRow)
-                                rowWHEND = dtLabResult.Select("TSC_RESULTHIDE='Y' and do_code<>'" & Replace(Request("docode"), "'", "''") & "' and PDC_REPTYPE='N' and PGC_DESC='" & Replace((rowResult(i_PdNormal).Item("PGC_DESC")).ToString, "'", "''") & "'", "", DataViewRowState.CurrentRows)
-                                If rowWHEND.Length > 0 And Request.Item("Module") = "WE" Then
-                                    Dim rowclient() As DataRow
-                                    rowclient = dtLabResult.Select("TSC_RESULTHIDE='N' and do_code<>'" & Replace(Request("docode"), "'", "''") & "' and PDC_REPTYPE='N' and PGC_DESC='" & Replace((rowResult(i_PdNormal).Item("PGC_DESC")).ToString, "'", "''") & "'", "", DataViewRowState.CurrentRows)
-                                    If rowclient.Length > 0 Then
-                                        blnIsEmpty = True
+                                rowHidden = dtLabResult.Select("TSC_RESULTHIDE='Y' and do_code<>'" & Replace(Request("docode"), "'", "''") & "' and PDC_REPTYPE='N' and PGC_DESC='" & Replace((rowResult(iResultRow).Item("PGC_DESC")).ToString, "'", "''") & "'", "", DataViewRowState.CurrentRows)
+                                If rowHidden.Length > 0 And Request.Item("Module") = "WE" Then
+                                    Dim rowShown() As DataRow
+                                    rowShown = dtLabResult.Select("TSC_RESULTHIDE='N' and do_code<>'" & Replace(Request("docode"), "'", "''") & "' and PDC_REPTYPE='N' and PGC_DESC='" & Replace((rowResult(iResultRow).Item("PGC_DESC")).ToString, "'", "''") & "'", "", DataViewRowState.CurrentRows)
+                                    If rowShown.Length > 0 Then
+                                        blnGroupVisible = True
                                     Else
-                                        blnIsEmpty = False
+                                        blnGroupVisible = False
                                     End If
 
                                 Else
-                                    blnIsEmpty = True
+                                    blnGroupVisible = True
 
                                 End If
 
-                                If blnIsEmpty = True Then
-                                    strHTML = strHTML & "<div  id='DivGroup' class='SubText' >" & (rowResult(i_PdNormal).Item("PGC_DESC")).ToString & "</div><br>"
+                                If blnGroupVisible = True Then
+                                    strHTML = strHTML & "<div  id='DivGroup' class='SubText' >" & (rowResult(iResultRow).Item("PGC_DESC")).ToString & "</div><br>"
 
                                 End If
 
                             End If
 
-                            If blnIsEmpty = True AndAlso PullOffSET2 <> PullOffSET AndAlso rowResult(i_PdNormal).Item("PD_CODE") <> rowResult(i_PdNormal).Item("tsc_pdcodesub") Then
+                            If blnGroupVisible = True AndAlso strPrevPdCode <> strCurPdCode AndAlso rowResult(iResultRow).Item("PD_CODE") <> rowResult(iResultRow).Item("tsc_pdcodesub") Then
                                 strHTML = strHTML & NIXString(iRow)
-                                strHTML = strHTML & "<div  id='DivItem' class='Items'>" & (rowResult(i_PdNormal).Item("TESTGROUPDESC")).ToString & "</div>"
+                                strHTML = strHTML & "<div  id='DivItem' class='Items'>" & (rowResult(iResultRow).Item("TESTGROUPDESC")).ToString & "</div>"
                             End If
 
-                            Select Case (rowResult(i_PdNormal).Item("PDC_REPTYPE"))
+                            Select Case (rowResult(iResultRow).Item("PDC_REPTYPE"))
 
 
                                 Case "I", "N", "X"
 
 
-                                    If (PullOffSET2 <> PullOffSET Or iRow = 0) Then
+                                    If (strPrevPdCode <> strCurPdCode Or iRow = 0) Then
                                         strHTML = strHTML & "<div id='LabTable' class='InnTable'>"
                                         strHTML = strHTML & "<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'>"
                                         strHTML = strHTML & "<tbody>"
 
-                                        If blnIsEmpty = True Then
+                                        If blnGroupVisible = True Then
                                             strHTML = strHTML & "<tr> <td class='TableHead' width='20%'>Date</td>"
 
                                             strHTML = strHTML & "<td class='TableHead' width='30%'>Test Name</td>"
@@ -191,33 +191,33 @@ Partial Class AjaxRequest
                                     End If
 
 
-                                    If Request.Item("Module") = "WE" And rowResult(i_PdNormal).Item("TSC_RESULTHIDE") = "Y" And rowResult(i_PdNormal).Item("DO_CODE") <> Request("docode") Then
+                                    If Request.Item("Module") = "WE" And rowResult(iResultRow).Item("TSC_RESULTHIDE") = "Y" And rowResult(iResultRow).Item("DO_CODE") <> Request("docode") Then
 
                                     Else
-                                        blnIsEmpty = True
-                                        BMD_DATE = rowResult(i_PdNormal).Item("BMD_DATE")
+                                        blnGroupVisible = True
+                                        BMD_DATE = rowResult(iResultRow).Item("BMD_DATE")
                                         strHTML = strHTML & "<tr " & ProvisionalResultTitleclass & "><td class='TableData' >" & objgen.GetDateString(BMD_DATE) & "</td>"
 
-                                        strHTML = strHTML & "<td class='TableData' nowrap='" & "" & "'>" & rowResult(i_PdNormal).Item("PDC_PRINT") & "</td>"
+                                        strHTML = strHTML & "<td class='TableData' nowrap='" & "" & "'>" & rowResult(iResultRow).Item("PDC_PRINT") & "</td>"
 
-                                        If rowResult(i_PdNormal).Item("TSC_RESULTHIDE") = "N" Or Request.Item("Module") = "WE" Then
-                                            If Not IsDBNull(rowResult(i_PdNormal).Item("TSC_RESULT")) And rowResult(i_PdNormal).Item("TSC_RESULT").ToString.Trim <> "" Then
+                                        If rowResult(iResultRow).Item("TSC_RESULTHIDE") = "N" Or Request.Item("Module") = "WE" Then
+                                            If Not IsDBNull(rowResult(iResultRow).Item("TSC_RESULT")) And rowResult(iResultRow).Item("TSC_RESULT").ToString.Trim <> "" Then
 
-                                                strHTML = strHTML & "<td  class='TableData FB'>" & ProvisionalResultTitle & "" & HttpUtility.HtmlEncode(rowResult(i_PdNormal).Item("TSC_RESULT").ToString) & " " & IIf(IsDBNull(rowResult(i_PdNormal).Item("tsc_resultsymbol")), "", rowResult(i_PdNormal).Item("tsc_resultsymbol")) & "</td>"
+                                                strHTML = strHTML & "<td  class='TableData FB'>" & ProvisionalResultTitle & "" & HttpUtility.HtmlEncode(rowResult(iResultRow).Item("TSC_RESULT").ToString) & " " & IIf(IsDBNull(rowResult(iResultRow).Item("tsc_resultsymbol")), "", rowResult(iResultRow).Item("tsc_resultsymbol")) & "</td>"
 
-                                            ElseIf Not IsDBNull(rowResult(i_PdNormal).Item("TSN_RESULT")) And rowResult(i_PdNormal).Item("TSN_RESULT").ToString.Trim <> "" Then
+                                            ElseIf Not IsDBNull(rowResult(iResultRow).Item("TSN_RESULT")) And rowResult(iResultRow).Item("TSN_RESULT").ToString.Trim <> "" Then
 
-                                                If IsNumeric(rowResult(i_PdNormal).Item("TSN_FROM_NORM")) And IsNumeric(rowResult(i_PdNormal).Item("TSN_TO_NORM")) Then
+                                                If IsNumeric(rowResult(iResultRow).Item("TSN_FROM_NORM")) And IsNumeric(rowResult(iResultRow).Item("TSN_TO_NORM")) Then
 
-                                                    If rowResult(i_PdNormal).Item("TSN_RESULT") < rowResult(i_PdNormal).Item("TSN_FROM_NORM") Or rowResult(i_PdNormal).Item("TSN_RESULT") > rowResult(i_PdNormal).Item("TSN_TO_NORM") Then
-                                                        strHTML = strHTML & "<td  class='TableData FB'>" & ProvisionalResultTitle & "<span style='color:red'>" & Val(rowResult(i_PdNormal).Item("TSN_RESULT")) & "  " & IIf(IsDBNull(rowResult(i_PdNormal).Item("tsc_resultsymbol")), "", rowResult(i_PdNormal).Item("tsc_resultsymbol")) & "</span></td>"
+                                                    If rowResult(iResultRow).Item("TSN_RESULT") < rowResult(iResultRow).Item("TSN_FROM_NORM") Or rowResult(iResultRow).Item("TSN_RESULT") > rowResult(iResultRow).Item("TSN_TO_NORM") Then
+                                                        strHTML = strHTML & "<td  class='TableData FB'>" & ProvisionalResultTitle & "<span style='color:red'>" & Val(rowResult(iResultRow).Item("TSN_RESULT")) & "  " & IIf(IsDBNull(rowResult(iResultRow).Item("tsc_resultsymbol")), "", rowResult(iResultRow).Item("tsc_resultsymbol")) & "</span></td>"
                                                     Else
-                                                        strHTML = strHTML & "<td  class='TableData FB'>" & ProvisionalResultTitle & "" & Val(rowResult(i_PdNormal).Item("TSN_RESULT")) & "  " & IIf(IsDBNull(rowResult(i_PdNormal).Item("tsc_resultsymbol")), "", rowResult(i_PdNormal).Item("tsc_resultsymbol")) & "</td>"
+                                                        strHTML = strHTML & "<td  class='TableData FB'>" & ProvisionalResultTitle & "" & Val(rowResult(iResultRow).Item("TSN_RESULT")) & "  " & IIf(IsDBNull(rowResult(iResultRow).Item("tsc_resultsymbol")), "", rowResult(iResultRow).Item("tsc_resultsymbol")) & "</td>"
 
                                                     End If
 
                                                 Else
-                                                    strHTML = strHTML & "<td  class='TableData FB'>" & ProvisionalResultTitle & "" & Val(rowResult(i_PdNormal).Item("TSN_RESULT")) & "  " & IIf(IsDBNull(rowResult(i_PdNormal).Item("tsc_resultsymbol")), "", rowResult(i_PdNormal).Item("tsc_resultsymbol")) & "</td>"
+                                                    strHTML = strHTML & "<td  class='TableData FB'>" & ProvisionalResultTitle & "" & Val(rowResult(iResultRow).Item("TSN_RESULT")) & "  " & IIf(IsDBNull(rowResult(iResultRow).Item("tsc_resultsymbol")), "", rowResult(iResultRow).Item("tsc_resultsymbol")) & "</td>"
 
                                                 End If
                                             Else
@@ -230,33 +230,33 @@ Partial Class AjaxRequest
                                             strHTML = strHTML & "<td  class='TableData FB' title='Restricted Result'><img src=../img/hidden.png></td>"
                                         End If
 
-                                        If rowResult(i_PdNormal).Item("PDC_REPTYPE") = "I" Then
+                                        If rowResult(iResultRow).Item("PDC_REPTYPE") = "I" Then
 
 
-                                            dtNormalValue = BllLabResult.GetNormalValue(rowResult(i_PdNormal).Item("BMC_SLNO"), "")
+                                            dtNormalValue = BllLabResult.GetNormalValue(rowResult(iResultRow).Item("BMC_SLNO"), "")
                                             strHTML = strHTML & "<td class='TableData'  >"
                                             iResult = 1
-                                            rowNormal = dtNormalValue.Select("BMC_CNT=" & rowResult(i_PdNormal).Item("BMC_CNT").ToString, "", DataViewRowState.CurrentRows)
+                                            rowNormal = dtNormalValue.Select("BMC_CNT=" & rowResult(iResultRow).Item("BMC_CNT").ToString, "", DataViewRowState.CurrentRows)
 
 
-                                            For i_PdNospace = 0 To rowNormal.Length - 1
+                                            For iNormalRow = 0 To rowNormal.Length - 1
 
-                                                If rowNormal(i_PdNospace).Item("PDC_REPTYPE").ToString = "I" Then
+                                                If rowNormal(iNormalRow).Item("PDC_REPTYPE").ToString = "I" Then
                                                     If iResult >= 2 Then
                                                         strHTML = strHTML & " <br/> "
                                                     End If
 
-                                                    If Trim(rowNormal(i_PdNospace).Item("IMM_NORMVAL_DESC").ToString) <> "" Then
-                                                        strHTML = strHTML & IIf(IsDBNull(rowNormal(i_PdNospace).Item("IMM_NORMVAL_DESC")), "", rowNormal(i_PdNospace).Item("IMM_NORMVAL_DESC") & " ")
+                                                    If Trim(rowNormal(iNormalRow).Item("IMM_NORMVAL_DESC").ToString) <> "" Then
+                                                        strHTML = strHTML & IIf(IsDBNull(rowNormal(iNormalRow).Item("IMM_NORMVAL_DESC")), "", rowNormal(iNormalRow).Item("IMM_NORMVAL_DESC") & " ")
                                                     End If
-                                                    If rowNormal(i_PdNospace).Item("IMM_NORMVAL_from") > 0 And rowNormal(i_PdNospace).Item("IMM_NORMVAL_to") > 0 Then
-                                                        strHTML = strHTML & rowNormal(i_PdNospace).Item("IMM_NORMVAL_from")
+                                                    If rowNormal(iNormalRow).Item("IMM_NORMVAL_from") > 0 And rowNormal(iNormalRow).Item("IMM_NORMVAL_to") > 0 Then
+                                                        strHTML = strHTML & rowNormal(iNormalRow).Item("IMM_NORMVAL_from")
                                                         strHTML = strHTML & " - "
-                                                        strHTML = strHTML & rowNormal(i_PdNospace).Item("IMM_NORMVAL_to")
-                                                    ElseIf rowNormal(i_PdNospace).Item("IMM_NORMVAL_from") > 0 And rowNormal(i_PdNospace).Item("IMM_NORMVAL_to") = 0 Then
-                                                        strHTML = strHTML & rowNormal(i_PdNospace).Item("IMM_NORMVAL_from")
-                                                    ElseIf rowNormal(i_PdNospace).Item("IMM_NORMVAL_from") = 0 And rowNormal(i_PdNospace).Item("IMM_NORMVAL_to") > 0 Then
-                                                        strHTML = strHTML & rowNormal(i_PdNospace).Item("IMM_NORMVAL_to")
+                                                        strHTML = strHTML & rowNormal(iNormalRow).Item("IMM_NORMVAL_to")
+                                                    ElseIf rowNormal(iNormalRow).Item("IMM_NORMVAL_from") > 0 And rowNormal(iNormalRow).Item("IMM_NORMVAL_to") = 0 Then
+                                                        strHTML = strHTML & rowNormal(iNormalRow).Item("IMM_NORMVAL_from")
+                                                    ElseIf rowNormal(iNormalRow).Item("IMM_NORMVAL_from") = 0 And rowNormal(iNormalRow).Item("IMM_NORMVAL_to") > 0 Then
+                                                        strHTML = strHTML & rowNormal(iNormalRow).Item("IMM_NORMVAL_to")
                                                     End If
 
                                                     iResult += 1
@@ -266,21 +266,21 @@ Partial Class AjaxRequest
                                             strHTML = strHTML & "</td>"
                                         Else
 
-                                            If Not IsDBNull(rowResult(i_PdNormal).Item("TSC_RESULT")) And rowResult(i_PdNormal).Item("TSC_RESULT").ToString.Trim <> "" Then
-                                                strHTML = strHTML & "<td class='TableData'>" & IIf(IsDBNull(rowResult(i_PdNormal).Item("TSC_NORMAL")), "", (rowResult(i_PdNormal).Item("TSC_NORMAL"))) & "</td>"
+                                            If Not IsDBNull(rowResult(iResultRow).Item("TSC_RESULT")) And rowResult(iResultRow).Item("TSC_RESULT").ToString.Trim <> "" Then
+                                                strHTML = strHTML & "<td class='TableData'>" & IIf(IsDBNull(rowResult(iResultRow).Item("TSC_NORMAL")), "", (rowResult(iResultRow).Item("TSC_NORMAL"))) & "</td>"
 
-                                            ElseIf Not IsDBNull(rowResult(i_PdNormal).Item("TSN_RESULT")) And rowResult(i_PdNormal).Item("TSN_RESULT").ToString.Trim <> "" Then
-                                                If IsNumeric(rowResult(i_PdNormal).Item("TSN_FROM_NORM")) And IsNumeric(rowResult(i_PdNormal).Item("TSN_TO_NORM")) Then
-                                                    If rowResult(i_PdNormal).Item("TSN_TO_NORM") >= 0 Then
-                                                        If rowResult(i_PdNormal).Item("TSN_FROM_NORM") = 0 Then
+                                            ElseIf Not IsDBNull(rowResult(iResultRow).Item("TSN_RESULT")) And rowResult(iResultRow).Item("TSN_RESULT").ToString.Trim <> "" Then
+                                                If IsNumeric(rowResult(iResultRow).Item("TSN_FROM_NORM")) And IsNumeric(rowResult(iResultRow).Item("TSN_TO_NORM")) Then
+                                                    If rowResult(iResultRow).Item("TSN_TO_NORM") >= 0 Then
+                                                        If rowResult(iResultRow).Item("TSN_FROM_NORM") = 0 Then
                                                             strHTML = strHTML & "<td class='TableData'>0"
                                                         Else
-                                                            strHTML = strHTML & "<td class='TableData'>" & Format((rowResult(i_PdNormal).Item("TSN_FROM_NORM")), "###0.##")
+                                                            strHTML = strHTML & "<td class='TableData'>" & Format((rowResult(iResultRow).Item("TSN_FROM_NORM")), "###0.##")
                                                         End If
 
-                                                        strHTML = strHTML & "-" & Format((rowResult(i_PdNormal).Item("TSN_TO_NORM")), "###0.##") & "</td>"
+                                                        strHTML = strHTML & "-" & Format((rowResult(iResultRow).Item("TSN_TO_NORM")), "###0.##") & "</td>"
                                                     Else
-                                                        strHTML = strHTML & "<td class='TableData'>" & Format((rowResult(i_PdNormal).Item("TSN_TO_NORM")), "###0.##") & "</td>"
+                                                        strHTML = strHTML & "<td class='TableData'>" & Format((rowResult(iResultRow).Item("TSN_TO_NORM")), "###0.##") & "</td>"
 
                                                     End If
 
@@ -295,7 +295,7 @@ Partial Class AjaxRequest
 
                                         End If
 
-                                        strHTML = strHTML & "<td class='TableData'>" & rowResult(i_PdNormal).Item("TSC_UNITS") & "      </td>" & "<td class='TableData TValue '>" & HttpUtility.HtmlEncode(rowResult(i_PdNormal).Item("TESTREMARKS").ToString) & "</td>" & "<td class='TableData TValue '>" & HttpUtility.HtmlEncode(rowResult(i_PdNormal).Item("tsc_advice").ToString) & "</td></tr>"
+                                        strHTML = strHTML & "<td class='TableData'>" & rowResult(iResultRow).Item("TSC_UNITS") & "      </td>" & "<td class='TableData TValue '>" & HttpUtility.HtmlEncode(rowResult(iResultRow).Item("TESTREMARKS").ToString) & "</td>" & "<td class='TableData TValue '>" & HttpUtility.HtmlEncode(rowResult(iResultRow).Item("tsc_advice").ToString) & "</td></tr>"
                                     End If
 
 
@@ -307,45 +307,45 @@ Partial Class AjaxRequest
                                     newconstr.Clear()
                                     newconstr.Append("")
 
-                                    rowHistopath = BllLabResult.GetHistopathology(rowResult(i_PdNormal).Item("BMC_SLNO"), "").Select("TSC_MAIN_PDCODESUB='" & rowResult(i_PdNormal).Item("PD_CODE") & "'")
+                                    rowHistopath = BllLabResult.GetHistopathology(rowResult(iResultRow).Item("BMC_SLNO"), "").Select("TSC_MAIN_PDCODESUB='" & rowResult(iResultRow).Item("PD_CODE") & "'")
 
                                     If rowHistopath.Count > 0 Then
-                                        dtChemistry = rowHistopath.CopyToDataTable
+                                        dtHistopath = rowHistopath.CopyToDataTable
                                     Else
-                                        dtChemistry = New DataTable
+                                        dtHistopath = New DataTable
                                     End If
-                                    For iCNT = 0 To dtChemistry.Rows.Count - 1
+                                    For iCNT = 0 To dtHistopath.Rows.Count - 1
 
 
-                                        newconstr.Append(Categorize(strPdHEADER, PdCode, rowResult(i_PdNormal).Item("PGC_DESC"), rowResult(i_PdNormal).Item("BMD_DATE"), rowResult(i_PdNormal).Item("PDC_PRINT")))
+                                        newconstr.Append(Categorize(strPdHEADER, PdCode, rowResult(iResultRow).Item("PGC_DESC"), rowResult(iResultRow).Item("BMD_DATE"), rowResult(iResultRow).Item("PDC_PRINT")))
 
                                         newconstr.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'>")
                                         newconstr.Append("<tbody>")
-                                        newconstr.Append("<tr>" & "<td class='TableData'>Specimen#:" & dtChemistry.Rows(iCNT).Item("HPC_SPECIMEN") & "</td>")
-                                        newconstr.Append("<td class='TableData'>Received Date:" & objgen.GetDateString(dtChemistry.Rows(iCNT).Item("HPD_RECVD"), "dd/MM/yyyy") & "</td>")
-                                        newconstr.Append("<td class='TableData'>Reported Date:" & objgen.GetDateString(dtChemistry.Rows(iCNT).Item("HPD_REPORTON"), "dd/MM/yyyy") & "</td></tr></tbody></table>")
+                                        newconstr.Append("<tr>" & "<td class='TableData'>Specimen#:" & dtHistopath.Rows(iCNT).Item("HPC_SPECIMEN") & "</td>")
+                                        newconstr.Append("<td class='TableData'>Received Date:" & objgen.GetDateString(dtHistopath.Rows(iCNT).Item("HPD_RECVD"), "dd/MM/yyyy") & "</td>")
+                                        newconstr.Append("<td class='TableData'>Reported Date:" & objgen.GetDateString(dtHistopath.Rows(iCNT).Item("HPD_REPORTON"), "dd/MM/yyyy") & "</td></tr></tbody></table>")
 
                                         newconstr.Append("<div class='ReportHeader'>Type of Specimen:</div></br>")
-                                        newconstr.Append("<div><article>" & dtChemistry.Rows(iCNT).Item("HPC_SITETAKEN") & "</article></div>")
+                                        newconstr.Append("<div><article>" & dtHistopath.Rows(iCNT).Item("HPC_SITETAKEN") & "</article></div>")
 
                                         newconstr.Append("<div class='ReportHeader'>Clinical Details:</div></br>")
-                                        newconstr.Append("<div ><article>" & dtChemistry.Rows(iCNT).Item("HPC_CLINICAL") & "</article></div>")
+                                        newconstr.Append("<div ><article>" & dtHistopath.Rows(iCNT).Item("HPC_CLINICAL") & "</article></div>")
 
 
                                         newconstr.Append("<div class='ReportHeader'>Provisional Clinical Diagonosis:</div></br>")
-                                        newconstr.Append("<div><article>" & dtChemistry.Rows(iCNT).Item("HPC_DIAGNOSIS") & "</article></div>")
+                                        newconstr.Append("<div><article>" & dtHistopath.Rows(iCNT).Item("HPC_DIAGNOSIS") & "</article></div>")
 
                                         newconstr.Append("<div class='ReportHeader'>Gross Description:</div></br>")
-                                        newconstr.Append("<div ><article>" & dtChemistry.Rows(iCNT).Item("HPC_HISTORY") & "</article></div>")
+                                        newconstr.Append("<div ><article>" & dtHistopath.Rows(iCNT).Item("HPC_HISTORY") & "</article></div>")
 
                                         newconstr.Append("<div class='ReportHeader'>Microscopic Description:</div></br>")
-                                        newconstr.Append("<div ><article>" & dtChemistry.Rows(iCNT).Item("HPC_MICROSCOPIC") & "</article></div>")
+                                        newconstr.Append("<div ><article>" & dtHistopath.Rows(iCNT).Item("HPC_MICROSCOPIC") & "</article></div>")
 
                                         newconstr.Append("<div class='ReportHeader'>Diagonosis:</div></br>")
-                                        newconstr.Append("<div><article>" & dtChemistry.Rows(iCNT).Item("HPC_DIAGNOSIS") & "</article></div>")
+                                        newconstr.Append("<div><article>" & dtHistopath.Rows(iCNT).Item("HPC_DIAGNOSIS") & "</article></div>")
 
                                         newconstr.Append("<div class='ReportHeader'>Comment:</div></br>")
-                                        newconstr.Append("<div ><article>" & dtChemistry.Rows(iCNT).Item("HDC_COMMENT") & "</article></div>")
+                                        newconstr.Append("<div ><article>" & dtHistopath.Rows(iCNT).Item("HDC_COMMENT") & "</article></div>")
 
 
 
@@ -355,12 +355,12 @@ Partial Class AjaxRequest
 
                                 Case "M", "C"
                                     strHTML = strHTML & NIXString(iRow)
-                                    dtMicrobiology = BllLabResult.GetMicrobiology(rowResult(i_PdNormal).Item("BMC_SLNO"), rowResult(i_PdNormal).Item("BMC_CNT").ToString)
+                                    dtMicrobiology = BllLabResult.GetMicrobiology(rowResult(iResultRow).Item("BMC_SLNO"), rowResult(iResultRow).Item("BMC_CNT").ToString)
                                     newconstr.Clear()
                                     newconstr.Append("")
 
                                     If dtMicrobiology.Rows.Count > 0 Then
-                                        newconstr.Append(Categorize(strPdHEADER, PdCode, rowResult(i_PdNormal).Item("PGC_DESC"), rowResult(i_PdNormal).Item("BMD_DATE"), rowResult(i_PdNormal).Item("PDC_PRINT")))
+                                        newconstr.Append(Categorize(strPdHEADER, PdCode, rowResult(iResultRow).Item("PGC_DESC"), rowResult(iResultRow).Item("BMD_DATE"), rowResult(iResultRow).Item("PDC_PRINT")))
 
                                         newconstr.Append("<div class='ReportHeader'>Investigation:</div>" & dtMicrobiology.Rows(0).Item("MIC_DESC") & "</br>")
                                         newconstr.Append("<div class='ReportHeader'>Specimen:</div>" & dtMicrobiology.Rows(0).Item("SMC_DESC") & "</br>")
@@ -401,19 +401,19 @@ Partial Class AjaxRequest
 
                                 Case "G"
                                     strHTML = strHTML & NIXString(iRow)
-                                    dtGtt = BllLabResult.GetGlucoseToleranceTest(rowResult(i_PdNormal).Item("BMC_SLNO"), rowResult(i_PdNormal).Item("BMC_CNT").ToString)
+                                    dtGtt = BllLabResult.GetGlucoseToleranceTest(rowResult(iResultRow).Item("BMC_SLNO"), rowResult(iResultRow).Item("BMC_CNT").ToString)
                                     newconstr.Clear()
                                     newconstr.Append("")
 
                                     If dtGtt.Rows.Count > 0 Then
-                                        newconstr.Append(Categorize(strPdHEADER, PdCode, rowResult(i_PdNormal).Item("PGC_DESC"), rowResult(i_PdNormal).Item("BMD_DATE"), rowResult(i_PdNormal).Item("PDC_PRINT")))
+                                        newconstr.Append(Categorize(strPdHEADER, PdCode, rowResult(iResultRow).Item("PGC_DESC"), rowResult(iResultRow).Item("BMD_DATE"), rowResult(iResultRow).Item("PDC_PRINT")))
 
                                         BMD_COLL = dtGtt.Rows(0).Item("BMD_COLL")
                                         ' Change 12 hours ampm
-                                        strTestName = BMD_COLL.ToString("hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture)
+                                        strSampleTime = BMD_COLL.ToString("hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture)
                                         newconstr.Append("<div class='ReportHeader'>Sample Date:</div>" & objgen.GetDateString(dtGtt.Rows(0).Item("BMD_COLL"), "dd/MM/yyyy") & "</br>")
 
-                                        newconstr.Append("<div class='ReportHeader'>Time:</div>" & strTestName & "</br>")
+                                        newconstr.Append("<div class='ReportHeader'>Time:</div>" & strSampleTime & "</br>")
                                         newconstr.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>GTT Report</b></h4>")
 
 
@@ -439,12 +439,12 @@ Partial Class AjaxRequest
 
                                 Case "D"
                                     strHTML = strHTML & NIXString(iRow)
-                                    dtDifferent = BllLabResult.GetDifferentialCountResult(rowResult(i_PdNormal).Item("BMC_SLNO"), rowResult(i_PdNormal).Item("BMC_CNT").ToString)
+                                    dtDifferent = BllLabResult.GetDifferentialCountResult(rowResult(iResultRow).Item("BMC_SLNO"), rowResult(iResultRow).Item("BMC_CNT").ToString)
                                     newconstr.Clear()
                                     newconstr.Append("")
 
                                     If dtDifferent.Rows.Count > 0 Then
-                                        newconstr.Append(Categorize(strPdHEADER, PdCode, rowResult(i_PdNormal).Item("PGC_DESC"), rowResult(i_PdNormal).Item("BMD_DATE"), rowResult(i_PdNormal).Item("PDC_PRINT")))
+                                        newconstr.Append(Categorize(strPdHEADER, PdCode, rowResult(iResultRow).Item("PGC_DESC"), rowResult(iResultRow).Item("BMD_DATE"), rowResult(iResultRow).Item("PDC_PRINT")))
 
 
                                         newconstr.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'>")
@@ -483,11 +483,11 @@ Partial Class AjaxRequest
 
                                 Case "P"
                                     strHTML = strHTML & NIXString(iRow)
-                                    dtMicrobiology = BllLabResult.GetMicrobiology(rowResult(i_PdNormal).Item("BMC_SLNO"), rowResult(i_PdNormal).Item("BMC_CNT").ToString)
+                                    dtMicrobiology = BllLabResult.GetMicrobiology(rowResult(iResultRow).Item("BMC_SLNO"), rowResult(iResultRow).Item("BMC_CNT").ToString)
                                     newconstr.Clear()
                                     newconstr.Append("")
                                     If dtMicrobiology.Rows.Count > 0 Then
-                                        newconstr.Append(Categorize(strPdHEADER, PdCode, rowResult(i_PdNormal).Item("PGC_DESC"), rowResult(i_PdNormal).Item("BMD_DATE"), rowResult(i_PdNormal).Item("PDC_PRINT")))
+                                        newconstr.Append(Categorize(strPdHEADER, PdCode, rowResult(iResultRow).Item("PGC_DESC"), rowResult(iResultRow).Item("BMD_DATE"), rowResult(iResultRow).Item("PDC_PRINT")))
 
                                         newconstr.Append("<div class='ReportHeader'>Investigation:</div>" & dtMicrobiology.Rows(0).Item("MIC_DESC") & "</br>")
                                         newconstr.Append("<div class='ReportHeader'>Specimen:</div>" & dtMicrobiology.Rows(0).Item("SMC_DESC") & "</br>")
@@ -516,12 +516,12 @@ Partial Class AjaxRequest
                                 Case "L"
                                     strHTML = strHTML & NIXString(iRow)
 
-                                    dtMicrobiology = BllLabResult.GetMicrobiology(rowResult(i_PdNormal).Item("BMC_SLNO"), rowResult(i_PdNormal).Item("BMC_CNT").ToString)
+                                    dtMicrobiology = BllLabResult.GetMicrobiology(rowResult(iResultRow).Item("BMC_SLNO"), rowResult(iResultRow).Item("BMC_CNT").ToString)
                                     newconstr.Clear()
                                     newconstr.Append("")
 
                                     If dtMicrobiology.Rows.Count > 0 Then
-                                        newconstr.Append(Categorize(strPdHEADER, PdCode, rowResult(i_PdNormal).Item("PGC_DESC"), rowResult(i_PdNormal).Item("BMD_DATE"), rowResult(i_PdNormal).Item("PDC_PRINT")))
+                                        newconstr.Append(Categorize(strPdHEADER, PdCode, rowResult(iResultRow).Item("PGC_DESC"), rowResult(iResultRow).Item("BMD_DATE"), rowResult(iResultRow).Item("PDC_PRINT")))
 
                                         newconstr.Append("<div class='ReportHeader'>Investigation:</div>" & dtMicrobiology.Rows(0).Item("MIC_DESC") & "</br>")
                                         newconstr.Append("<div class='ReportHeader'>Specimen:</div>" & dtMicrobiology.Rows(0).Item("SMC_DESC") & "</br>")
@@ -564,14 +564,14 @@ Partial Class AjaxRequest
                                     strHTML = strHTML & NIXString(iRow)
                                     Dim DescriptiveResult As String = String.Empty
 
-                                    dtFormat = BllLabResult.GetFreeFormResult(rowResult(i_PdNormal).Item("BMC_SLNO"), rowResult(i_PdNormal).Item("BMC_CNT").ToString)
+                                    dtFormat = BllLabResult.GetFreeFormResult(rowResult(iResultRow).Item("BMC_SLNO"), rowResult(iResultRow).Item("BMC_CNT").ToString)
 
                                     newconstr.Clear()
                                     newconstr.Append("")
                                     If dtFormat.Rows.Count > 0 Then
 
 
-                                        newconstr.Append(Categorize(strPdHEADER, PdCode, rowResult(i_PdNormal).Item("PGC_DESC"), rowResult(i_PdNormal).Item("BMD_DATE"), rowResult(i_PdNormal).Item("PDC_PRINT")))
+                                        newconstr.Append(Categorize(strPdHEADER, PdCode, rowResult(iResultRow).Item("PGC_DESC"), rowResult(iResultRow).Item("BMD_DATE"), rowResult(iResultRow).Item("PDC_PRINT")))
 
                                         DescriptiveResult = If(IsDBNull(dtFormat.Rows(0).Item("FREEFORMRESULT")), "", dtFormat.Rows(0).Item("FREEFORMRESULT"))
                                         DescriptiveResult = ConvertRtfToText(DescriptiveResult, False, False)
@@ -584,13 +584,13 @@ Partial Class AjaxRequest
 
                                 Case "R"
                                     strHTML = strHTML & NIXString(iRow)
-                                    dtFormat = BllLabResult.GetFormatedFormResult(rowResult(i_PdNormal).Item("BMC_SLNO"), rowResult(i_PdNormal).Item("BMC_CNT").ToString, rowResult(i_PdNormal).Item("pd_code").ToString, rowResult(i_PdNormal).Item("tsc_pdcodesub").ToString)
+                                    dtFormat = BllLabResult.GetFormatedFormResult(rowResult(iResultRow).Item("BMC_SLNO"), rowResult(iResultRow).Item("BMC_CNT").ToString, rowResult(iResultRow).Item("pd_code").ToString, rowResult(iResultRow).Item("tsc_pdcodesub").ToString)
 
                                     newconstr.Clear()
                                     newconstr.Append("")
                                     If dtFormat.Rows.Count > 0 Then
 
-                                        newconstr.Append(Categorize(strPdHEADER, PdCode, rowResult(i_PdNormal).Item("PGC_DESC"), rowResult(i_PdNormal).Item("BMD_DATE"), rowResult(i_PdNormal).Item("PDC_PRINT")))
+                                        newconstr.Append(Categorize(strPdHEADER, PdCode, rowResult(iResultRow).Item("PGC_DESC"), rowResult(iResultRow).Item("BMD_DATE"), rowResult(iResultRow).Item("PDC_PRINT")))
 
                                         For iCNT = 0 To dtFormat.Rows.Count - 1
                                             Dim ScanFileResult As String = String.Empty
@@ -623,14 +623,14 @@ Partial Class AjaxRequest
                                     strHTML = strHTML & NIXString(iRow)
 
                                     strstool = String.Empty
-                                    dtFormat = BllLabResult.GetStoolTestResult(rowResult(i_PdNormal).Item("BMC_SLNO"), rowResult(i_PdNormal).Item("BMC_CNT").ToString)
+                                    dtFormat = BllLabResult.GetStoolTestResult(rowResult(iResultRow).Item("BMC_SLNO"), rowResult(iResultRow).Item("BMC_CNT").ToString)
 
                                     newconstr.Clear()
                                     newconstr.Append("")
                                     If dtFormat.Rows.Count > 0 Then
 
 
-                                        newconstr.Append(Categorize(strPdHEADER, PdCode, rowResult(i_PdNormal).Item("PGC_DESC"), rowResult(i_PdNormal).Item("BMD_DATE"), rowResult(i_PdNormal).Item("PDC_PRINT")))
+                                        newconstr.Append(Categorize(strPdHEADER, PdCode, rowResult(iResultRow).Item("PGC_DESC"), rowResult(iResultRow).Item("BMD_DATE"), rowResult(iResultRow).Item("PDC_PRINT")))
 
                                         strstool += " <table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'>"
                                         strstool += "<tbody>"
@@ -675,13 +675,13 @@ Partial Class AjaxRequest
                                     strHTML = strHTML & NIXString(iRow)
 
                                     strsem = String.Empty
-                                    dtFormat = BllLabResult.GetSemenAnalysis(rowResult(i_PdNormal).Item("BMC_SLNO"), rowResult(i_PdNormal).Item("BMC_CNT").ToString)
+                                    dtFormat = BllLabResult.GetSemenAnalysis(rowResult(iResultRow).Item("BMC_SLNO"), rowResult(iResultRow).Item("BMC_CNT").ToString)
                                     newconstr.Clear()
                                     newconstr.Append("")
                                     If dtFormat.Rows.Count > 0 Then
 
 
-                                        newconstr.Append(Categorize(strPdHEADER, PdCode, rowResult(i_PdNormal).Item("PGC_DESC"), rowResult(i_PdNormal).Item("BMD_DATE"), rowResult(i_PdNormal).Item("PDC_PRINT")))
+                                        newconstr.Append(Categorize(strPdHEADER, PdCode, rowResult(iResultRow).Item("PGC_DESC"), rowResult(iResultRow).Item("BMD_DATE"), rowResult(iResultRow).Item("PDC_PRINT")))
                                         newconstr.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>Physical Examination</b></h4>")
                                         newconstr.Append("<div class='ReportHeader'>Color:</div>" & dtFormat.Rows(0).Item("COLOUR") & "</br>")
                                         newconstr.Append("<div class='ReportHeader'>Volume:</div>" & dtFormat.Rows(0).Item("VOLUME") & "</br>")
@@ -816,12 +816,12 @@ Partial Class AjaxRequest
                                 Case "U"
                                     strHTML = strHTML & NIXString(iRow)
                                     tempresult = String.Empty
-                                    dtFormat = BllLabResult.GetUrineMicroResult(rowResult(i_PdNormal).Item("BMC_SLNO"), rowResult(i_PdNormal).Item("BMC_CNT").ToString)
+                                    dtFormat = BllLabResult.GetUrineMicroResult(rowResult(iResultRow).Item("BMC_SLNO"), rowResult(iResultRow).Item("BMC_CNT").ToString)
 
                                     newconstr.Clear()
                                     newconstr.Append("")
                                     If dtFormat.Rows.Count > 0 Then
-                                        newconstr.Append(Categorize(strPdHEADER, PdCode, rowResult(i_PdNormal).Item("PGC_DESC"), rowResult(i_PdNormal).Item("BMD_DATE"), rowResult(i_PdNormal).Item("PDC_PRINT")))
+                                        newconstr.Append(Categorize(strPdHEADER, PdCode, rowResult(iResultRow).Item("PGC_DESC"), rowResult(iResultRow).Item("BMD_DATE"), rowResult(iResultRow).Item("PDC_PRINT")))
 
                                         tempresult += " <table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'>"
                                         tempresult += "<tbody>"
@@ -858,8 +858,8 @@ Partial Class AjaxRequest
 
                             End Select
 
-                            strPdHEADER = rowResult(i_PdNormal).Item("PD_CODE")
-                            PullOffSET2 = PullOffSET
+                            strPdHEADER = rowResult(iResultRow).Item("PD_CODE")
+                            strPrevPdCode = strCurPdCode
                     End Select
 
                 Next
