@@ -18,8 +18,8 @@ Partial Public Class AjaxRequest
     Private Sub EMR_InfertilitySummary(ByVal ptno As String, ByVal VisitNo As String, ByVal opnkey As String, ByVal docode As String)
         Dim objInfertilityBLL As New InfertilityBLL
         Dim maindata As New DataTable
-        Dim SM_Results As New DataTable
-        Dim Object_Results As New DataTable
+        Dim Obst_Results As New DataTable
+        Dim Semen_Results As New DataTable
         Dim objPatientBLL As New PatientBLL
         Dim objGen As New GenFunction
         Dim objCriteria As New Criteria
@@ -88,16 +88,16 @@ Partial Public Class AjaxRequest
                     ' Semen rows are fetched here, ahead of the obstetric section, but they are
                     ' rendered after the history block. Their row count alone decides whether the
                     ' semen table appears.
-                    Object_Results = objInfertilityBLL.GetSemen_Data(ptno, VisitNo, opnkey, docode)
+                    Semen_Results = objInfertilityBLL.GetSemen_Data(ptno, VisitNo, opnkey, docode)
 
                     ' This div wraps every section of the current visit. It is closed after the
                     ' follicular study, before the row's closing cells.
                     strClinical.AppendLine("<div style='margin-top:2%;'>") 'Obst.START
 
                     ' With no obstetric rows, the whole Obst H/O panel is left out for this visit.
-                    SM_Results = objInfertilityBLL.GetObst_Data(ptno, VisitNo, opnkey, docode)
+                    Obst_Results = objInfertilityBLL.GetObst_Data(ptno, VisitNo, opnkey, docode)
 
-                    If SM_Results.Rows.Count > 0 Then
+                    If Obst_Results.Rows.Count > 0 Then
                         strClinical.AppendLine("<tr><td>")
                         strClinical.AppendLine("<div class='TSDashBoard ThirtyPerW LGBorder LGShadow W98'>")
                         strClinical.AppendLine("<h4>Obst H/O <img src='../img/maximize16.png' border='0' class='DocMaximize FLR' title='Maximize View'></h4>")
@@ -115,7 +115,7 @@ Partial Public Class AjaxRequest
                         strClinical.AppendLine("<td class='TableHead' style='font-size: larger;border-bottom-color:rgb(177, 168, 168);'><b> Gender</b></td>")
                         strClinical.AppendLine("<td class='TableHead' style='font-size: larger;border-bottom-color:rgb(177, 168, 168);'><b> Age</b></td>")
                         strClinical.AppendLine("</tr>")
-                        For Each row1 As DataRow In SM_Results.Rows
+                        For Each row1 As DataRow In Obst_Results.Rows
                             strClinical.AppendLine("<tr style='height:25px;'>")
                             ' IIf is a function, so both branches are evaluated even when the
                             ' column is DBNull. DBNull.ToString() returns an empty string, so the
@@ -371,7 +371,7 @@ Partial Public Class AjaxRequest
 
                     ' The semen table is drawn only when GetSemen_Data returned rows for this
                     ' visit's keys.
-                    If Object_Results.Rows.Count > 0 Then
+                    If Semen_Results.Rows.Count > 0 Then
                         strClinical.AppendLine("<tr><td>")
                         strClinical.AppendLine("<div class='TSDashBoard ThirtyPerW LGBorder LGShadow W98'>")
                         strClinical.AppendLine("<h4>Semen Analysis<img src='../img/maximize16.png' border='0' class='DocMaximize FLR' title='Maximize View'></h4>")
@@ -392,7 +392,7 @@ Partial Public Class AjaxRequest
                         strClinical.AppendLine("<td class='TableHead' style='font-size: larger;border-bottom-color:rgb(177, 168, 168);'><b>Normal</b></td>")
                         strClinical.AppendLine("<td class='TableHead' style='font-size: larger;border-bottom-color:rgb(177, 168, 168);'><b>Abnormal</b></td>")
                         strClinical.AppendLine("</tr>")
-                        For Each row1 As DataRow In Object_Results.Rows
+                        For Each row1 As DataRow In Semen_Results.Rows
                             strClinical.AppendLine("<tr style='height:25px;'>")
                             strClinical.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: middle;border-bottom-color:white;width:300px;word-wrap:break-word;max-width:80%;white-space:normal;'>" & IIf(IsDBNull(row1("ISN_SLNO")), "", HttpUtility.HtmlEncode(row1("ISN_SLNO").ToString())) & " </td>")
                             ' Semen dates use the same dd/MM/yyyy invariant format as the other

@@ -291,8 +291,8 @@ Partial Class AjaxRequest
                     sbDataAss.AppendLine("<div class='clear'/>")
 
 
-                    Dim bolniPQA As Boolean = IIf(IsDBNull(dtTempForm(tempFormCount)("NURSE_NOTES")) = True, True, False)
-                    If bolniPQA = False Then
+                    Dim blnNurseNotesNull As Boolean = IIf(IsDBNull(dtTempForm(tempFormCount)("NURSE_NOTES")) = True, True, False)
+                    If blnNurseNotesNull = False Then
                         sbDataAss.AppendLine("<div class='W40 FLM10  '>")
                         sbDataAss.AppendLine("<table style='width:100%;border:none;' cellspacing='0' cellpadding='5' class='TableData'>")
                         ipCount = 1
@@ -706,14 +706,14 @@ Partial Class AjaxRequest
 
                     Dim functionalassessment As String = String.Empty
 
-                    Dim NutriStats As String = ""
+                    Dim AssistDevice As String = ""
                     If sb_Td <> String.Empty Then
 
 
-                        NutriStats = NutriStats & If(dtTempForm.Rows(tempFormCount)("ASSIST_NONE").ToString = "Y", "<tr><td  style='padding-left: 25px;'>None</td><td><b></b></td></tr>", "")
-                        NutriStats = NutriStats & If(dtTempForm.Rows(tempFormCount)("ASSIST_USE").ToString = "Y", "<tr><td  style='padding-left: 25px;'>Uses any Assistive device</td><td>:<b>Yes</b></td></tr>", "")
+                        AssistDevice = AssistDevice & If(dtTempForm.Rows(tempFormCount)("ASSIST_NONE").ToString = "Y", "<tr><td  style='padding-left: 25px;'>None</td><td><b></b></td></tr>", "")
+                        AssistDevice = AssistDevice & If(dtTempForm.Rows(tempFormCount)("ASSIST_USE").ToString = "Y", "<tr><td  style='padding-left: 25px;'>Uses any Assistive device</td><td>:<b>Yes</b></td></tr>", "")
 
-                        functionalassessment = NutriStats & functionalassessment & If(dtTempForm.Rows(tempFormCount)("NUTRI_SCREEN").ToString = "Y", "<tr><td style='width:20%'>Changes in Nutritonal Status</td><td style='white-space: pre-wrap;word-wrap: break-word;'>:<b>Yes</b>" & If(dtTempForm.Rows(tempFormCount)("NUTRI_SPECIFY").ToString <> "", "," & dtTempForm(tempFormCount)("NUTRI_SPECIFY").ToString, ""), "") & "</td></tr>"
+                        functionalassessment = AssistDevice & functionalassessment & If(dtTempForm.Rows(tempFormCount)("NUTRI_SCREEN").ToString = "Y", "<tr><td style='width:20%'>Changes in Nutritonal Status</td><td style='white-space: pre-wrap;word-wrap: break-word;'>:<b>Yes</b>" & If(dtTempForm.Rows(tempFormCount)("NUTRI_SPECIFY").ToString <> "", "," & dtTempForm(tempFormCount)("NUTRI_SPECIFY").ToString, ""), "") & "</td></tr>"
                         functionalassessment = functionalassessment & If(dtTempForm.Rows(tempFormCount)("FUNCT_SCREEN").ToString = "Y", "<tr><td style='width:20%'>Changes in Functional Status</td><td style='white-space: pre-wrap;word-wrap: break-word;'>:<b>Yes</b>" & If(dtTempForm.Rows(tempFormCount)("FUNCT_SPECIFY").ToString <> "", "," & dtTempForm(tempFormCount)("FUNCT_SPECIFY").ToString, ""), "") & "</td></tr>"
 
 
@@ -721,7 +721,7 @@ Partial Class AjaxRequest
                             sbDataAss.AppendLine("<div class='W40 FLM10  '>")
                             sbDataAss.AppendLine("<table style='width:100%;border:none;' cellspacing='0' cellpadding='5' class='TableData'>")
                             sbDataAss.AppendLine("<tr><td class='PrintSubTitle'>Functional Assessment</td></tr>")
-                            If NutriStats <> "" Then
+                            If AssistDevice <> "" Then
                                 sb_Td = sb_Td & "<tr><td>Uses any Assisting Equipments</td><td></td></tr>"
                             End If
 
