@@ -98,11 +98,11 @@ Partial Class AjaxRequest
             Dim dr As DataRow
             If Request("ctrlId") <> "" Then
                 For Each dr In dt.Rows
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertNurseProc('" & EncodeJsArg(dr("PDC_DESC")) & "','" & EncodeJsArg(dr("PD_CODE")) & "','" & EncodeJsArg(Request("ctrlId")) & "');" & Chr(34) & ">" & GenFunction.HighlightWord(dr("PDC_DESC").ToString, sWord, "") & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=" & ControlChars.Quote & "javascript:InsertNurseProc('" & EncodeJsArg(dr("PDC_DESC")) & "','" & EncodeJsArg(dr("PD_CODE")) & "','" & EncodeJsArg(Request("ctrlId")) & "');" & ControlChars.Quote & ">" & GenFunction.HighlightWord(dr("PDC_DESC").ToString, sWord, "") & "</a></li>")
                 Next
             Else
                 For Each dr In dt.Rows
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertNurseProc('" & EncodeJsArg(dr("PDC_DESC")) & "','" & EncodeJsArg(dr("PD_CODE")) & "');" & Chr(34) & ">" & GenFunction.HighlightWord(dr("PDC_DESC").ToString, sWord, "") & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=" & ControlChars.Quote & "javascript:InsertNurseProc('" & EncodeJsArg(dr("PDC_DESC")) & "','" & EncodeJsArg(dr("PD_CODE")) & "');" & ControlChars.Quote & ">" & GenFunction.HighlightWord(dr("PDC_DESC").ToString, sWord, "") & "</a></li>")
                 Next
 
             End If
@@ -135,11 +135,11 @@ Partial Class AjaxRequest
             Dim dr As DataRow
             If Request("ctrlId") <> "" Then
                 For Each dr In dt.Rows
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertDosageDesc('" & EncodeJsArg(dr("FSC_DESC")) & "','" & EncodeJsArg(FMCode) & "');" & Chr(34) & ">" & GenFunction.HighlightWord(dr("FSC_DESC").ToString, Filter, "") & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=" & ControlChars.Quote & "javascript:InsertDosageDesc('" & EncodeJsArg(dr("FSC_DESC")) & "','" & EncodeJsArg(FMCode) & "');" & ControlChars.Quote & ">" & GenFunction.HighlightWord(dr("FSC_DESC").ToString, Filter, "") & "</a></li>")
                 Next
             Else
                 For Each dr In dt.Rows
-                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=" & Chr(34) & "javascript:InsertDosageDesc('" & EncodeJsArg(dr("FSC_DESC")) & "','" & EncodeJsArg(FMCode) & "');" & Chr(34) & ">" & GenFunction.HighlightWord(dr("FSC_DESC").ToString, Filter, "") & "</a></li>")
+                    sb.AppendLine("<li><a href='javascript:void(0)' onclick=" & ControlChars.Quote & "javascript:InsertDosageDesc('" & EncodeJsArg(dr("FSC_DESC")) & "','" & EncodeJsArg(FMCode) & "');" & ControlChars.Quote & ">" & GenFunction.HighlightWord(dr("FSC_DESC").ToString, Filter, "") & "</a></li>")
                 Next
 
             End If

@@ -200,8 +200,8 @@ Partial Public Class AjaxRequest
             dt = menuBll.GetUserMenuData(Session("HoCode"), Session("UserCode"), Session("UserName"), "QA", "S", "")
 
             If dt.Rows.Count > 0 Then
-                Dim tewstnewInc() As DataRow = dt.Select("CMENU_UNIQUEID='NEWINCIDENTPOPUP'")
-                If tewstnewInc.Length > 0 Then
+                Dim testNewInc() As DataRow = dt.Select("CMENU_UNIQUEID='NEWINCIDENTPOPUP'")
+                If testNewInc.Length > 0 Then
                     newIncidentMnu = "Y"
                 End If
 

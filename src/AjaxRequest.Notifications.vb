@@ -11,7 +11,7 @@ Partial Public Class AjaxRequest
     Implements System.Web.SessionState.IRequiresSessionState
 
     Private Sub NS_GetNotifications(ByVal From As String, Optional ByVal NSCode As String = "")
-        Dim k As New GenFunction
+        Dim objGen As New GenFunction
         Dim ds As New DataTable
         Dim objSBcards As New StringBuilder
         Dim objset As New SettingsBLL
@@ -27,7 +27,7 @@ Partial Public Class AjaxRequest
             ' Both dates are formatted as dd/MM/yyyy and parsed back, giving a window from 90 days
             ' ago to today. Because this uses And rather than AndAlso, both conversions always
             ' run. The block runs only if both succeed.
-            If k.ConvertToDate(Date.Today.AddDays(-90).ToString("dd/MM/yyyy"), Fromdate, "dd/MM/yyyy") And k.ConvertToDate(Date.Today.ToString("dd/MM/yyyy"), TillDate, "dd/MM/yyyy") Then
+            If objGen.ConvertToDate(Date.Today.AddDays(-90).ToString("dd/MM/yyyy"), Fromdate, "dd/MM/yyyy") And objGen.ConvertToDate(Date.Today.ToString("dd/MM/yyyy"), TillDate, "dd/MM/yyyy") Then
                 ' The call with 5 feeds the Abnormal Results card and the call with 6 below feeds
                 ' the Panic Results card. The other arguments are the same, so only that number
                 ' separates the two counts.
@@ -46,7 +46,7 @@ Partial Public Class AjaxRequest
                 End If
             End If
             dtdata.Clear()
-            If k.ConvertToDate(Date.Today.AddDays(-90).ToString("dd/MM/yyyy"), Fromdate, "dd/MM/yyyy") And k.ConvertToDate(Date.Today.ToString("dd/MM/yyyy"), TillDate, "dd/MM/yyyy") Then
+            If objGen.ConvertToDate(Date.Today.AddDays(-90).ToString("dd/MM/yyyy"), Fromdate, "dd/MM/yyyy") And objGen.ConvertToDate(Date.Today.ToString("dd/MM/yyyy"), TillDate, "dd/MM/yyyy") Then
                 dtdata = objinvbll.GetResults("", "", "", "Billed", Fromdate, TillDate, 6, NSCode, "NS", Nothing, "", Nothing, "ALL")
                 Dim dv As DataView = New DataView(dtdata)
 
@@ -62,7 +62,7 @@ Partial Public Class AjaxRequest
                 End If
             End If
 
-            If k.ConvertToDate(Date.Today.AddDays(-90).ToString("dd/MM/yyyy"), Fromdate, "dd/MM/yyyy") And k.ConvertToDate(Date.Today.ToString("dd/MM/yyyy"), TillDate, "dd/MM/yyyy") Then
+            If objGen.ConvertToDate(Date.Today.AddDays(-90).ToString("dd/MM/yyyy"), Fromdate, "dd/MM/yyyy") And objGen.ConvertToDate(Date.Today.ToString("dd/MM/yyyy"), TillDate, "dd/MM/yyyy") Then
                 Dim dtprocres As DataTable = objinvbll.GetOutsideProcedure("", "", "", "", Fromdate, TillDate, 1, NSCode, "NS")
                 Dim dvres As DataView = New DataView(dtprocres)
                 If dtprocres.Rows.Count > 0 Then
@@ -82,12 +82,12 @@ Partial Public Class AjaxRequest
 
         Catch ex As Exception
             ' The raw URL is logged so a failing request can be traced to its query string.
-            k.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
 
     Private Sub OP_GetNotifications(ByVal DoCode As String, ByVal VsdDate As String)
-        Dim k As New GenFunction
+        Dim objGen As New GenFunction
         Dim ds As New DataTable
         Dim objSBcards As New StringBuilder
         Try
@@ -113,7 +113,7 @@ Partial Public Class AjaxRequest
             End If
             Response.Write(objSBcards.ToString)
         Catch ex As Exception
-            k.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
 
@@ -124,16 +124,14 @@ Partial Public Class AjaxRequest
     ''' caption Visit Request shows a bubble of 3 beside that caption.
     ''' </summary>
     Private Function MakeNotificationCard(ByVal NotifyId As String, ByVal DisplayCaption As String, ByVal NotificationType As Integer, ByVal NotificationCount As Integer, ByVal RedirectUrl As String, Optional ByVal RequireTitleOnPopup As Boolean = False) As String
-        Dim ResultString As String
         Dim cardString As String
 
         cardString = "<div id ='" & HttpUtility.HtmlAttributeEncode(NotifyId) & "' class='NotificationCard' title='" & HttpUtility.HtmlAttributeEncode(DisplayCaption) & "' data-showtitle='" & RequireTitleOnPopup & "' data-notifytype='" & NotificationType & "' data-count='" & NotificationCount & "' data-url='" & HttpUtility.HtmlAttributeEncode(RedirectUrl) & "' ><span><span class='NotifyBubbleLeft'>" & NotificationCount & "</span> " & HttpUtility.HtmlEncode(DisplayCaption) & "</span></div>"
-        ResultString = cardString
-        Return ResultString
+        Return cardString
     End Function
 
     Private Sub CD_GetNotifications(ByVal DoCode As String, ByVal VsdDate As String, ByVal From As String)
-        Dim k As New GenFunction
+        Dim objGen As New GenFunction
         Dim objset As New SettingsBLL
         Dim ds As New DataTable
         Dim objSBcards As New StringBuilder
@@ -147,7 +145,7 @@ Partial Public Class AjaxRequest
             If VsdDate = "" Then
                 dtVisitDate = Date.Today
             Else
-                k.ConvertToDate(VsdDate, dtVisitDate)
+                objGen.ConvertToDate(VsdDate, dtVisitDate)
             End If
             Dim CurDate As Date = dtVisitDate
 
@@ -226,12 +224,12 @@ Partial Public Class AjaxRequest
             Response.Write(objSBcards.ToString)
 
         Catch ex As Exception
-            k.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
 
     Private Sub CAS_GetNotifications(ByVal AppDate As String)
-        Dim k As New GenFunction
+        Dim objGen As New GenFunction
         Dim ds As New DataTable
         Dim objSBcards As New StringBuilder
         Try
@@ -239,7 +237,7 @@ Partial Public Class AjaxRequest
             If AppDate = "" Then
                 dtAppDate = Date.Today
             Else
-                k.ConvertToDate(AppDate, dtAppDate)
+                objGen.ConvertToDate(AppDate, dtAppDate)
             End If
 
             Dim objappBLL As New AppointmentBLL
@@ -251,18 +249,18 @@ Partial Public Class AjaxRequest
 
             Response.Write(objSBcards.ToString)
         Catch ex As Exception
-            k.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
 
     Private Sub PA_GetNotifications(ByVal DoCode As String, ByVal VsdDate As String, ByVal From As String)
-        Dim k As New GenFunction
+        Dim objGen As New GenFunction
         Dim ds As New DataTable
         Dim objPAbll As New PAssessmentBLL
         Dim objSBcards As New StringBuilder
         Try
             Dim dtVisitDate As Date
-            k.ConvertToDate(VsdDate, dtVisitDate)
+            objGen.ConvertToDate(VsdDate, dtVisitDate)
             ' Cards are produced only when From is PA. Their counts are fixed at 0. Two ids match
             ' cards from the doctor desk path.
             If From = "PA" Then
@@ -277,12 +275,12 @@ Partial Public Class AjaxRequest
 
             Response.Write(objSBcards.ToString)
         Catch ex As Exception
-            k.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
 
     Private Sub LD_GetNotifications(ByVal DoCode As String, ByVal VsdDate As String, ByVal From As String)
-        Dim k As New GenFunction
+        Dim objGen As New GenFunction
         Dim ds As New DataTable
         Dim objSBcards As New StringBuilder
 
@@ -306,25 +304,25 @@ Partial Public Class AjaxRequest
                 End If
             End If
         Catch ex As Exception
-            k.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
 
     Private Sub DL_GetNotifications(ByVal DoCode As String, ByVal VsdDate As String, ByVal From As String)
-        Dim k As New GenFunction
+        Dim objGen As New GenFunction
         Dim ds As New DataTable
         Dim objPAbll As New PAssessmentBLL
         Dim objSBcards As New StringBuilder
         Try
             Dim dtVisitDate As Date
-            k.ConvertToDate(VsdDate, dtVisitDate)
+            objGen.ConvertToDate(VsdDate, dtVisitDate)
             ' Only From = DL produces the dialysis card, with a fixed count of 0.
             If From = "DL" Then
                 objSBcards.AppendLine(MakeNotificationCard("DialysisRequestView1", "Dialysis Requests", 0, 0, "../Dialysis/DialysisRequestView.aspx"))
             End If
             Response.Write(objSBcards.ToString)
         Catch ex As Exception
-            k.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
 

@@ -77,7 +77,7 @@ Partial Public Class AjaxRequest
                         strhtml.AppendLine(" $('#txtDiagnosis').text('');")
                     End If
                     ''procedure
-                    dtPhysio = objPhyBll.GetPhysioTherapyProcedures(dt.Rows(0)("PHYSIOCODE"), CDate(Visitdate), 0, "", "", "")
+                    dtPhysio = objPhyBll.GetPhysioTherapyProcedures(dt.Rows(0)("PHYSIOCODE"), Visitdate, 0, "", "", "")
                     If dtPhysio IsNot Nothing AndAlso dtPhysio.Rows.Count > 0 Then
                         Dim strProcedure As String = ""
                         For Each dr As DataRow In dtPhysio.Rows
